@@ -1,0 +1,189 @@
+using System;
+using System.Text;
+
+namespace Ixnetra.News.Server.oldMDXCompression
+{
+	/// <summary>
+	/// Keeps the Crossjoin nesting of axis items but, like the flat variant, does not decode member
+	/// or set names.
+	/// </summary>
+	public class MDX : Olap.IQueryGen
+	{
+		#region Private Fields
+
+		private string extraSetup;
+		public string ExtraSetup 
+		{
+			get { return extraSetup; }
+			set { extraSetup = value; }
+		}
+		private bool _includeEmptyRows=false;
+		private bool _includeEmptyColumns=false;
+		/// <summary>
+		/// This public field is not read anywhere in this class.
+		/// </summary>
+		public bool FilterRows=true;
+		#endregion Private Fields
+		#region Constructor
+
+		public MDX()
+		{
+		}
+
+		public bool IncludeEmptyRows { get{ return _includeEmptyRows; } set { _includeEmptyRows=value;}}
+		public bool IncludeEmptyColumns { get{ return _includeEmptyColumns; } set { _includeEmptyColumns=value;}}
+		public bool IncludeEmptyCells { get{ return _includeEmptyColumns||_includeEmptyRows; } set { _includeEmptyRows=_includeEmptyColumns=value;}}
+
+		#endregion Constructor
+		#region Private Methods
+
+		private string RecurseNodesAndGetMDXString(News.Olap.ReportNode node)
+		{
+			return RecurseNodesAndGetMDXString(node, false);
+		}
+		/// <summary>
+		/// The runtime type name picks the branch; any type not listed throws instead of being
+		/// skipped.
+		/// </summary>
+		private string RecurseNodesAndGetMDXString(News.Olap.ReportNode node, bool suppressBrackets)
+		{
+			int i=0;
+			System.Text.StringBuilder sb=new StringBuilder();
+			switch(node.GetType().Name)
+			{
+				case "ReportNodeCalcMemberCollection":
+					sb.Append("   ");
+					foreach(Olap.ReportNode childnode in node.Children)
+					{
+						sb.Append(RecurseNodesAndGetMDXString(childnode));
+						sb.Append("\n");
+					}
+					sb.Append("   \n");
+					break;
+
+				case "ReporNodeAggregate":
+					Olap.ReporNodeAggregate cmemberAggregate=node as Ixnetra.News.Olap.ReporNodeAggregate;
+					sb.Append("MEMBER "); 
+					// Written raw, so the stored name must already carry its brackets.
+					sb.Append(cmemberAggregate.UniqueName); 
+					sb.Append(" as 'AGGREGATE(");
+					i=0;
+					foreach(Olap.ReportNode childnode in cmemberAggregate.Children)
+					{
+						if(i>0) sb.Append(", ");	
+						sb.Append(RecurseNodesAndGetMDXString(childnode));
+						i++;
+					}
+					sb.Append(")'");
+					if(cmemberAggregate.FormatString.Length>0)
+					{
+						sb.Append(", Format_String='");
+						sb.Append(cmemberAggregate.FormatString);
+						sb.Append("'");
+					}
+					// An empty SolveOrder leaves the clause out; any other value is appended
+					// unquoted.
+					if(cmemberAggregate.SolveOrder.Length>0)
+					{
+						sb.Append(", Solve_Order=");
+						sb.Append(cmemberAggregate.SolveOrder);
+					}
+					break;
+
+				case "ReporNodeDescendants":
+					Olap.ReporNodeDescendants setdescendant=node as Ixnetra.News.Olap.ReporNodeDescendants;
+					sb.Append("DESCENDANTS(");
+					sb.Append(setdescendant.ParameterValues["member"]);
+					sb.Append(")");
+					break;
+				case "ReportNodeCalcSetCollection":
+					sb.Append("");
+					foreach(Olap.ReportNode childnode in node.Children)
+					{
+						sb.Append(RecurseNodesAndGetMDXString(childnode));
+						sb.Append("\n");
+					}
+					sb.Append("");
+					break;
+				case "ReportNodeCalcSet":
+					sb.Append("  SET "); 
+					sb.Append(node.UniqueName); 
+					sb.Append(" as  '{ ");
+					i=0;
+					foreach(Olap.ReportNode childnode in node.Children)
+					{
+						if(i>0) sb.Append(", ");	
+						sb.Append(RecurseNodesAndGetMDXString(childnode));
+						i++;
+					}
+					sb.Append(" }' ");
+
+					break;
+				case "ReportNodeAxis":
+					// Each item but the last opens a Crossjoin and adds one bracket here, e.g.
+					// three items give two nested Crossjoins closed by "))".
+					string closingTags="";
+					Olap.ReportNodeAxis qAxis=node as Ixnetra.News.Olap.ReportNodeAxis;
+					for(int n=0;n<qAxis.ChildrenArray.Count;n++)
+					{
+						Olap.ReportNode childnode=qAxis.ChildrenArray[n] as Olap.ReportNode;
+						if(n>0) sb.Append(" , ");	
+						// The last item opens no Crossjoin, so a single item comes out bare, with
+						// no wrapper.
+						if(n+1<qAxis.ChildrenArray.Count)
+						{
+							sb.Append(" Crossjoin( \n");
+							closingTags=closingTags+")";
+						}
+						sb.Append(RecurseNodesAndGetMDXString(childnode));
+					}
+					sb.Append(closingTags);
+					break;
+				case "ReportNodeDimension":
+					sb=new StringBuilder();
+					// The filter path suppresses these braces so its members make up a tuple.
+					if(!suppressBrackets)sb.Append(" { ");
+					i=0;
+					foreach(Olap.ReportNode childnode in node.Children)
+					{
+						if(i>0) sb.Append(", ");	
+						sb.Append(RecurseNodesAndGetMDXString(childnode));
+						i++;
+					}
+					if(!suppressBrackets)sb.Append(" }");
+					sb.Append(" \n");
+					break;
+				// Level nodes produce no text on purpose; the branch returns an empty string.
+				case "ReportNodeLevel":
+					sb=new StringBuilder();
+					break;
+				case "ReportNodeMember":
+					sb.Append(node.UniqueName);
+					break;
+
+				case "ReportNodeChilds":
+					sb.Append(node.Name);
+					sb.Append(".children");
+					break;
+				case "ReportNodeFilterAxis":
+					// Wraps the filter members in parentheses so they form a single slicer tuple.
+					sb=new StringBuilder();
+					sb.Append(" ( ");
+					i=0;
+					foreach(Olap.ReportNode childnode in ((Olap.ReportNodeFilterAxis)node).ChildrenArray)
+					{
+						if(i>0) sb.Append(", ");	
+						sb.Append(RecurseNodesAndGetMDXString(childnode,true));
+						i++;
+					}
+					sb.Append(" ) \n");
+					break;
+				default:
+					throw new System.ArgumentException("Type Mismatch. Unknown node type.",node.GetType().FullName);
+			}
+			return sb.ToString();
+		}
+
+		#endregion Private Methods
+	}
+}

@@ -1,0 +1,23 @@
+using System;
+
+namespace Ixnetra.News.Entities
+{
+    /// <summary>
+    /// Summary description for ValuePair.
+    /// </summary>
+    [Serializable()]
+    public class ValuePair : BaseStorageElement
+    {
+        public ValuePair() { }
+        public ValuePair(string name, object value){
+            this.Name = name;
+            this.Value = value;
+        }
+
+        /// <summary>
+        /// The value is typed as object, so it must be serializable for the owning item to
+        /// serialize.
+        /// </summary>
+        public Object Value;
+    }
+}

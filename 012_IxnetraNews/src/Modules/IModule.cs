@@ -1,0 +1,19 @@
+namespace Ixnetra.News.Modules
+{
+	public interface IModule
+	{
+
+		/// <summary>
+		/// Identifier of the assembly that provides the module.
+		/// </summary>
+		string assemblyId
+		{
+			get;
+		}
+
+		string Name
+		{
+			get;
+		}
+	}
+}

@@ -1,0 +1,15 @@
+using System.Collections;
+
+namespace Ixnetra.News.Olap
+{
+	public interface IChildrenArray
+	{
+		/// <summary>
+		/// Child items in their list order.
+		/// </summary>
+		ArrayList ChildrenArray
+		{
+			get;
+		}
+	}
+}

@@ -1,0 +1,52 @@
+using System;
+
+namespace Ixnetra.News.Server.Persistance
+{
+    /// <summary>
+    /// Every stored item derives from this base, so these fields go into each item's serialized
+    /// form.
+    /// </summary>
+    [Serializable()]
+    public class BaseStorageElement
+    {
+        public string Name;
+        public Guid Parent;
+        /// <summary>
+        /// Each instance gets a fresh Guid when created; deserializing restores the stored id
+        /// instead.
+        /// </summary>
+        public Guid id = Guid.NewGuid();
+        /// <summary>
+        /// New objects start marked as new; BaseManager reads and sets this flag.
+        /// </summary>
+        internal bool isNew = true;
+        public BaseStorageElement(){}
+    }
+}
+
+namespace Ixnetra.News.Entities
+{
+    /// <summary>
+    /// Summary description for BaseStorageElement.
+    /// </summary>
+    [Serializable()]
+    public class BaseStorageElement: Server.Persistance.BaseStorageElement
+    {
+        public BaseStorageElement(){}
+    }
+
+    /// <summary>
+    /// Summary description for BaseStorageFileElement.
+    /// </summary>
+    [Serializable()]
+    public class BaseStorageFileElement: BaseStorageElement
+    {
+        public string Description;
+        public DateTime Modified = DateTime.Now;
+        public DateTime Created = DateTime.Now;
+        public string UserCreated;
+        public string UserModified;
+        public bool InheritsPermissions = true;
+        public ValuePair[] Permissions;
+    }
+}

@@ -1,0 +1,7 @@
+<Flags()> _
+Friend Enum Win32FileMapAccess As Integer
+    FILE_MAP_COPY = &H1&
+    FILE_MAP_WRITE = &H2&
+    FILE_MAP_READ = &H4&
+    FILE_MAP_ALL_ACCESS = &HF001F
+End Enum

@@ -1,0 +1,4 @@
+namespace Ixnetra.Remoter
+{
+	public delegate bool BytesReceived(int Received, int Total);
+}
