@@ -45,7 +45,7 @@ namespace Ixnetra.News.Resources{
 
 		private static void CalculatePath()
 		{
-			string codebase = typeof(Tx).Assembly.CodeBase.Replace("file:///","");
+			string codebase = new Uri(typeof(Tx).Assembly.CodeBase).LocalPath.Replace(@"\", "/");
             // Assemblies under a service or bin folder read the file beside the assembly;
             // everything else reads a per-user copy keyed by trimmed version and language.
             if ((codebase.ToLower().IndexOf("service") != -1) ||
