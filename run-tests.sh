@@ -9,7 +9,7 @@ runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 out=$(mktemp)
 xvfb-run -a mono "$runner" tests/*/bin/Debug/net48/*Tests.dll -noshadow 2>&1 | tee "$out"
 status=$?
-awk '/Total: [0-9]+, Errors:/ { gsub(/,/, ""); for (i = 1; i <= NF; i++) { if ($i == "Total:") t += $(i+1); if ($i == "Errors:") e += $(i+1); if ($i == "Failed:") f += $(i+1); if ($i == "Skipped:") s += $(i+1) } }
+awk '/Total: +[0-9]+, Errors:/ { gsub(/,/, ""); for (i = 1; i <= NF; i++) { if ($i == "Total:") t += $(i+1); if ($i == "Errors:") e += $(i+1); if ($i == "Failed:") f += $(i+1); if ($i == "Skipped:") s += $(i+1) } }
      END { printf "%d passed, %d failed\n", t - e - f - s, f + e }' "$out"
 rm -f "$out"
 exit $status

@@ -86,7 +86,7 @@ Friend Class ApiHelper
 
         Friend nLength As Integer
 
-        Friend lpSecurityDescriptor As Integer
+        Friend lpSecurityDescriptor As IntPtr
 
         Friend bInheritHandle As Integer
 
@@ -157,7 +157,7 @@ Friend Class ApiHelper
     <DllImport("kernel32", EntryPoint:="CreateMutexA", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
     Friend Shared Function CreateMutex(ByRef lpMutexAttributes As SECURITY_ATTRIBUTES, _
                                          ByVal bInitialOwner As Integer, _
-                                         <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpName As String) As Integer
+                                         <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpName As String) As IntPtr
 
     End Function
 
@@ -172,7 +172,7 @@ Friend Class ApiHelper
 
 
     <DllImport("kernel32", EntryPoint:="ReleaseMutex", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-    Friend Shared Function ReleaseMutex(ByVal hMutex As Integer) As Integer
+    Friend Shared Function ReleaseMutex(ByVal hMutex As IntPtr) As Integer
 
     End Function
 
@@ -184,7 +184,7 @@ Friend Class ApiHelper
     End Function
 
     <DllImport("kernel32", EntryPoint:="WaitForSingleObject", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-    Friend Shared Function WaitForSingleObject(ByVal hHandle As Integer, ByVal dwMilliseconds As Integer) As Integer
+    Friend Shared Function WaitForSingleObject(ByVal hHandle As IntPtr, ByVal dwMilliseconds As Integer) As Integer
     End Function
 
 
@@ -194,18 +194,18 @@ Friend Class ApiHelper
                                              ByVal flProtect As Integer, _
                                              ByVal dwMaximumSizeHigh As Integer, _
                                              ByVal dwMaximumSizeLow As Integer, _
-                                             <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpName As String) As Integer
+                                             <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpName As String) As IntPtr
 
     End Function
 
     <DllImport("kernel32", EntryPoint:="OpenFileMappingA", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
     Public Shared Function OpenFileMapping(ByVal dwDesiredAccess As Integer, _
                                             ByVal bInheritHandle As Integer, _
-                                            <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpName As String) As Integer
+                                            <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpName As String) As IntPtr
     End Function
 
     <DllImport("kernel32", CharSet:=CharSet.Auto, SetLastError:=True)> _
-    Public Shared Function MapViewOfFile(ByVal hFileMappingObject As Integer, _
+    Public Shared Function MapViewOfFile(ByVal hFileMappingObject As IntPtr, _
                                            ByVal dwDesiredAccess As Integer, _
                                            ByVal dwFileOffsetHigh As Integer, _
                                            ByVal dwFileOffsetLow As Integer, _
@@ -225,11 +225,11 @@ Friend Class ApiHelper
     End Function
 
 
-    Friend Shared Function VarPtr(ByVal o) As Integer
+    Friend Shared Function VarPtr(ByVal o) As IntPtr
         Dim h As GCHandle
-        Dim i As Integer
+        Dim i As IntPtr
         h = GCHandle.Alloc(o, GCHandleType.Pinned)
-        i = h.AddrOfPinnedObject().ToInt32()
+        i = h.AddrOfPinnedObject()
         h.Free()
         Return i
     End Function

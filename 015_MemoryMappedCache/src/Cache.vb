@@ -28,7 +28,7 @@ Public NotInheritable Class Cache : Implements IDisposable
         Dim sw As MemoryStream = Nothing
         Dim bf As BinaryFormatter = Nothing
         Dim mtx As Mutex = Nothing
-        Dim mmf As Integer = 0
+        Dim mmf As IntPtr = IntPtr.Zero
         Dim lcSecurityDescriptor As ApiHelper.SECURITY_DESCRIPTOR
 
         ValidateKey(lcKey)
@@ -107,7 +107,7 @@ Public NotInheritable Class Cache : Implements IDisposable
             Do
                 iCount = sw.Read(buffer, 0, buffer.Length)
                 If iCount > 0 Then
-                    Marshal.Copy(buffer, 0, New IntPtr(pBase.ToInt32() + iFd), iCount)
+                    Marshal.Copy(buffer, 0, New IntPtr(pBase.ToInt64() + iFd), iCount)
                     iFd += iCount
                 End If
             Loop Until iCount <> buffer.Length
@@ -135,7 +135,7 @@ Public NotInheritable Class Cache : Implements IDisposable
 
     Public Function Contents(ByVal lcKey As String) As Object
         Dim pMap As IntPtr
-        Dim hMap As Integer
+        Dim hMap As IntPtr
         Dim iLength As Integer
         Dim mtx As Mutex = Nothing
 
@@ -149,7 +149,7 @@ Public NotInheritable Class Cache : Implements IDisposable
             'open mapped file containing length
             Dim strFileMappingName As String = GetFileMappingName(lcKey)
             hMap = ApiHelper.OpenFileMapping(Win32FileMapAccess.FILE_MAP_READ, 0, strFileMappingName)
-            If hMap <= 0 Then
+            If hMap.ToInt64() <= 0 Then
                 Throw New IOException(String.Concat("No cache named ", lcKey, " was found: ", ApiHelper.GetWin32ErrorMessage(Marshal.GetLastWin32Error)))
             End If
 
@@ -177,7 +177,7 @@ Public NotInheritable Class Cache : Implements IDisposable
                 End If
 
                 'close handle
-                ApiHelper.CloseHandle(New IntPtr(hMap))
+                ApiHelper.CloseHandle(hMap)
             End Try
 
             If iLength = 0 Then
@@ -189,7 +189,7 @@ Public NotInheritable Class Cache : Implements IDisposable
             hMap = ApiHelper.OpenFileMapping(Win32FileMapAccess.FILE_MAP_READ, _
                                        0, _
                                        strFileMappingName)
-            If hMap <= 0 Then
+            If hMap.ToInt64() <= 0 Then
                 Throw New IOException(String.Concat("OpenFileMapping failed: ", ApiHelper.GetWin32ErrorMessage(Marshal.GetLastWin32Error)))
             End If
 
@@ -210,7 +210,7 @@ Public NotInheritable Class Cache : Implements IDisposable
                 'get contents from mapped file
                 Dim objBuffer() As Byte
                 ReDim objBuffer(iLength)
-                Marshal.Copy(New IntPtr(pMap.ToInt32() + 4), objBuffer, 0, iLength)
+                Marshal.Copy(New IntPtr(pMap.ToInt64() + 4), objBuffer, 0, iLength)
                 Dim ms As New MemoryStream(objBuffer)
                 ms.Seek(0, SeekOrigin.Begin)
                 Dim bf As New BinaryFormatter
@@ -224,7 +224,7 @@ Public NotInheritable Class Cache : Implements IDisposable
                 End If
 
                 'close handle
-                ApiHelper.CloseHandle(New IntPtr(hMap))
+                ApiHelper.CloseHandle(hMap)
 
             End Try
 
@@ -238,7 +238,7 @@ Public NotInheritable Class Cache : Implements IDisposable
     End Function
 
     Public Sub Remove(ByVal lcKey As String)
-        Dim hMap As Integer
+        Dim hMap As IntPtr
         Dim mtx As Mutex = Nothing
 
         mtx = New Mutex(GetMutexHandleName(lcKey))
@@ -248,8 +248,8 @@ Public NotInheritable Class Cache : Implements IDisposable
 
             Dim strFileMappingName As String = GetFileMappingName(lcKey)
             If m_objCache.ContainsKey(strFileMappingName) Then
-                hMap = CType(m_objCache.Item(strFileMappingName), Integer)
-                ApiHelper.CloseHandle(New IntPtr(hMap))
+                hMap = CType(m_objCache.Item(strFileMappingName), IntPtr)
+                ApiHelper.CloseHandle(hMap)
                 m_objCache.Remove(strFileMappingName)
             End If
 
@@ -275,7 +275,7 @@ Public NotInheritable Class Cache : Implements IDisposable
             m_objCache.Keys.CopyTo(objKeys, 0)
             Dim i As Integer
             For i = 0 To objKeys.GetUpperBound(0)
-                Remove(objKeys(i))
+                Remove(objKeys(i).Substring(GetFileMappingName("").Length))
             Next i
         End SyncLock
     End Sub

@@ -2,7 +2,7 @@ Imports System.Threading
 Imports System.Runtime.InteropServices
 
 Friend NotInheritable Class Mutex : Implements IDisposable
-    Private mMutex As Integer = 0
+    Private mMutex As IntPtr = IntPtr.Zero
     Private mName As String = ""
 
     Public Sub New(ByVal lcName As String)
@@ -67,7 +67,7 @@ Friend NotInheritable Class Mutex : Implements IDisposable
     Private Sub Dispose(ByVal lcDisposing As Boolean)
         SyncLock Me
             If mMutex = 0 Then Exit Sub
-            ApiHelper.CloseHandle(New IntPtr(mMutex))
+            ApiHelper.CloseHandle(mMutex)
             mMutex = 0
         End SyncLock
     End Sub
