@@ -2,7 +2,9 @@ namespace Ixnetra.Remoter
 {
 using System.Runtime.Remoting.Messaging;
 
+#if false // built from 021's copy (RemoterDelegates.cs): callers need bool
 	public delegate void BytesReceived ( int Received , int Total );
+#endif
 
 	public class ActiveNotification
 	{

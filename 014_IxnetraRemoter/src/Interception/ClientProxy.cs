@@ -34,8 +34,8 @@ namespace Ixnetra.Remoter.Interception
 	{
 		public static ManualResetEvent allDone = new ManualResetEvent(false);
 		
-		internal static WebCredentials ServerCredentials = new WebCredentials("WWW");
-		internal static WebCredentials ProxyCredentials = new WebCredentials("PROXY");
+		public static WebCredentials ServerCredentials = new WebCredentials("WWW");
+		public static WebCredentials ProxyCredentials = new WebCredentials("PROXY");
 
 		public static void SetCredentials ( WebCredentials Credentials )
 		{
@@ -95,7 +95,7 @@ namespace Ixnetra.Remoter.Interception
 			{
 				MemoryStream compressedStream	= new MemoryStream();
 				{
-					Ixnetra.Compression.Zip.Compression.Streams.DeflaterOutputStream deflater = new Ixnetra.Compression.Zip.Compression.Streams.DeflaterOutputStream(compressedStream);
+					ICSharpCode.SharpZipLib.Zip.Compression.Streams.DeflaterOutputStream deflater = new ICSharpCode.SharpZipLib.Zip.Compression.Streams.DeflaterOutputStream(compressedStream);
 					deflater.Write(inBuffer , 0 , inBuffer.Length );
 					deflater.Flush();
 					deflater.Close();
@@ -217,7 +217,7 @@ namespace Ixnetra.Remoter.Interception
 
 			Stream returnStream;
 			if ( compressed != -1 )
-				returnStream	= new Ixnetra.Compression.Zip.Compression.Streams.InflaterInputStream(new MemoryStream(outBuffer , false));
+				returnStream	= new ICSharpCode.SharpZipLib.Zip.Compression.Streams.InflaterInputStream(new MemoryStream(outBuffer , false));
 			else
 				returnStream	= new MemoryStream (outBuffer , false);
 			object o = ser.Deserialize (returnStream );

@@ -32,7 +32,7 @@ namespace Ixnetra.Remoter.Interception
 		{
 			lock ( typeof (CookieMananger ))
 			{
-				FileStream fs = new FileStream(GetUserPath()+name,FileMode.Open,FileAccess.Read);
+				FileStream fs = new FileStream(GetUserPath()+name,FileMode.OpenOrCreate,FileAccess.Read);
 				return fs;
 			}
 		}
@@ -72,7 +72,7 @@ namespace Ixnetra.Remoter.Interception
 				try
 				{
 					BinaryFormatter f = new BinaryFormatter();
-					stream = GetWriteStream("cookies");
+					stream = GetWriteStream("Cookies");
 					f.Serialize(stream , c);
 				}
 				finally

@@ -4,6 +4,7 @@ namespace Ixnetra.Remoter.Interception.AutoProxy
 	using System.Runtime.InteropServices;
 	using System.Net;
 
+#if false // built from 021's copy (WebCredentialsStructs.cs): its delegates fit WinINet and FuncionesPAC
 	public delegate int IsResolvableDelegate (
 		[ MarshalAs ( UnmanagedType.LPStr) ] string lpszIPAddress
 		);
@@ -21,6 +22,7 @@ namespace Ixnetra.Remoter.Interception.AutoProxy
 		int flags ,
 		int timeout ,
 		int buf );
+#endif
 	
 	
 	public delegate int IsInNetDelegateForCallagain ( 

@@ -7,7 +7,8 @@ namespace Ixnetra.Remoter.Interception
 	{
 		NTLM	= 1, 
 		Basic	= 2,
-		None	= 0
+		None	= 0,
+		Undefined	= -1
 	}
 
 	/// <summary>
