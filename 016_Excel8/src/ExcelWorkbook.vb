@@ -759,7 +759,7 @@ PROC_ERR:
 		' The global records begin with a workbook-globals BOF and end with the EOF written
 		' below. Font, format and style records come before the boundsheet records.
 		recBOF = New BOF
-		recBOF.DataType = BOF.eBOFTypes.eBOFWorkbookGlobal
+		recBOF.DataType = BOF.eBOFTypes.bofWorkbook
 		bNewbuff = recBOF.Serialize
 		If Not bNewbuff Is Nothing Then bw.Write(bNewbuff)
 
@@ -886,7 +886,7 @@ PROC_ERR:
 
 
 		'write the memory stream to a disk copy
-		os = New System.IO.FileStream("c:\xlsnet.buf", System.IO.FileMode.Create)
+		os = New System.IO.FileStream(System.IO.Path.Combine(System.IO.Path.GetTempPath(), "xlsnet.buf"), System.IO.FileMode.Create)
 		os.Write(md.ToArray, 0, md.Length)
 		os.Close()
 

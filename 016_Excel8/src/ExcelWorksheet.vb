@@ -27,12 +27,12 @@ Public Class ExcelWorksheet
     Private recDimensions As Excel8Records.Dimensions
     Private recWindow2 As Excel8Records.Window2
     Private recCalcmode As Excel8Records.Calcmode
-    Private recIndex As Excel8Records.Index
-    Private recDefCol As Excel8Records.DefColWidth
-    Private recDBCells() As Excel8Records.DBCell
+    Private recIndex As Index
+    Private recDefCol As DefColWidth
+    Private recDBCells() As DBCell
     Private recMergedCells As MergedCell
     Private recColumns() As ColInfo
-    Private recPassword As Excel8Records.SheetProtection
+    Private recPassword As SheetProtection
 
     Private mSheetNumber As Short
     Private mSheetName As String
@@ -69,7 +69,7 @@ Public Class ExcelWorksheet
         recHeader = New ExcelHeader
 
         recFooter = New ExcelFooter
-        recPassword = New Excel8Records.SheetProtection
+        recPassword = New SheetProtection
         ms = New System.IO.MemoryStream
         bw = New System.IO.BinaryWriter(ms)
 
@@ -271,7 +271,7 @@ Public Class ExcelWorksheet
 
         Dim recBOF As Object = New Excel8Records.BOF
         With recBOF
-            .DataType = Excel8Records.BOF.eBOFTypes.eWorksheet
+            .DataType = Excel8Records.BOF.eBOFTypes.bofWorkSheet
         End With
         bOffset = recBOF.Serialize
 
@@ -287,7 +287,7 @@ Public Class ExcelWorksheet
             ' written and the sheet is placed in the workbook, and UpdateAbsoluteOffsets fills
             ' them in.
             ReDim lOffset(lNumBlocks - 1)
-            recIndex = New Excel8Records.Index
+            recIndex = New Index
             With recIndex
                 .StreamOffset = bw.BaseStream.Position
                 .FirstRowUsed = mFirstUsedRow
@@ -366,7 +366,7 @@ Public Class ExcelWorksheet
         End If
 
         'Write default column width record
-        recDefCol = New Excel8Records.DefColWidth
+        recDefCol = New DefColWidth
         ' This position is relative to the start of this sheet's buffer. UpdateAbsoluteOffsets
         ' later adds the sheet's base offset to it.
         recDefCol.StreamOffset = bw.BaseStream.Position
@@ -705,7 +705,7 @@ ErrorHandler:
         Dim k As Integer
         Dim lOffset As Integer
 
-        Dim oDBCell As Excel8Records.DBCell
+        Dim oDBCell As DBCell
         Dim oCell As ExcelCell
         Dim oBR As ExcelRow
 
@@ -794,7 +794,7 @@ ErrorHandler:
                     Next
                 End If
 
-                oDBCell = New Excel8Records.DBCell
+                oDBCell = New DBCell
                 oDBCell.RowOffset = bw.BaseStream.Position - lOffset
                 oDBCell.StreamOffset = bw.BaseStream.Position
 

@@ -38,7 +38,7 @@ Friend Class ExternSheet
     Friend Property Workbook() As ExcelWorkbook
         Get
             ' A zero pointer means no workbook has been assigned.
-            If pWorkbook.ToInt32 = 0 Then
+            If pWorkbook.ToInt64 = 0 Then
                 Workbook = Nothing
             Else
                 Dim pBook As ExcelWorkbook

@@ -31,6 +31,7 @@ Friend Class Worksheets
 
     Public Function [GetEnumerator]() As System.Collections.IEnumerator Implements _
                      System.Collections.IEnumerable.GetEnumerator
+        Return mCol.GetEnumerator()
     End Function
 
     Public Sub Remove(ByRef vntIndexKey As Object)

@@ -44,7 +44,15 @@ Public Module VarPtr
     End Function
 
     Public Function ptr(ByRef o As Object) As IntPtr
-        ptr = New IntPtr(Runtime.InteropServices.GCHandle.Alloc(o, Runtime.InteropServices.GCHandleType.Pinned).AddrOfPinnedObject().ToInt32)
+        ptr = New IntPtr(Runtime.InteropServices.GCHandle.Alloc(o, Runtime.InteropServices.GCHandleType.Pinned).AddrOfPinnedObject().ToInt64)
+    End Function
+
+    ''' <summary>
+    ''' Address of the variable's value, as VB6 VarPtr gave it: the value is boxed and pinned (as
+    ''' ptr does), so the address reads a copy of the value taken at the call.
+    ''' </summary>
+    Public Function VarPtr(ByRef o As Object) As IntPtr
+        VarPtr = ptr(o)
     End Function
 
     Public Sub CopyMemoryArr(ByVal Destination() As Byte, ByVal offset As Integer, ByVal Source() As Byte)
@@ -104,7 +112,7 @@ Public Module VarPtr
         h = Runtime.InteropServices.GCHandle.Alloc(o)
         obj = CType(h, IntPtr)
         h.Free()
-        ObjPtr = New IntPtr(obj.ToInt32)
+        ObjPtr = New IntPtr(obj.ToInt64)
     End Function
 
 End Module

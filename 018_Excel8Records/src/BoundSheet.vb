@@ -18,14 +18,14 @@ Imports MemoryManagement
         Dim bTempdata() As Byte
         Dim sTemp As String
 
-        ' 12 fixed bytes plus one byte per name character; e.g. a 6-character name gives 18 bytes
-        ' with a size field of 14.
-        recLen = Len(field_4_sheet_name) + 12
+        ' 12 fixed bytes plus two bytes per name character (UTF-16); e.g. a 6-character name gives
+        ' 24 bytes with a size field of 20.
+        recLen = Len(field_4_sheet_name) * 2 + 12
         Dim Data(recLen - 1) As Byte
 
         Call VarPtr.CopyMemoryArr(Data, 0, &H85S, 2) 'ID 
 
-        ' Only the low size byte is set, so the name must be at most 247 characters.
+        ' Only the low size byte is set, so the name must be at most 123 characters.
         Data(2) = UBound(Data) - 3 'Size - NOT including first 4 bytes
 
         Call VarPtr.CopyMemoryArr(Data, 4, field_1_stream_Position, 4) 'Position in Excel File
@@ -35,13 +35,11 @@ Imports MemoryManagement
         Data(9) = field_3_sheet_type
 
         Data(10) = Len(field_4_sheet_name)
-        Data(11) = 0
+        Data(11) = 1 'two bytes per character
 
         sTemp = StrConv(field_4_sheet_name, VbStrConv.None)
 
-        ' The buffer is sized by character count, so every character must encode to a single UTF-8
-        ' byte.
-        bTempdata = System.Text.Encoding.UTF8.GetBytes(sTemp)
+        bTempdata = System.Text.Encoding.Unicode.GetBytes(sTemp)
 
         VarPtr.CopyMemoryArr(Data, 12, bTempdata)
 

@@ -20,12 +20,12 @@ Imports MemoryManagement
 
         If field_2_string_number > 0 Then
             For nIdx = 0 To field_2_string_number - 1
-                iLen = iLen + Len(mStrings(nIdx))
+                iLen = iLen + 2 * Len(mStrings(nIdx))
             Next
         End If
-        ' Each string takes a 3-byte header plus one byte per character as counted by Len, after a
-        ' 12-byte record header. For "ab" and "xyz" this gives 5 + 12 + 6 = 23 bytes, and the
-        ' length field holds 19.
+        ' Each string takes a 3-byte header plus two bytes per character (UTF-16), after a
+        ' 12-byte record header. For "ab" and "xyz" this gives 10 + 12 + 6 = 28 bytes, and the
+        ' length field holds 24.
         iLen = iLen + 12 + (3 * field_2_string_number)
 
         ReDim Serialize(iLen - 1)
@@ -41,15 +41,16 @@ Imports MemoryManagement
                 ' A string over 32767 characters makes this conversion throw.
                 nCount = CType(Len(mStrings(nIdx)), Int16)
                 VarPtr.CopyMemoryArr(Serialize, nPos, nCount, 2)
-                ' Skips the 2-byte character count and a third header byte that ReDim leaves zero.
+                ' After the 2-byte character count, option byte 1 marks two bytes per character.
+                VarPtr.CopyMemoryArr(Serialize, nPos + 2, 1, 1)
                 nPos = nPos + 3
                 ' An empty string still gets its 3-byte header but no character bytes.
                 If nCount > 0 Then
                     ReDim bData(Len(mStrings(nIdx)) - 1)
-                    bData = System.Text.Encoding.UTF8.GetBytes(mStrings(nIdx))
+                    bData = System.Text.Encoding.Unicode.GetBytes(mStrings(nIdx))
                     VarPtr.CopyMemoryArr(Serialize, nPos, bData)
                 End If
-                nPos = nPos + Len(mStrings(nIdx))
+                nPos = nPos + 2 * Len(mStrings(nIdx))
             Next
         End If
     End Function
@@ -122,11 +123,11 @@ End Class
         ' Only the low byte of the length is written, and byte 3 stays zero. A built-in style
         ' gives 4. A user name of n characters gives n + 4, so a name over 251 characters makes
         ' the Byte conversion throw.
-        Serialize(2) = CType(UBound(Serialize) - 3, Byte)
+        VarPtr.CopyMemoryArr(Serialize, 2, CType(UBound(Serialize) - 3, Byte), 1)
         VarPtr.CopyMemoryArr(Serialize, 4, field_1_xf_index, 2)
 
         If sType = sStyleType.sBuiltIn Then
-            Serialize(6) = field_2_builtin_style
+            VarPtr.CopyMemoryArr(Serialize, 6, field_2_builtin_style, 1)
         Else
             VarPtr.CopyMemoryArr(Serialize, 6, field_2_name_length, 2)
             VarPtr.CopyMemoryArr(Serialize, 8, StrConv(field_4_name, vbUnicode), field_2_name_length)
@@ -204,7 +205,7 @@ End Class
         ReDim Serialize(7)
 
         VarPtr.CopyMemoryArr(Serialize, 0, CType(ID, Int16), 2)
-        Serialize(2) = 4
+        VarPtr.CopyMemoryArr(Serialize, 2, 4, 1)
         VarPtr.CopyMemoryArr(Serialize, 4, field_1_num_sheets, 2)
         VarPtr.CopyMemoryArr(Serialize, 6, CType(field_2, Int16), 2)
 
@@ -229,8 +230,8 @@ End Class
 
         ' The ID fits in one byte, so writing byte 0 alone leaves the high byte zero from ReDim.
         ' An ID above 255 would make this assignment throw.
-        Serialize(0) = ID
-        Serialize(2) = 8
+        VarPtr.CopyMemoryArr(Serialize, 0, ID, 2)
+        VarPtr.CopyMemoryArr(Serialize, 2, 8, 1)
         VarPtr.CopyMemoryArr(Serialize, 4, field_1_value, 8)
 
     End Function
@@ -255,8 +256,8 @@ End Class
 
         ' Single-byte ID write, as in TMargin. The record is 6 bytes: ID, length 2, then the
         ' value.
-        Serialize(0) = ID
-        Serialize(2) = 2
+        VarPtr.CopyMemoryArr(Serialize, 0, ID, 2)
+        VarPtr.CopyMemoryArr(Serialize, 2, 2, 1)
         VarPtr.CopyMemoryArr(Serialize, 4, field_1_align, 2)
     End Function
 
@@ -286,7 +287,7 @@ End Class
 
         VarPtr.CopyMemoryArr(Serialize, 0, CType(ID, Int16), 2)
         ' The length leaves out the 4-byte prefix: 22 - 4 = 18.
-        Serialize(2) = 18
+        VarPtr.CopyMemoryArr(Serialize, 2, 18, 1)
         VarPtr.CopyMemoryArr(Serialize, 4, field_1_h_hold, 2)
         VarPtr.CopyMemoryArr(Serialize, 6, field_2_v_hold, 2)
         VarPtr.CopyMemoryArr(Serialize, 8, field_3_width, 2)
@@ -430,7 +431,7 @@ End Class
         VarPtr.CopyMemoryArr(Serialize, 0, CType(ID, Int16), 2)
         ' The length leaves out the 4-byte prefix: 22 - 4 = 18. Fields 5 to 8 have no setters and
         ' are always written as zero.
-        Serialize(2) = 18
+        VarPtr.CopyMemoryArr(Serialize, 2, 18, 1)
         VarPtr.CopyMemoryArr(Serialize, 4, field_1_option_flags, 2)
         VarPtr.CopyMemoryArr(Serialize, 6, field_2_first_visible_row, 2)
         VarPtr.CopyMemoryArr(Serialize, 8, field_3_first_visible_col, 2)
@@ -488,8 +489,8 @@ End Class
 
         ' Single-byte ID write, as in TMargin. The record is 6 bytes: ID, length 2, then the
         ' value.
-        Serialize(0) = ID
-        Serialize(2) = 2
+        VarPtr.CopyMemoryArr(Serialize, 0, ID, 2)
+        VarPtr.CopyMemoryArr(Serialize, 2, 2, 1)
         VarPtr.CopyMemoryArr(Serialize, 4, field_1_protect, 2)
     End Function
 
@@ -511,8 +512,8 @@ End Class
 
         ' Single-byte ID write, as in TMargin. The record is 6 bytes: ID, length 2, then the
         ' value.
-        Serialize(0) = ID
-        Serialize(2) = 2
+        VarPtr.CopyMemoryArr(Serialize, 0, ID, 2)
+        VarPtr.CopyMemoryArr(Serialize, 2, 2, 1)
         VarPtr.CopyMemoryArr(Serialize, 4, field_1_options, 2)
     End Function
 
