@@ -35,6 +35,58 @@ namespace Ixnetra.News.Server.MDXCompression
 		public bool IncludeEmptyCells { get{ return _includeEmptyColumns||_includeEmptyRows; } set { _includeEmptyRows=_includeEmptyColumns=value;}}
 
 		#endregion Constructor
+		#region public methods
+		/// <summary>
+		/// Same sections as MDX. The axis items come out as a flat list here, so an axis with
+		/// more than one item is handed to a single Crossjoin of all of them.
+		/// </summary>
+		public string GetQueryString(News.Olap.ReportNodeRoot queryDef)
+		{
+			StringBuilder textContent=new StringBuilder();
+			if(queryDef.CalculatedMembers.Children.Count>0)
+			{
+				// we do have calculated members inside the current report request
+				textContent.Append("WITH \n");
+				textContent.Append(RecurseNodesAndGetMDXString(queryDef.CalculatedMembers));
+			}
+			if(queryDef.CalculatedSets.Children.Count>0)
+			{
+				// we do have calculated sets inside the current report request
+				if(textContent.Length==0)  textContent.Append("WITH \n");
+				textContent.Append(RecurseNodesAndGetMDXString(queryDef.CalculatedSets));
+			}
+			textContent.Append("Select \n");
+			if(!IncludeEmptyColumns)textContent.Append("NON EMPTY ");
+			textContent.Append(AxisMDXString(queryDef.ColumnsAxis));
+			textContent.Append("\nOn 0 ");
+			textContent.Append(", ");
+			if(!IncludeEmptyRows)textContent.Append("\nNON EMPTY ");
+			textContent.Append(AxisMDXString(queryDef.RowsAxis));
+			textContent.Append("\nOn 1 ");
+			textContent.Append("\nFROM ");
+			// A cube name already starting with a bracket is used as is; any other name gets
+			// wrapped, e.g. Sales becomes [Sales].
+			if(queryDef.UniqueName.StartsWith("[")) textContent.Append(queryDef.UniqueName); else textContent.Append("["+queryDef.UniqueName+"]");
+			textContent.Append("\n");
+			// An empty filter axis leaves out the WHERE clause entirely, so the query is not left
+			// with a dangling keyword.
+			if(queryDef.FilterAxis.ChildrenArray.Count>0)
+			{
+				// we do have a filteraxis available
+				textContent.Append("WHERE \n");
+				textContent.Append(RecurseNodesAndGetMDXString(queryDef.FilterAxis));
+			}
+			return textContent.ToString();
+		}
+
+		private string AxisMDXString(Olap.ReportNodeAxis axis)
+		{
+			if(axis.ChildrenArray.Count>1)
+				return " Crossjoin( \n"+RecurseNodesAndGetMDXString(axis)+")";
+			return RecurseNodesAndGetMDXString(axis);
+		}
+
+		#endregion public methods
 		#region Private Methods
 
 		/// <summary>

@@ -35,6 +35,51 @@ namespace Ixnetra.News.Server.oldMDXCompression
 		public bool IncludeEmptyCells { get{ return _includeEmptyColumns||_includeEmptyRows; } set { _includeEmptyRows=_includeEmptyColumns=value;}}
 
 		#endregion Constructor
+		#region public methods
+		/// <summary>
+		/// Sections go out in the order WITH, Select, columns On 0, rows On 1, FROM, then an
+		/// optional WHERE, which is the order the query grammar needs.
+		/// </summary>
+		public string GetQueryString(News.Olap.ReportNodeRoot queryDef)
+		{
+			StringBuilder textContent=new StringBuilder();
+			if(queryDef.CalculatedMembers.Children.Count>0)
+			{
+				// we do have calculated members inside the current report request
+				textContent.Append("WITH \n");
+				textContent.Append(RecurseNodesAndGetMDXString(queryDef.CalculatedMembers));
+			}
+			if(queryDef.CalculatedSets.Children.Count>0)
+			{
+				// we do have calculated sets inside the current report request
+				if(textContent.Length==0)  textContent.Append("WITH \n");
+				textContent.Append(RecurseNodesAndGetMDXString(queryDef.CalculatedSets));
+			}
+			textContent.Append("Select \n");
+			if(!IncludeEmptyColumns)textContent.Append("NON EMPTY ");
+			textContent.Append(RecurseNodesAndGetMDXString(queryDef.ColumnsAxis));
+			textContent.Append("\nOn 0 ");
+			textContent.Append(", ");
+			if(!IncludeEmptyRows)textContent.Append("\nNON EMPTY ");
+			textContent.Append(RecurseNodesAndGetMDXString(queryDef.RowsAxis));
+			textContent.Append("\nOn 1 ");
+			textContent.Append("\nFROM ");
+			// A cube name already starting with a bracket is used as is; any other name gets
+			// wrapped, e.g. Sales becomes [Sales].
+			if(queryDef.UniqueName.StartsWith("[")) textContent.Append(queryDef.UniqueName); else textContent.Append("["+queryDef.UniqueName+"]");
+			textContent.Append("\n");
+			// An empty filter axis leaves out the WHERE clause entirely, so the query is not left
+			// with a dangling keyword.
+			if(queryDef.FilterAxis.ChildrenArray.Count>0)
+			{
+				// we do have a filteraxis available
+				textContent.Append("WHERE \n");
+				textContent.Append(RecurseNodesAndGetMDXString(queryDef.FilterAxis));
+			}
+			return textContent.ToString();
+		}
+
+		#endregion public methods
 		#region Private Methods
 
 		private string RecurseNodesAndGetMDXString(News.Olap.ReportNode node)

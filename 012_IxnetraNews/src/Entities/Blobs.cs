@@ -1,5 +1,6 @@
 using System;
 using Ixnetra.News.Resources;
+using Ixnetra.News.Server.Persistance;
 
 namespace Ixnetra.News.Entities
 {

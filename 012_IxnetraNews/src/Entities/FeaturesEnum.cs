@@ -26,7 +26,25 @@ namespace Ixnetra.News.Entities
         SupportNewLineChars,
         DisableMergedCubes,
         DisableCalculated,
-        UseOWCPivot
+        UseOWCPivot,
+        NEWS_SOURCE_EDITABLE,
+        CalculatedMembers,
+        RecordAndPlayback,
+        ReportBackup,
+        AutoCommit,
+        AsyncPivot,
+        Layout,
+        Designer,
+        FullCubePackedTransfer,
+        PDFLayout,
+        DimensionHierarchyEdition,
+        DimensionHierarchyNewMembers,
+        DimensionHierarchyDeleteMembers,
+        AllowDimensionEditing,
+        AllowDimensionIconsInSelection,
+        Pivotable,
+        SingleChart,
+        ShowTotal = ShowTotals
     }
 
 }

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Specialized;
+using Ixnetra.News.Server.Persistance;
 
 namespace Ixnetra.News.Entities
 {

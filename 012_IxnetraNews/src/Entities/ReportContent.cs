@@ -1,7 +1,6 @@
 using System;
 
 using Ixnetra.News.Server.Persistance;
-using Ixnetra.News.Server.Data;
 
 namespace Ixnetra.News.Entities
 {

@@ -1,4 +1,5 @@
 using System;
+using Ixnetra.News.Server.Persistance;
 
 namespace Ixnetra.News.Entities
 {

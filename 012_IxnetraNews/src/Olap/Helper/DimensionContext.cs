@@ -4,6 +4,7 @@ namespace Ixnetra.News.Olap.Helper
 	using System.Collections;
 	using System.Collections.Specialized;
 	using System.Runtime.Serialization;
+	using Ixnetra.News.Olap.Helper.Functions;
 
     [Serializable]
 	public class DimensionContext : NameObjectCollectionBase

@@ -6,8 +6,8 @@ using System.Text;
 using Ixnetra.News.Entities;
 using Ixnetra.News.Server.Persistance;
 using Ixnetra.News.Serializing;
-using Ixnetra.Compression.Zip;
-using Ixnetra.Compression.Zip.Compression.Streams;
+using ICSharpCode.SharpZipLib.Zip;
+using ICSharpCode.SharpZipLib.Zip.Compression.Streams;
 
 namespace Ixnetra.News.Olap.Helper
 {
@@ -565,6 +565,16 @@ namespace Ixnetra.News.Olap.Helper
             int index = memberCount / 4;
             int memberChildBitsShift = 2 * (memberCount % 4);
             return (byte)((3 & (memberChildBits[index] >> memberChildBitsShift)));
+        }
+
+        /// <summary>
+        /// Inverse of GetMemberBits: ORs the 2-bit value into the member's slot.
+        /// </summary>
+        private void SetMemberBits(int memberCount, byte[] memberChildBits, byte memberChildBitValue)
+        {
+            int index = memberCount / 4;
+            int memberChildBitsShift = 2 * (memberCount % 4);
+            memberChildBits[index] |= (byte)((3 & memberChildBitValue) << memberChildBitsShift);
         }
 
         /// <summary>

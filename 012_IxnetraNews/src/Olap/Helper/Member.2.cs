@@ -23,7 +23,16 @@ namespace Ixnetra.News.Olap.Helper
         /// <summary>
         /// An alias to another member
         /// </summary>
-        Shadow = 4
+        Shadow = 4,
+        CalculatedMember = Calculated,
+        ShadowMember = Shadow,
+        GenericMember = MemoryRoot,
+        TotalCalculated = 5,
+        All,
+        Cross,
+        BaseMember,
+        DerivedMember,
+        Measure
     }
 
     /// <summary>
@@ -38,6 +47,14 @@ namespace Ixnetra.News.Olap.Helper
         TIME = 1,
         MEASURE = 2,
         STANDARD = 3,
-        CUBE = 100
+        CUBE = 100,
+        TimeDimension,
+        StandardDimension,
+        GeographicDimension,
+        MeasureDimension,
+        NoCubeMembers,
+        News_CubesDimension,
+        Accounts,
+        Time = TimeDimension
     }
 }

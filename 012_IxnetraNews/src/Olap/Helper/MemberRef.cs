@@ -1,4 +1,4 @@
-namespace Ixnetra.News.Olap.Helper
+namespace Ixnetra.News.Olap.Helper.Functions
 {
 	using System;
 	using System.Runtime.Serialization;
@@ -26,7 +26,7 @@ namespace Ixnetra.News.Olap.Helper
 			internalMemberId = pMember.ID;
 			if (pMember.Parent!=null)
 				ParentId = pMember.Parent.ID;
-            if (pMember is Ixnetra.News.Olap.Helper.Filters.ShadowMember)
+            if (pMember is ShadowMember)
                 shadowedMemberId = pMember.DereferencedID;
 			Dimension = pDimension;
 		}

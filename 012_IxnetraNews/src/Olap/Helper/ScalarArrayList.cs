@@ -1,4 +1,4 @@
-namespace Ixnetra.News.Olap.Helper
+namespace Ixnetra.News.Olap.Helper.Functions
 {
 	using System;
 	using System.Collections;

@@ -28,5 +28,14 @@ namespace Ixnetra.News.Olap.Helper
 			get { return _dimensionSelection; }
 			set { _dimensionSelection = value; }
 		}
+
+		/// <summary>
+		/// Reorders the selection's positions by GetPosition and returns the same selection.
+		/// </summary>
+		public DimensionSelection Sort()
+		{
+			_dimensionSelection.RebuildPositions();
+			return _dimensionSelection;
+		}
 	}
 }

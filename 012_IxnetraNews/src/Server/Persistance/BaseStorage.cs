@@ -29,17 +29,19 @@ namespace Ixnetra.News.Entities
     /// <summary>
     /// Summary description for BaseStorageElement.
     /// </summary>
+#if ENTITIES_BASESTORAGEELEMENT // twin of Server.Persistance.BaseStorageElement (the fuller copy, built): both visible made the name ambiguous
     [Serializable()]
     public class BaseStorageElement: Server.Persistance.BaseStorageElement
     {
         public BaseStorageElement(){}
     }
+#endif
 
     /// <summary>
     /// Summary description for BaseStorageFileElement.
     /// </summary>
     [Serializable()]
-    public class BaseStorageFileElement: BaseStorageElement
+    public class BaseStorageFileElement: Server.Persistance.BaseStorageElement
     {
         public string Description;
         public DateTime Modified = DateTime.Now;

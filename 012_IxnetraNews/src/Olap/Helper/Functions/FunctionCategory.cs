@@ -1,7 +1,6 @@
 using System;
 using Ixnetra.News.Olap;
 using Ixnetra.News.Olap.Helper;
-using Ixnetra.News.Security;
 using Ixnetra.News.Entities;
 
 namespace Ixnetra.News.Olap.Helper.Functions
