@@ -67,6 +67,13 @@ namespace Ixnetra.News.Types.Tests
 			AdomdException e = Assert.Throws<AdomdException>(() => new QueryResults(Reader(fault)));
 			Assert.Equal("Formula error - cannot find dimension member", e.Message);
 			Assert.Equal(unchecked((int)3238658052), e.ErrorCode);
+
+			// The server sends it to the client inside its own error: the errors travel with it.
+			MemoryStream m = new MemoryStream();
+			new Serializator().Serialize(m, new Exception("cannot find member", e));
+			m.Position = 0;
+			Exception back = (Exception)new Serializator().Deserialize(m);
+			Assert.Equal("Formula error - cannot find dimension member", back.InnerException.Message);
 		}
 
 		[Fact]

@@ -57,6 +57,22 @@ namespace Ixnetra.News.Olap
         /// <param name="innerError">XmlaError</param>
 		internal AdomdException(XmlaError innerError) 
 		{ TranslateException(innerError); }
+
+		/// <summary>The errors travel with the exception when the server sends it to the client.</summary>
+		protected AdomdException(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context) : base(info, context)
+		{
+			foreach (AdomdError error in (AdomdError[])info.GetValue("Errors", typeof(AdomdError[])))
+				Errors.Add(error);
+		}
+
+		public override void GetObjectData(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context)
+		{
+			base.GetObjectData(info, context);
+			AdomdError[] list = new AdomdError[Errors.Count];
+			for (int i = 0; i < list.Length; i++)
+				list[i] = Errors[i];
+			info.AddValue("Errors", list);
+		}
 		#endregion
 
         private void TranslateException(ServerResponseException innerException) 
