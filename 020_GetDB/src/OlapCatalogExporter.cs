@@ -28,7 +28,7 @@ namespace GetDB
 				string datasource = CMD.Substring(z+2);
 				string cachename = CMD.Substring(z1 + 2, z - z1 - 2);
 				// Create a proxy type.
-				Type proxyType = Type.GetTypeFromProgID(@"pOLAPManager.OlapManager");
+				Type proxyType = Microsoft.VisualBasic.Interaction.CreateObject(@"pOLAPManager.OlapManager").GetType(); // Mono has no Type.GetTypeFromProgID
 				// Then use it to create an instance
 				object o = Activator.CreateInstance(proxyType);
 				object oRC = proxyType.InvokeMember("GetCatalogs", BindingFlags.InvokeMethod, null, o, new object[] { datasource });

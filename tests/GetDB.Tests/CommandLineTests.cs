@@ -1,6 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using Ixnetra.News.DataProviders.Tests;
 using Xunit;
 
 namespace GetDB.Tests
@@ -30,10 +31,19 @@ namespace GetDB.Tests
 		}
 
 		[Fact]
-		public void EmptyLineGoesOnWithTheDefaultSourceToTheOlapManager()
+		public void CatalogsOfTheSourceAreStoredInTheCache()
 		{
-			// Without a pOLAPManager.OlapManager class the program ends with its error line.
-			Assert.StartsWith("ERR: ", Run(""));
+			using (OlapServerFixture olap = new OlapServerFixture())
+			using (MemoryMappedCache.Cache cache = new MemoryMappedCache.Cache("getdbtest" + Process.GetCurrentProcess().Id))
+			{
+				// the OLAP manager is pointed at the stand-in by the program's setting
+				File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "GetDB.exe.config"),
+					"<configuration><appSettings><add key='OlapServer' value='" + olap.Server + "'/></appSettings></configuration>");
+				// as on Windows, the cache lives while a process holds it: this one holds "db"
+				cache.Assign("db", new string(' ', 100));
+				Assert.Equal("", Run("\":;getdbtest" + Process.GetCurrentProcess().Id + "::provider=msolap; Data Source=olap; Catalog=;\""));
+				Assert.Equal("Foodmart\n", cache.Contents("db"));
+			}
 		}
 	}
 }
