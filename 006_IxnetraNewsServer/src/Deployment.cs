@@ -7,15 +7,8 @@ namespace Ixnetra.News.Server
 	using System.Xml.Serialization;
 	using Ixnetra.News.DataProviders;
 	using Ixnetra.News.Entities;
-	using Ixnetra.News.Entities.Conditions;
-	using Ixnetra.News.Entities.Reporting;
-	using Ixnetra.News.Entities.Reporting.Layout;
-	using Ixnetra.News.Entities.Reporting.Layout.Printers;
-	using Ixnetra.News.Exceptions;
 	using Ixnetra.News.Resources;
 	using Ixnetra.News.Server.Persistance;
-	using Ixnetra.News.Server.Cache;
-	using Ixnetra.News.Utils;
 
 
 	public class Deployment

@@ -1,9 +1,6 @@
 using System.Xml.Serialization;
 
-using Ixnetra.News.Exceptions;
 using Ixnetra.News.Entities;
-using Ixnetra.News.Entities.Reporting;
-using Ixnetra.News.Entities.Reporting.Layout;
 using Ixnetra.News.Server.Persistance;
 
 

@@ -1,6 +1,6 @@
 using System.EnterpriseServices;
 using System.Reflection;
-using Ixnetra.Compression.Zip.Compression.Streams;
+using ICSharpCode.SharpZipLib.Zip.Compression.Streams;
 using Ixnetra.News.Serializing;
 using Ixnetra.News.ExceptionsManager;
 

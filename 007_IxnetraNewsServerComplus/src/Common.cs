@@ -2,7 +2,7 @@ using System;
 using System.EnterpriseServices;
 using System.Reflection;
 using System.IO;
-using Ixnetra.Compression.Zip.Compression.Streams;
+using ICSharpCode.SharpZipLib.Zip.Compression.Streams;
 using Ixnetra.News.Serializing;
 using Ixnetra.News.ExceptionsManager;
 using Ixnetra.News.Entities;

@@ -52,6 +52,7 @@ namespace Ixnetra.News
 		/// </summary>
 		public static void Load(Assembly ass)
 		{
+			if (Environment.OSVersion.Platform != PlatformID.Win32NT) return; // mscoree.dll's strong-name check exists only on Windows
 			bool wasVerified = false;
             string location = ass.Location;
             bool result = StrongNameSignatureVerificationEx(location, true, ref wasVerified);

@@ -92,13 +92,13 @@ namespace Ixnetra.News.Server.Persistance
                         // Type names inside the stored content are rewritten before deserializing.
                         // The third Replace restores the Server.MDX names that the first one also
                         // changed.
-                        string s = System.Text.Encoding.Default.GetString(content);
+                        string s = System.Text.Encoding.GetEncoding(28591).GetString(content); // Latin-1 gives every byte back as it was; Encoding.Default is UTF-8 under Mono and would not
                         s = s.Replace("norlevex.Newton.", "   Ixnetra.News."); //sustituimos todos las referencias a Newton por las equivalentes de Ixnetra.News
                         s = s.Replace("norlevex.UI.",  " Ixnetra.UI.");		//sustituimos todos las referencias a UI por las equivalentes de Ixnetra.UI
                         s = s.Replace("   Ixnetra.News.Server.MDX", "norlevex.Newton.Server.MDX"); //para que no sustituya también en Ixnetra.News
                         // The rewritten bytes are written back into the row, so the view's
                         // underlying table holds the converted content.
-                        t[i]["Content"] = System.Text.Encoding.Default.GetBytes(s);
+                        t[i]["Content"] = System.Text.Encoding.GetEncoding(28591).GetBytes(s);
 
 
                         
