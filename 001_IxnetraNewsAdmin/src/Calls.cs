@@ -4,7 +4,7 @@ using System.Reflection;
 using System.IO;
 using System.Security.Principal;
 using System.EnterpriseServices;
-using Ixnetra.Compression.Zip.Compression.Streams;
+using ICSharpCode.SharpZipLib.Zip.Compression.Streams;
 using Ixnetra.News.RemoteServer;
 using Ixnetra.News.Serializing;
 

@@ -9,11 +9,8 @@ using System.Web.UI.WebControls.WebParts;
 
 using Ixnetra.News;
 using Ixnetra.News.Admin.Controls;
-using Ixnetra.News.Security;
 using Ixnetra.News.Entities;
 using Ixnetra.News.Resources;
-using Ixnetra.News.Exceptions;
-using Ixnetra.News.Types;
 
 namespace Ixnetra.News.Admin
 {

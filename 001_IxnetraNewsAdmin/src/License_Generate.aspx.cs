@@ -9,10 +9,7 @@ namespace Ixnetra.News.Admin {
     using System.Web.UI.WebControls.WebParts;
     using Ixnetra.News.Admin.Controls;
     using Ixnetra.News.Entities;
-    using Ixnetra.News.Exceptions;
     using Ixnetra.News.Resources;
-    using Ixnetra.News.Security;
-    using Ixnetra.News.Types;
     
     
     public class License_Generate : Ixnetra.News.Admin.BasePage {

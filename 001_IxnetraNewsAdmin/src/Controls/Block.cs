@@ -85,7 +85,7 @@ namespace Ixnetra.News.Admin.Controls
 			label.Text = "&nbsp;";
 			ContentControls.Add(label); 
 		}
-		public void AddMultiple(Control[] c)
+		public void AddMultiple(params Control[] c)
 		{
 			// Grouping keeps these controls on one shared row of the content table.
 			System.Web.UI.ControlCollection cc = new System.Web.UI.ControlCollection(this);

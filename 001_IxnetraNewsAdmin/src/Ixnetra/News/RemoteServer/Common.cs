@@ -374,7 +374,7 @@ namespace Ixnetra.News.RemoteServer
 			}
 			else
 			{
-				Call obj = new Call();
+				Ixnetra.News.Server.Complus.Call obj = new Ixnetra.News.Server.Complus.Call();
 				Response = obj.Go(
 					ApplicationRoot,
 					Call,
