@@ -17,6 +17,8 @@ namespace Ixnetra.Remoter.Tests
 	/// </summary>
 	public class CallServer : IDisposable
 	{
+		volatile bool closed;
+		Thread worker;
 		readonly HttpListener listener = new HttpListener();
 		public readonly string HttpServer;
 		public string SoapAction, UserReceived, UserGiven;
@@ -32,7 +34,8 @@ namespace Ixnetra.Remoter.Tests
 			HttpServer = "http://127.0.0.1:" + port + "/NewsService";
 			listener.Prefixes.Add(HttpServer + "/");
 			listener.Start();
-			new Thread(() => { while (listener.IsListening) try { Answer(listener.GetContext()); } catch (Exception) { } }) { IsBackground = true }.Start();
+			worker = new Thread(() => { while (!closed) try { Answer(listener.GetContext()); } catch (Exception) { } }) { IsBackground = true };
+			worker.Start();
 		}
 
 		void Answer(HttpListenerContext ctx)
@@ -101,7 +104,9 @@ namespace Ixnetra.Remoter.Tests
 
 		public void Dispose()
 		{
+			closed = true; // on Mono IsListening stays true after Close
 			listener.Close();
+			worker.Join();
 		}
 	}
 }

@@ -14,6 +14,7 @@ using Ixnetra.Remoter;
 using Ixnetra.Remoter.Interception;
 using Ixnetra.News;
 using Ixnetra.News.Serializing;
+using ExceptionsManager = Ixnetra.News.ExceptionsManager;
 
 namespace News
 {

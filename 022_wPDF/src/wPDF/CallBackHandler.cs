@@ -21,24 +21,24 @@ namespace wPDF
 	    {
 		    allctr = new System.Collections.ArrayList();
 
-		    OnStreamOpen = new wPDF.CallBack(new wPDF.CallBack.CallBackDelegate(wPDF.CallBackHandler.DoStreamOpen));
+		    OnStreamOpen = new wPDF.CallBack(wPDF.CallBackHandler.DoStreamOpen);
 		    // Finalization is turned off for each callback object, so its finalizer never runs
 		    // while the static field still references it.
 		    GC.SuppressFinalize(OnStreamOpen);
 
-		    OnStreamWrite = new wPDF.CallBack(new wPDF.CallBack.CallBackDelegate(wPDF.CallBackHandler.DoStreamWrite));
+		    OnStreamWrite = new wPDF.CallBack(wPDF.CallBackHandler.DoStreamWrite);
 		    GC.SuppressFinalize(OnStreamWrite);
 
-		    OnStreamClose = new wPDF.CallBack(new wPDF.CallBack.CallBackDelegate(wPDF.CallBackHandler.DoStreamClose));
+		    OnStreamClose = new wPDF.CallBack(wPDF.CallBackHandler.DoStreamClose);
 		    GC.SuppressFinalize(OnStreamClose);
 
-		    OnError = new wPDF.CallBack(new wPDF.CallBack.CallBackDelegate(wPDF.CallBackHandler.DoError));
+		    OnError = new wPDF.CallBack(wPDF.CallBackHandler.DoError);
 		    GC.SuppressFinalize(OnError);
 
-		    OnMessage = new wPDF.CallBack(new wPDF.CallBack.CallBackDelegate(wPDF.CallBackHandler.DoMessage));
+		    OnMessage = new wPDF.CallBack(wPDF.CallBackHandler.DoMessage);
 		    GC.SuppressFinalize(OnMessage);
 
-		    OnGetText = new wPDF.CallBack(new wPDF.CallBack.CallBackDelegate(wPDF.CallBackHandler.DoGetText));
+		    OnGetText = new wPDF.CallBack(wPDF.CallBackHandler.DoGetText);
 		    GC.SuppressFinalize(OnGetText);
 	    }
 
@@ -110,7 +110,7 @@ namespace wPDF
 			PDFControl obj = PDFControlByEnv(pdfenv);
 
 			if (obj!=null) {
-				obj.DoStreamOpen(buffer.ToString());
+				obj.DoStreamOpen(Marshal.PtrToStringAnsi(buffer));
 			}
 		}
 		private static void DoStreamClose(int pdfenv, int number, IntPtr buffer, int bufsize)
@@ -118,7 +118,7 @@ namespace wPDF
 			PDFControl obj = PDFControlByEnv(pdfenv);
 
 			if (obj!=null) {
-				obj.DoStreamClose(buffer.ToString());
+				obj.DoStreamClose(Marshal.PtrToStringAnsi(buffer));
 			}
 		}
 		private static void DoStreamWrite(int pdfenv, int number, IntPtr buffer, int bufsize)
@@ -140,7 +140,7 @@ namespace wPDF
 			PDFControl obj = PDFControlByEnv(pdfenv);
 
 			if (obj!=null) {
-				obj.DoError(number, buffer.ToString());
+				obj.DoError(number, Marshal.PtrToStringAnsi(buffer));
 			}
 		}
 
@@ -193,7 +193,7 @@ namespace wPDF
 			PDFControl obj = PDFControlByEnv(pdfenv);
 
 			if (obj!=null) {
-				obj.DoGetText(buffer.ToString());
+				obj.DoGetText(Marshal.PtrToStringAnsi(buffer));
 			}
 		}
 

@@ -12,7 +12,7 @@ namespace wPDF {
 	
 	/// <summary>How should the text information in the PDF file be processed?</summary>	
 	[Description("How should the text information in the PDF file be processed?")]
-	public enum eTextCompression{None, Deflate, Runlength, FastDeflate}
+	public enum eTextCompression{None, Deflate, Runlength, FastDeflate, Flate}
 	
 	/// <summary>Encode the PDF to ASCII or leave it as binary?</summary>
 	[Description("Encode the PDF to ASCII or leave it as binary?")]
@@ -36,7 +36,7 @@ namespace wPDF {
 	
 	/// <summary>Activate thumbnails</summary>
 	[Description("Activate thumbnails")]
-	public enum eThumbnails{None,Color,Monochrome}
+	public enum eThumbnails{None,Color,Monochrome,gray_16}
 	
 	/// <summary>Select embedding of fonts (increases PDF size)</summary>
 	[Description("Select embedding of fonts (increases PDF size)")]
@@ -67,6 +67,7 @@ namespace wPDF {
 		/// </summary>
 		[Description("No special processing active")]			Empty				= 0x0000,
 		[Description("Create links for text items which start with 'http://'")] CreateAutoLinks	= 0x0001,
+		[Description("Pen scale 1")]				PENSCALE1			= 0x0002,
 	}
 
 	/// <summary>Activate and modify encryption and protection</summary>
@@ -124,6 +125,7 @@ namespace wPDF {
 		/// reused value.
 		/// </summary>
 		[Description("Never increase resolution of PDF canvas (Default=AUTO)")] 	NeverHighResPDF 	= 0x0800,
+		[Description("Artwork")]													ARTWORK				= 0x1000,
 	}
 
 	/// <summary>Callback from xPDF engine [Internal]</summary>

@@ -612,6 +612,24 @@ namespace wPDF
 			aReference = HDC;
 		}
 
+		public PDFControl()
+		{
+			eventTable = new Hashtable();
+			aSize = ePage.DinA4;
+			aThumbnails = eThumbnails.Monochrome;
+			aTextCompression = eTextCompression.FastDeflate;
+			aFontMan = new FontManager();
+			aTextFrame = new TextFrameManager();
+			// The screen-compatible reference DC that Reference falls back to.
+			RefBitmap = new Bitmap(1, 1);
+			RefCanvas = Graphics.FromImage(RefBitmap);
+			RefCanvasHDC = RefCanvas.GetHdc();
+			// The finalizer below releases the DC and disposes the canvas; the canvas may not be finalized first.
+			GC.SuppressFinalize(RefCanvas);
+			CallBackHandler.AddPDFControl(this);
+			Init();
+		}
+
 		protected virtual void Init()
 		{
 			wPDFWrap = new wPDFControlWrap();
