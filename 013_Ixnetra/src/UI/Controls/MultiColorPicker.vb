@@ -8,7 +8,7 @@ Namespace UI.Controls
 ''' </summary>
 Public Class MultiColorPicker
 
-  Private _title As String
+  Private _title As String = String.Empty
 
 #Region "Title"
 

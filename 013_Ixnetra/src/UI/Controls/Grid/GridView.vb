@@ -25,7 +25,7 @@ Namespace UI.Controls.Grid
         Private _activePosition As Integer = 0
 
         Public Event CellLinkClicked As EventHandler
-        Public Event PreRenderCell As CoordinateHandler
+        Public PreRenderCellEvent As CoordinateHandler
 
         Public Sub New()
         End Sub
