@@ -8,9 +8,9 @@ packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: *//
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 out=$(mktemp)
 status=0
-# each test assembly in its own runner process (Mono can crash unloading a test AppDomain)
+# each test assembly in its own runner process
 for dll in tests/*/bin/Debug/net48/*Tests.dll; do
-  xvfb-run -a mono "$runner" "$dll" -noshadow -noappdomain 2>&1 | tee -a "$out" || status=1
+  xvfb-run -a mono "$runner" "$dll" -noshadow 2>&1 | tee -a "$out" || status=1
 done
 awk '/Total: +[0-9]+, Errors:/ { gsub(/,/, ""); for (i = 1; i <= NF; i++) { if ($i == "Total:") t += $(i+1); if ($i == "Errors:") e += $(i+1); if ($i == "Failed:") f += $(i+1); if ($i == "Skipped:") s += $(i+1) } }
      END { printf "%d passed, %d failed\n", t - e - f - s, f + e }' "$out"
