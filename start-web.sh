@@ -19,6 +19,7 @@ run=$(mktemp -d /tmp/news-$1.XXXXXX)
 mkdir -p "$run/tmp"
 cat > "$run/nginx.conf" <<CONF
 daemon off;
+user $(id -un);
 pid $run/nginx.pid;
 error_log $run/error.log;
 events {}
