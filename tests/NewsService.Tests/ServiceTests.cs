@@ -5,6 +5,7 @@ using System.Net;
 using System.Net.Sockets;
 using System.Threading;
 using Ixnetra.News.Entities;
+using Ixnetra.News.Server.Persistance;
 using Ixnetra.Remoter;
 using Ixnetra.Remoter.Interception;
 using Xunit;
@@ -23,7 +24,7 @@ namespace NewsService.Tests
 		}
 
 		[Fact]
-		public void StartedServiceKeepsAFolderAndRethrowsServerErrors()
+		public void StartedServiceKeepsAReportAndRethrowsServerErrors()
 		{
 			string root = AppDomain.CurrentDomain.BaseDirectory;
 			while (!File.Exists(Path.Combine(root, "start-web.sh")))
@@ -46,14 +47,17 @@ namespace NewsService.Tests
 					catch (Exception) { if (i == 120) throw; Thread.Sleep(1000); }
 				}
 
-				Folder f = new Folder();
-				f.Name = "service test " + Guid.NewGuid();
-				f.Parent = root1.id;
-				Rules.Call("SystemReportStorage.SaveFolder", f);
-				Folder back = (Folder)Rules.Call("SystemReportStorage.GetFolder", f.id);
-				Assert.Equal(f.Name, back.Name);
-				Rules.Call("SystemReportStorage.DeleteFolder", back);
-				Assert.DoesNotContain(((Folder[])Rules.Call("SystemReportStorage.GetFolders", "/")), x => x.Name == f.Name);
+				// a large content travels compressed both ways
+				Report r = new Report();
+				r.Name = "service test " + Guid.NewGuid();
+				ReportContent c = new ReportContent();
+				c.Blob = new byte[100000];
+				new Random(1).NextBytes(c.Blob);
+				Rules.Call("SystemReportStorage.SaveReport", r, c, root1.id);
+				BaseStorageElement[] back = (BaseStorageElement[])Rules.Call("SystemReportStorage.GetReportAndContent", "/", r.Name);
+				Assert.Equal(c.Blob, ((ReportContent)back[1]).Blob);
+				Rules.Call("SystemReportStorage.DeleteReport", (Report)back[0]);
+				Assert.DoesNotContain((Report[])Rules.Call("SystemReportStorage.GetReports", "/"), x => x.Name == r.Name);
 
 				Assert.ThrowsAny<Exception>(() => Rules.Call("SystemOptions.GetTemplate", "../secret"));
 			}
