@@ -1,8 +1,9 @@
 // Stand-in for Microsoft Analysis Services' XMLA endpoint (not the product's code): parses the MDX
-// that the product's query generator (010 MDX) emits and computes every cell from the fact table:
+// that the product's query generators (010 MDX and its compression variants) emit and computes
+// every cell from the fact table:
 // [DRILLTHROUGH [MAXROWS n]] [WITH MEMBER x AS 'AGGREGATE(...)'[, FORMAT_STRING=..][, SOLVE_ORDER=n] | SET x AS '{...}']
 // SELECT [NON EMPTY] set ON 0|COLUMNS [, [NON EMPTY] set ON 1|ROWS] FROM [cube] [WHERE (member, ...)]
-// where a set is {a, b, ...}, Crossjoin(s1, s2), member.children, DESCENDANTS(member), a named set or a member.
+// where a set is {a, b, ...}, Crossjoin(s1, s2[, s3 ...]), member.children, DESCENDANTS(member), a named set or a member.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -316,16 +317,22 @@ namespace OlapServer
 						result.AddRange(EvalSet(arg));
 					break;
 				case "crossjoin":
-					if (e.Args.Count != 2) throw new XmlaException("Formula error - Crossjoin takes two sets.");
-					List<Member[]> left = EvalSet(e.Args[0]), right = EvalSet(e.Args[1]);
-					foreach (Member[] a in left)
-						foreach (Member[] b in right)
-						{
-							Member[] t = new Member[a.Length + b.Length];
-							a.CopyTo(t, 0);
-							b.CopyTo(t, a.Length);
-							result.Add(t);
-						}
+					// two sets, or more (the flat Crossjoin(s1, s2, s3, ...) that 010 MDXCompression writes)
+					if (e.Args.Count < 2) throw new XmlaException("Formula error - Crossjoin takes two sets or more.");
+					result = EvalSet(e.Args[0]);
+					for (int n = 1; n < e.Args.Count; n++)
+					{
+						List<Member[]> left = result, right = EvalSet(e.Args[n]);
+						result = new List<Member[]>();
+						foreach (Member[] a in left)
+							foreach (Member[] b in right)
+							{
+								Member[] t = new Member[a.Length + b.Length];
+								a.CopyTo(t, 0);
+								b.CopyTo(t, a.Length);
+								result.Add(t);
+							}
+					}
 					break;
 				case "children":
 					foreach (Member child in ResolveMember(e.Args[0]).Children)

@@ -1,6 +1,7 @@
 namespace Ixnetra.News.Olap
 {
 	///<Summary>Resolve the summing of member childs as a new calculatedmember</Summary>
+	[System.Serializable]
 	public class ReporNodeAggregate : ReportNodeCalcMember
 	{		
 		///<Summary>Default Constructor</Summary>

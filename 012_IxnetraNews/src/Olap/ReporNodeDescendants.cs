@@ -1,6 +1,7 @@
 namespace Ixnetra.News.Olap
 {
 	///<Summary>This function gets all descendants of a member</Summary>
+	[System.Serializable]
 	public class ReporNodeDescendants: ReportNodeMemberFunction
 	{
 		///<Summary>Constructor</Summary>

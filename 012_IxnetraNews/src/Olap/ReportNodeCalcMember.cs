@@ -4,11 +4,13 @@ using System.Collections.Specialized;
 namespace Ixnetra.News.Olap
 {
 	///<Summary>Abstract base class for implementing calculatedmember functions</Summary>
+	[System.Serializable]
 	public abstract class ReportNodeCalcMember : ReportNode
 	{
 		#region Local parameter classes
 
 		///<Summary>Collection that holds Parameters and his values</Summary>
+		[System.Serializable]
 		public class ParamsValues
 		{
 			/// <summary>
@@ -40,6 +42,7 @@ namespace Ixnetra.News.Olap
 			}
 		}
 		///<Summary>Function Parameter</Summary>
+		[System.Serializable]
 		public class FunctionParameter
 		{
 			///<Summary>Name of parameter</Summary>

@@ -4,11 +4,13 @@ using System.Collections.Specialized;
 namespace Ixnetra.News.Olap
 {
 	///<Summary>Abstract base class for implementing member functions</Summary>
+	[System.Serializable]
 	public abstract class ReportNodeMemberFunction: ReportNode
 	{
 		#region Parameter values collection
 
 		///<Summary>Collection that holds Parameters and his values</Summary>
+		[System.Serializable]
 		public class ParamsValues
 		{
 			/// <summary>
@@ -36,6 +38,7 @@ namespace Ixnetra.News.Olap
 			}
 		}
 		///<Summary>Function Parameter</Summary>
+		[System.Serializable]
 		public class FunctionParameter
 		{
 			///<Summary>Name of parameter</Summary>
