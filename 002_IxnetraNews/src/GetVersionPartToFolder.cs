@@ -4,8 +4,6 @@ using System.Security.Cryptography;
 using System.IO;
 using Ixnetra.News.Client;
 using Ixnetra.News.Resources;
-using Ixnetra.News.Domain;
-using Ixnetra.News.Util;
 using Ixnetra.News.Serializing;
 using Ixnetra.Remoter;
 

@@ -47,6 +47,7 @@ namespace Ixnetra.News
 
         public static void Load(Assembly ass)
 		{
+			if (Environment.OSVersion.Platform != PlatformID.Win32NT) return; // mscoree.dll's strong-name check exists only on Windows
 			bool wasVerified = false;
 			
 

@@ -40,10 +40,10 @@ namespace NewsAdmin.Tests
 			web = Start("bash", "./start-web.sh admin", root, new Dictionary<string, string> {
 				{ "NEWS_ADMIN_PORT", port.ToString() }, { "NEWS_ADMIN_FCGI_PORT", FreePort().ToString() } });
 
-			// the first request compiles the site
+			// the first request compiles the site; the home page creates the default provider on a first run
 			for (int i = 0; ; i++)
 			{
-				try { new Browser(this).Get("Test.aspx"); break; }
+				try { new Browser(this).Get("Default.aspx"); break; }
 				catch (WebException) { if (i == 120) throw; Thread.Sleep(1000); }
 			}
 		}

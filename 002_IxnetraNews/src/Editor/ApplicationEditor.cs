@@ -7,13 +7,10 @@ namespace Ixnetra.News.Editor {
 	using System.Windows.Forms;
 	using System.Runtime.InteropServices;
 	using Ixnetra.Remoter;
-	using Ixnetra.News.Types;
 	using Ixnetra.News.Resources;
-	using Ixnetra.News.LabelLibrary;
 	using Ixnetra.News.Serializing;
 	using Ixnetra.News.Entities;
 	using Ixnetra.News.Windows.Forms;
-	using Ixnetra.News.Windows.Forms.ControlPanels;
 	using Ixnetra.News.UI;
 	using Ixnetra.News.UI.Controls;
 	using Ixnetra.News.Editor.Commands;
@@ -309,6 +306,7 @@ namespace Ixnetra.News.Editor {
 				cmdFile		= new cmdFile(this);
 				cmdPivot	= new cmdPivot(this);
 				cmdEdit		= new cmdEdit(this);
+				cmdInsert	= new Commands.cmdInsert(this);
 				this.nPanelBar.SelectedItemChange += new EventHandler(nPanelBar_SelectedItemChange);
 				this.panExploring = new panExploring();
 				this.panExploring.Application = this;

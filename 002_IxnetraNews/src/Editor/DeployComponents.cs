@@ -5,7 +5,6 @@ namespace Ixnetra.News.Editor
   using System.Runtime.InteropServices;
   using Ixnetra.News.ExceptionsManager;
   using System.IO;
-  using Ixnetra.Compression;
   using System.Diagnostics;
 
   public class DeployComponents

@@ -1,12 +1,8 @@
-using Ixnetra.News.BusinessLogic.Data;
-using Ixnetra.News.CS;
 using Ixnetra.News.Entities;
 using Ixnetra.Remoter.Client;
 using Ixnetra.News.Client;
-using Ixnetra.News.Types;
 using Ixnetra.UI.Controls;
 using Ixnetra.News.Editor;
-using Ixnetra.News.BusinessLogic.Biz.Module.Session;
 
 
 namespace Ixnetra.News.Editor

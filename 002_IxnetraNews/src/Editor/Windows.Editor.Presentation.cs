@@ -1,27 +1,13 @@
-using Ixnetra.News.Editor.Components;
 using System.Drawing;
 using System.Windows.Forms;
-using Ixnetra.News.BusinessLogic.Biz;
-using Ixnetra.News.BusinessLogic.DataSetBizTableAdapters;
-using Ixnetra.News.BusinessLogic.Data;
 using Ixnetra.News.Entities;
-using Ixnetra.News.CS;
 using Ixnetra.Remoter.Client;
 using Ixnetra.News.Client;
-using Ixnetra.News.BusinessLogic.Biz.Module.Document;
-using Ixnetra.News.Serializing.Module;
 using Ixnetra.News.UI.Controls;
-using Ixnetra.News.Types;
-using Ixnetra.Management;
-using Ixnetra.News.Utils;
-using Ixnetra.News.BusinessLogic.DataResultLoader;
 using Ixnetra.UI.Controls;
 using Ixnetra.News.ExceptionsManager;
-using Ixnetra.News.Serializing.Module.Information.Exceptions;
 using Ixnetra.News.Editor;
-using Ixnetra.News.Translations.LocalResources;
 using Ixnetra.News.Resources;
-using Ixnetra.News.PrintingHandler;
 
 namespace Ixnetra.News.Editor
 {

@@ -1,16 +1,12 @@
-using Ixnetra.News.Editor.Components;
 using System;
 using System.Drawing;
 using System.Windows.Forms;
 using Ixnetra.Remoter.Client;
 using Ixnetra.News.Client;
-using Ixnetra.News.Types;
-using Ixnetra.Management;
 using Ixnetra.UI.Controls;
 using Ixnetra.News.Editor;
 using Ixnetra.News.ExceptionsManager;
 using Ixnetra.News.Resources;
-using Ixnetra.News.PrintingHandler;
 using Ixnetra.News.Scripting;
 
 namespace Ixnetra.News.Editor

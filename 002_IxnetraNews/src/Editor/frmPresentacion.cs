@@ -2,12 +2,8 @@ using System;
 using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
-using Ixnetra.News.Client.Editor.PrintLib;
 using Ixnetra.News.Windows.Forms;
-using Ixnetra.News.Rendering;
 using Ixnetra.News.Serializing;
-using Ixnetra.News.Domain;
-using Ixnetra.News.Util;
 using Ixnetra.News.Resources;
 
 namespace Ixnetra.News.Editor

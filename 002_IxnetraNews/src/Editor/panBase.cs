@@ -1,9 +1,7 @@
 using System;
 using System.ComponentModel;
 using System.Windows.Forms;
-using Ixnetra.News.Rendering;
 using Ixnetra.News.Windows.Forms;
-using Ixnetra.News.Diagram.Layout;
 using Ixnetra.News.Client;
 using Ixnetra.News.Resources;
 

@@ -6,13 +6,9 @@ using System.Windows.Forms;
 using System.Net.Sockets;
 using Ixnetra.News.Resources;
 using Ixnetra.News.Windows.Forms;
-using Dt=Ixnetra.News.Server.Data.DataDesign;
 using Ixnetra.News.Server.Persistance;
-using Ixnetra.News.Arguments;
 using Ixnetra.News.Entities;
 using Ixnetra.News.UI.Controls;
-using Ixnetra.News.UI.Controls.Columns;
-using Ixnetra.News.UI.Controls.Cells;
 using Ixnetra.News.Scripting;
 namespace Ixnetra.News.Editor {
 	/// <summary>

@@ -5,13 +5,8 @@ using System.Windows.Forms;
 using Ixnetra.News.Entities;
 using Ixnetra.News.UI.Controls;
 using Ixnetra.News.Resources;
-using Ixnetra.Management;
 using Ixnetra.News.Windows.Forms;
 using Ixnetra.News.Scripting;
-using Ixnetra.News.BusinessLogic.Biz.Module.Document;
-using Ixnetra.News.Serializing.Module;
-using Ixnetra.News.Serializing.Module.Scripting;
-using Ixnetra.News.UI.Controls.Designers;
 
 namespace Ixnetra.News.Editor
 {

@@ -179,6 +179,27 @@ namespace Ixnetra.News.PageLayout
 	}
 
 	/// <summary>
+	/// Represents the point unit (a control's location on its page).
+	/// </summary>
+	[ Serializable() ]
+	public struct PointUnit
+	{
+		/// <summary>
+		/// X value (of the UnitX type).
+		/// </summary>
+		public UnitX X;
+		/// <summary>
+		/// Y value (of the UnitY type).
+		/// </summary>
+		public UnitY Y;
+		public PointUnit(UnitX x, UnitY y)
+		{
+			this.X = x;
+			this.Y = y;
+		}
+	}
+
+	/// <summary>
 	/// Represents the size unit.
 	/// </summary>
 	[ Serializable() ]

@@ -14,7 +14,6 @@ namespace Ixnetra.News.Scripting
 	using Ixnetra.News.Windows.Forms;
 	using Ixnetra.News.Client;
 	using Ixnetra.News.UI.Controls;
-	using Ixnetra.News.Olap.Queries;
 	using Ixnetra.News.Olap.Helper;
 
 	using Ixnetra.Remoter.Interception;

@@ -12,7 +12,6 @@ using Ixnetra.News.Resources;
 using Ixnetra.News.Serializing;
 using Ixnetra.News.UI;
 using Ixnetra.News.Windows.Forms;
-using Ixnetra.News.Service;
 
 
 namespace Ixnetra.News.Scripting

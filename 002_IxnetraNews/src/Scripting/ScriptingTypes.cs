@@ -2,9 +2,11 @@ using System;
 
 namespace Ixnetra.News.Scripting
 {
+#if TWIN // the delegates are built from Console.cs, beside the events that use them
 	public delegate void ClearedDelegate(object Console);
 
 	public delegate void MessageDelegate(object Console, string Message);
+#endif
 
 	/// <summary>
 	/// Members are numbered by position, so inserting one shifts the values of all that follow.
@@ -41,7 +43,9 @@ namespace Ixnetra.News.Scripting
 		ShowChart,
 		HideTable,
 		HideChart,
-		User
+		User,
+		InsertMergeOlapCube,
+		InsertExploreOlapCube
 	}
 
 	/// <summary>

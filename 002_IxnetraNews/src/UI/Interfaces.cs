@@ -5,7 +5,8 @@ namespace Ixnetra.News.UI
 	public enum ClipboardContentType
 	{
 		Unknown,
-		MemberList
+		MemberList,
+		None
 	}
 
 	/// <summary>

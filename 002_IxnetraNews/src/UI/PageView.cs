@@ -193,8 +193,8 @@ namespace Ixnetra.News.UI
 
 			// size is the printable area inside the margins and sizeout is the whole sheet, both
 			// in pixels scaled by Zoom; for example Zoom 0.5 halves both.
-			Size size = new Size((int)(Ixnetra.News.UI.Controls.Converter.UnitToPixelX(W - this.Content.Margins.Left - this.Content.Margins.Right) * this.Zoom), (int)(Ixnetra.News.UI.Controls.Converter.UnitToPixelY(H - this.Content.Margins.Top - this.Content.Margins.Bottom) * this.Zoom));
-			Size sizeout = new Size((int)(Ixnetra.News.UI.Controls.Converter.UnitToPixelX(W) * this.Zoom), (int)(Ixnetra.News.UI.Controls.Converter.UnitToPixelY(H) * this.Zoom));
+			Size size = new Size((int)(Converter.UnitToPixelX(W - this.Content.Margins.Left - this.Content.Margins.Right) * this.Zoom), (int)(Converter.UnitToPixelY(H - this.Content.Margins.Top - this.Content.Margins.Bottom) * this.Zoom));
+			Size sizeout = new Size((int)(Converter.UnitToPixelX(W) * this.Zoom), (int)(Converter.UnitToPixelY(H) * this.Zoom));
 
 			this._PageContent.Size = sizeout;
 			this.PageContentSize = size;
@@ -332,6 +332,96 @@ namespace Ixnetra.News.UI
 			}
 
 		} // NF_PagesCreateNewViews
+
+		/// <summary>
+		/// Places this page's control views where the report view's style shows them. In page
+		/// layout they sit on the page's own sheet, offset by the left and top margins (with the
+		/// printable area outlined when the report view shows the printing canvas). In web layout
+		/// they sit on the report view's single canvas, each page below the printable areas of the
+		/// pages before it, and the page views themselves are hidden. In control layout each view
+		/// gets a tab. The views are moved when the style changes (and always in control layout,
+		/// whose tabs are rebuilt), then placed and sized again.
+		/// </summary>
+		internal void RebindPageContent()
+		{
+			ReportView rep = this.ReportView;
+			if (rep == null)
+				return;
+			ViewStyleEnum style = rep.ViewStyle;
+
+			switch (style)
+			{
+				case ViewStyleEnum.WebLayout:
+					this.PageContent = rep._PageContent;
+					int top = 0;
+					foreach (PageView view in rep.PageViews)
+					{
+						if (view == this)
+							break;
+						top += view.PageContentSize.Height;
+					}
+					this.PageContentLocation = new Point(0, top);
+					this.Visible = false;
+					break;
+				case ViewStyleEnum.ControlLayout:
+					this.PageContent = rep._PageContent;
+					this.PageContentLocation = new Point(0, 0);
+					this.Visible = false;
+					break;
+				default:
+					this.PageContent = this._PageContent;
+					this.PageContentLocation = new Point(
+						(int)(Converter.UnitToPixelX(this.Content.Margins.Left) * this.Zoom),
+						(int)(Converter.UnitToPixelY(this.Content.Margins.Top) * this.Zoom));
+					this.Visible = true;
+					break;
+			}
+
+			if (style == ViewStyleEnum.PageLayout && rep.ShowPrintingCanvas)
+			{
+				if (PageContentCanva == null)
+				{
+					PageContentCanva = new SelectionMovingRectangle();
+					PageContentCanva.CreatingNewControl = true;
+					this._PageContent.Controls.Add(PageContentCanva);
+				}
+				PageContentCanva.Location = new Point(PageContentLocation.X, PageContentLocation.Y - 1);
+				PageContentCanva.Size = new Size(PageContentSize.Width, PageContentSize.Height + 1);
+				PageContentCanva.SendToBack();
+			}
+			else if (PageContentCanva != null)
+			{
+				PageContentCanva.Parent.Controls.Remove(PageContentCanva);
+				PageContentCanva = null;
+			}
+
+			if (style != _PrevViewStyle || style == ViewStyleEnum.ControlLayout)
+			{
+				foreach (BaseControlView view in this.ControlViews)
+				{
+					if (view.Parent != null)
+						view.Parent.Controls.Remove(view);
+					if (style == ViewStyleEnum.ControlLayout)
+					{
+						AddControlViewToTab(view);
+					}
+					else
+					{
+						view.Dock = DockStyle.None;
+						this.PageContent.Controls.Add(view);
+					}
+				}
+				_PrevViewStyle = style;
+				if (style == ViewStyleEnum.ControlLayout && this.ControlViews.Count > 0)
+				{
+					rep.tabViews.RefreshTabPageHeaders();
+					rep.CheckActiveTab();
+				}
+			}
+
+			foreach (BaseControlView view in this.ControlViews)
+				view.internalControl_Notify(NotifyEnum.PAGE_VIEW_CHANGED);
+		}
 
 		private void AddControlViewToTab(BaseControlView ControlView)
 		{

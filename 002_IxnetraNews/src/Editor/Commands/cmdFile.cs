@@ -551,8 +551,8 @@ namespace Ixnetra.News.Editor.Commands
                     {
                         if (c is PivotTable)
                         {
-                            ((PivotTable)c).gridColumnHeaders.Selection = (Selection)savedColSelection[i];
-                            ((PivotTable)c).gridRowHeaders.Selection = (Selection)savedRowSelection[i];
+                            ((PivotTable)c).gridColumnHeaders.Selection = (Ixnetra.UI.Controls.Grid.Selection)savedColSelection[i];
+                            ((PivotTable)c).gridRowHeaders.Selection = (Ixnetra.UI.Controls.Grid.Selection)savedRowSelection[i];
                             i++;
                         }
                     }

@@ -3,15 +3,11 @@ using System.Collections;
 using System.Windows.Forms;
 using Ixnetra.News.Server.Persistance;
 using Ixnetra.News.Scripting;
-using Ixnetra.News.Forms;
-using Ixnetra.News.Exceptions;
 using Ixnetra.News.Entities;
 using Ixnetra.News.UI;
 using Ixnetra.News.UI.Controls;
-using Ixnetra.News.DataConversion;
 using Ixnetra.News.Resources;
 using Ixnetra.News.PageLayout;
-using Ixnetra.News.LabelLibrary;
 using Ixnetra.News.Olap.Helper;
 
 namespace Ixnetra.News.Editor.Commands

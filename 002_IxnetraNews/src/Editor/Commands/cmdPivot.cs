@@ -4,7 +4,6 @@ using System.Threading;
 using System.Windows.Forms;
 using Ixnetra.News.Server.Persistance;
 using Ixnetra.News.Scripting;
-using Ixnetra.News.Forms;
 using Ixnetra.News.Entities;
 using Ixnetra.News.UI;
 using Ixnetra.News.UI.Controls;
@@ -12,7 +11,6 @@ using Ixnetra.News.Olap.Helper;
 using Ixnetra.News.Client;
 using Ixnetra.News.Resources;
 using Ixnetra.News.PageLayout;
-using Ixnetra.News.Editor.LabelLibrary;
 
 namespace Ixnetra.News.Editor.Commands
 {
@@ -398,7 +396,7 @@ namespace Ixnetra.News.Editor.Commands
 
                     // The layout value doubles as the control limit per page. Vertical layout
                     // never opens a new page.
-                    if (page.Controls.Count > Convert.ToInt32(this.Application.ActiveViewPort.Content.Layout) && this.Application.ActiveViewPort.Content.Layout != netLayoutType.Vertical)
+                    if (page.Controls.Count > Convert.ToInt32(this.Application.ActiveViewPort.Content.Layout) && this.Application.ActiveViewPort.Content.Layout != Ixnetra.News.UI.Controls.Layout.Custom)
                     {
                         this.Application.ActiveViewPort.Content.CreatePage();
                         page = this.Application.ActiveViewPort.Content.Pages[this.Application.ActiveViewPort.Content.Pages.Count - 1];
@@ -407,7 +405,7 @@ namespace Ixnetra.News.Editor.Commands
                     page.Controls.Add(newPivot);
                     this.Application.ActiveViewPort.Content.SetActive(newPivot);
 
-                    if (this.Application.ActiveViewPort.Content.Layout == netLayoutType.Vertical)
+                    if (this.Application.ActiveViewPort.Content.Layout == Ixnetra.News.UI.Controls.Layout.Custom)
                     {
                         newPivot.Left = new UnitX(0);
                         // In vertical layout the view takes half the printable height and the full

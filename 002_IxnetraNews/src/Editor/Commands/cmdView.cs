@@ -4,12 +4,10 @@ namespace Ixnetra.News.Editor.Commands
   using System.Windows.Forms;
   using Ixnetra.News.Entities;
   using Ixnetra.News.UI.Controls;
-  using Ixnetra.News.Exceptions;
   using Ixnetra.News.Serializing;
   using Ixnetra.News.Editor;
   using Ixnetra.News.Modules;
   using Ixnetra.News.Resources;
-  using Ixnetra.Remoter.Interfaces;
   using Ixnetra.News.Scripting;
 
   public class cmdView : MenuCommandGroup
@@ -20,7 +18,7 @@ namespace Ixnetra.News.Editor.Commands
     {
       frmOptions frm = new frmOptions();
       frm.app = this.Application;
-      if (this.Application.UserSettings.Units == ContentUnits.Centimeters)
+      if (this.Application.UserSettings.Units == Ixnetra.UI.Controls.Units.Centimeters)
         frm.cboUnits.SelectedIndex = 0;
       else
         frm.cboUnits.SelectedIndex = 1;
@@ -87,7 +85,7 @@ namespace Ixnetra.News.Editor.Commands
       if (double.TryParse(name, System.Globalization.NumberStyles.Any, System.Globalization.NumberFormatInfo.CurrentInfo, out index))
       {
         int idx = (int)index;
-        Report report = Application.ActiveViewPort.Content;
+        Ixnetra.News.UI.Controls.Report report = Application.ActiveViewPort.Content;
         int num = 1;
         if (idx > 0 && idx <= report.ControlQuantity)
         {

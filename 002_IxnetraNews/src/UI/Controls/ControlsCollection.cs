@@ -5,10 +5,8 @@ namespace Ixnetra.News.UI.Controls
 	using System;
 	using System.Collections;
 
-	using Ixnetra.News.UI.Data;
 	using Ixnetra.News.PageLayout;
 	using D2D = System.Drawing.Drawing2D;
-    using Ixnetra.News.UI.Collections;
 
     [Serializable]
 	public class ControlsCollection : System.Collections.ICollection

@@ -415,7 +415,7 @@ namespace Ixnetra.News.UI.Controls
             cmdCopy.Visible = Ixnetra.News.Entities.Features.Current.Contains(Ixnetra.News.Entities.FeaturesEnum.DimensionHierarchyNewMembers);
             
             // Handlers are attached on Load, after InitializeComponent has created the tree.
-            dimensionPicker1.tree.Edited += new Ixnetra.News.eTreeView.ItemHandlerEdit(tree_Edited);
+            dimensionPicker1.tree.Edited += new ItemHandlerEdit(tree_Edited);
 			dimensionPicker1.tree.KeyDown += new System.Windows.Forms.KeyEventHandler(tree_KeyDown);
 			dimensionPicker1.DeleteRequested += new System.EventHandler(dimensionPicker1_DeleteRequested);
 		}
@@ -460,11 +460,11 @@ namespace Ixnetra.News.UI.Controls
 						this.Close();
 					}
 					else
-						Ixnetra.News.UI.Controls.ErrorBox.Show("ERR_SELECT_MEMBERS");
+						Ixnetra.News.UI.ErrorBox.Show("ERR_SELECT_MEMBERS");
 				}
 				catch (System.Exception oError)
 				{
-					Ixnetra.News.UI.Controls.ErrorBox.Show(oError);
+					Ixnetra.News.UI.ErrorBox.Show(oError);
 				}
 			}
 		}
@@ -617,14 +617,14 @@ namespace Ixnetra.News.UI.Controls
 			}
 			catch (System.Exception oError)
 			{
-				Ixnetra.News.UI.Controls.ErrorBox.Show(oError);
+				Ixnetra.News.UI.ErrorBox.Show(oError);
 			}
 		}
 		private void tree_Edited(object sender, int ListIndex, string NewText)
 		{
 			// Renames are only recorded here. Unlike actions passed to ApplyAction, they first run
 			// in ProcessActions when OK is pressed.
-			dimensionPicker1.ActionsList.Add(new Ixnetra.News.Editor.FullCubeActions.Rename(((Ixnetra.News.eTreeView.eTreeViewItem)dimensionPicker1.tree.Items[ListIndex]).Member, _dimensionsSelection.Dimension, NewText));
+			dimensionPicker1.ActionsList.Add(new Ixnetra.News.Editor.FullCubeActions.Rename(((eTreeViewItem)dimensionPicker1.tree.Items[ListIndex]).Member, _dimensionsSelection.Dimension, NewText));
 		}
 
 		private void cmdNew_Click(object sender, System.EventArgs e)
@@ -656,7 +656,7 @@ namespace Ixnetra.News.UI.Controls
 			}
 			catch (System.Exception oError)
 			{
-				Ixnetra.News.UI.Controls.ErrorBox.Show(oError);
+				Ixnetra.News.UI.ErrorBox.Show(oError);
 			}
 		}
 
@@ -733,7 +733,7 @@ namespace Ixnetra.News.UI.Controls
 				// silently skipped.
 				for (int i = 0; i < dimensionPicker1.tree.Items.Count; i++)
 				{
-					eTreeView.eTreeViewItem item = (eTreeView.eTreeViewItem)dimensionPicker1.tree.Items[i];
+					eTreeViewItem item = (eTreeViewItem)dimensionPicker1.tree.Items[i];
 					if (item.Selected)
 					{
 						if (item.Member is Ixnetra.News.Olap.Helper.CalculatedMember || item.Member is Ixnetra.News.Olap.Helper.ShadowMember)
@@ -758,7 +758,7 @@ namespace Ixnetra.News.UI.Controls
 				// removals below shift them.
 				foreach (int memberIndex in indexes)
 				{
-					eTreeView.eTreeViewItem item = (eTreeView.eTreeViewItem)dimensionPicker1.tree.Items[memberIndex];
+					eTreeViewItem item = (eTreeViewItem)dimensionPicker1.tree.Items[memberIndex];
 					if (item.Selected)
 					{
 						if (item.Member is Ixnetra.News.Olap.Helper.CalculatedMember || item.Member is Ixnetra.News.Olap.Helper.ShadowMember)
@@ -784,7 +784,7 @@ namespace Ixnetra.News.UI.Controls
 			}
 			catch (System.Exception oError)
 			{
-				Ixnetra.News.UI.Controls.ErrorBox.Show(oError);
+				Ixnetra.News.UI.ErrorBox.Show(oError);
 			}
 		}
 
@@ -843,7 +843,7 @@ namespace Ixnetra.News.UI.Controls
 				System.Collections.ArrayList members = new System.Collections.ArrayList();
 				for (int i = 0; i < dimensionPicker1.tree.Items.Count; i++)
 				{
-					Ixnetra.News.eTreeView.eTreeViewItem item = (eTreeView.eTreeViewItem)dimensionPicker1.tree.Items[i];
+					eTreeViewItem item = (eTreeViewItem)dimensionPicker1.tree.Items[i];
 					if (item.Selected)
 					{
 						members.Add(item.Member);
@@ -856,7 +856,7 @@ namespace Ixnetra.News.UI.Controls
 			}
 			catch (System.Exception oError)
 			{
-				Ixnetra.News.UI.Controls.ErrorBox.Show(oError);
+				Ixnetra.News.UI.ErrorBox.Show(oError);
 			}
 		}
 
@@ -885,7 +885,7 @@ namespace Ixnetra.News.UI.Controls
 					return;
 				}
 
-				Ixnetra.News.MemberListStruct mls = (Ixnetra.News.MemberListStruct)ClipboardNews.GetClipboardContentByType(ClipboardContentType.MemberList);
+				Ixnetra.News.UI.MemberListStruct mls = (Ixnetra.News.UI.MemberListStruct)ClipboardNews.GetClipboardContentByType(ClipboardContentType.MemberList);
 				System.Collections.ArrayList members = mls.Members;
 				// Members may only be pasted into the pivot they were copied from.
 				if (!mls.Owner.Equals(_pivot))
@@ -914,7 +914,7 @@ namespace Ixnetra.News.UI.Controls
 			}
 			catch (System.Exception oError)
 			{
-				Ixnetra.News.UI.Controls.ErrorBox.Show(oError);
+				Ixnetra.News.UI.ErrorBox.Show(oError);
 			}
 		}
 		/// <summary>

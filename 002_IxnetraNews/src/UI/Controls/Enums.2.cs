@@ -45,7 +45,8 @@ namespace Ixnetra.News.UI.Controls
 		One		= 1,
 		Two		= 2,
 		Four	= 4,
-		Custom	= 0
+		Custom	= 0,
+		None	= -1
 	}
 
 	public enum LineTypes
@@ -69,7 +70,8 @@ namespace Ixnetra.News.UI.Controls
 		BottomLeft,
 		BottomRight,
 		TopLeft,
-		TopRight
+		TopRight,
+		Undefined
 	}
 
 	public enum MouseActionTypeEnum
@@ -83,6 +85,7 @@ namespace Ixnetra.News.UI.Controls
 		Clone
 	}
 
+#if TWIN // NavigationActionType is built from Navigation.cs (the fuller copy)
 	public enum NavigationActionType
 	{
 		Dummy,
@@ -93,6 +96,7 @@ namespace Ixnetra.News.UI.Controls
 		DrillUpClean,
 		DrillDownClean
 	}
+#endif
 
 	/// <summary>
 	/// Views switch on these values, so renaming or removing members changes which notifications
@@ -143,6 +147,7 @@ namespace Ixnetra.News.UI.Controls
 		None,
 		PageLayout,
 		WebLayout,
-		ControlLayout
+		ControlLayout,
+		Null
 	}
 }

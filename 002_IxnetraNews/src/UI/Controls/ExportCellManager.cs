@@ -1,4 +1,3 @@
-using Ixnetra.News.Types;
 using Ixnetra.News.ExceptionsManager;
 using System;
 using System.IO;

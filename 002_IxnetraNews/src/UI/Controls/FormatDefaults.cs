@@ -8,7 +8,6 @@ namespace Ixnetra.News.UI.Controls
     using System.Drawing.Drawing2D;
     
     using Ixnetra.Remoter;
-    using Ixnetra.News.Types.Structs;
 
 
     /// <summary>

@@ -4,7 +4,6 @@ using System;
 using System.Collections;
 using System.Windows.Forms;
 using Ixnetra.News.Entities;
-using Ixnetra.News.Types.Helper;
 
 namespace Ixnetra.News.UI.Controls {
     [Serializable]

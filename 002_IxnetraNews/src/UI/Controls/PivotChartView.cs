@@ -471,6 +471,108 @@ namespace Ixnetra.News.UI.Controls
 		}
 		#endregion
 
+		#region SetPositions
+		/// <summary>
+		/// The slots a position takes in a two by two grid: Center is the top left quarter,
+		/// RightUp, LeftDown and RightDown the other quarters, Top, Bottom, Left and Right a half.
+		/// </summary>
+		private static Rectangle PositionCells(Ixnetra.UI.Controls.LayoutPosition position) {
+			switch (position) {
+				case Ixnetra.UI.Controls.LayoutPosition.Center:		return new Rectangle(0, 0, 1, 1);
+				case Ixnetra.UI.Controls.LayoutPosition.RightUp:	return new Rectangle(1, 0, 1, 1);
+				case Ixnetra.UI.Controls.LayoutPosition.LeftDown:	return new Rectangle(0, 1, 1, 1);
+				case Ixnetra.UI.Controls.LayoutPosition.RightDown:	return new Rectangle(1, 1, 1, 1);
+				case Ixnetra.UI.Controls.LayoutPosition.Top:		return new Rectangle(0, 0, 2, 1);
+				case Ixnetra.UI.Controls.LayoutPosition.Bottom:		return new Rectangle(0, 1, 2, 1);
+				case Ixnetra.UI.Controls.LayoutPosition.Left:		return new Rectangle(0, 0, 1, 2);
+				case Ixnetra.UI.Controls.LayoutPosition.Right:		return new Rectangle(1, 0, 1, 2);
+				default:											return Rectangle.Empty;
+			}
+		}
+
+		/// <summary>
+		/// Docks the panels in panOrder order, each at the position of the same index: every shown
+		/// panel but the last docks on the side of its slot that faces away from the slots of the
+		/// panels after it, with a splitter beside it, and the last fills what is left; a panel
+		/// at None is hidden. Returns false, changing nothing, when two panels share a slot or a
+		/// panel's slot has no side clear of the later ones (the order does not fit). The sizes
+		/// returned, in panOrder order, keep a docked panel's current size while it leaves room
+		/// for the rest, and otherwise give it half the room left.
+		/// </summary>
+		private bool SetPositions(Ixnetra.UI.Controls.LayoutPosition Position0, Ixnetra.UI.Controls.LayoutPosition Position1, Ixnetra.UI.Controls.LayoutPosition Position2, Panel[] panOrder, out UnitX[] Widths, out UnitY[] Heights) {
+			Ixnetra.UI.Controls.LayoutPosition[] positions = { Position0, Position1, Position2 };
+			Widths = new UnitX[panOrder.Length];
+			Heights = new UnitY[panOrder.Length];
+
+			System.Collections.ArrayList shown = new System.Collections.ArrayList();
+			for (int i = 0; i < panOrder.Length; i++) {
+				if (positions[i] == Ixnetra.UI.Controls.LayoutPosition.None) continue;
+				foreach (int j in shown)
+					if (PositionCells(positions[i]).IntersectsWith(PositionCells(positions[j])))
+						return false;
+				shown.Add(i);
+			}
+
+			DockStyle[] docks = new DockStyle[panOrder.Length];
+			for (int k = 0; k < shown.Count; k++) {
+				int i = (int)shown[k];
+				if (k == shown.Count - 1) {
+					docks[i] = DockStyle.Fill;
+					break;
+				}
+				Rectangle own = PositionCells(positions[i]);
+				Rectangle later = PositionCells(positions[(int)shown[k + 1]]);
+				for (int l = k + 2; l < shown.Count; l++)
+					later = Rectangle.Union(later, PositionCells(positions[(int)shown[l]]));
+				if (own.Right <= later.Left) docks[i] = DockStyle.Left;
+				else if (own.Left >= later.Right) docks[i] = DockStyle.Right;
+				else if (own.Bottom <= later.Top) docks[i] = DockStyle.Top;
+				else if (own.Top >= later.Bottom) docks[i] = DockStyle.Bottom;
+				else return false;
+			}
+
+			Splitter[] splitters = { this.splitter1, this.splitter2 };
+			int width = this.ClientSize.Width;
+			int height = this.ClientSize.Height - (this.panFiltros.Visible ? this.panFiltros.Height : 0);
+			int nSplitter = 0;
+			for (int i = 0; i < panOrder.Length; i++) {
+				Panel pan = panOrder[i];
+				if (positions[i] == Ixnetra.UI.Controls.LayoutPosition.None) {
+					pan.Visible = false;
+					Widths[i] = Converter.PixelToUnitX(pan.Width / Zoom);
+					Heights[i] = Converter.PixelToUnitY(pan.Height / Zoom);
+				}
+			}
+			for (int k = 0; k < shown.Count; k++) {
+				int i = (int)shown[k];
+				Panel pan = panOrder[i];
+				int w = width, h = height;
+				if (docks[i] == DockStyle.Left || docks[i] == DockStyle.Right) {
+					w = (pan.Width > 0 && pan.Width < width - 20) ? pan.Width : width / 2;
+					width -= w + this.splitter1.Width;
+				}
+				else if (docks[i] == DockStyle.Top || docks[i] == DockStyle.Bottom) {
+					h = (pan.Height > 0 && pan.Height < height - 20) ? pan.Height : height / 2;
+					height -= h + this.splitter1.Width;
+				}
+				pan.Dock = docks[i];
+				pan.Visible = true;
+				pan.BringToFront();
+				Widths[i] = Converter.PixelToUnitX(w / Zoom);
+				Heights[i] = Converter.PixelToUnitY(h / Zoom);
+				if (docks[i] != DockStyle.Fill && nSplitter < splitters.Length) {
+					Splitter splitter = splitters[nSplitter++];
+					splitter.Dock = docks[i];
+					splitter.Visible = true;
+					splitter.BringToFront();
+				}
+			}
+			for (; nSplitter < splitters.Length; nSplitter++)
+				splitters[nSplitter].Visible = false;
+			return true;
+		}
+		#endregion
+
 		#region ResizeAll
 		/// <summary>
 		/// Converts the stored sizes in units to pixels at the current zoom; RegisterNewSizes is

@@ -6,7 +6,6 @@ using System.Drawing;
 using System.Security;
 using System.Windows.Forms;
 using Ixnetra.UI.Controls;
-using Ixnetra.UI.Common.Helper;
 
 namespace Ixnetra.News.UI.Controls
 {

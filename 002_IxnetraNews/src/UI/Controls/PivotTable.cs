@@ -9,7 +9,6 @@ using System.Drawing;
 using System.Drawing.Design;
 using System.Drawing.Drawing2D;
 using Ixnetra.News.Serializing;
-using Ixnetra.News.Types;
 using Ixnetra.News.Entities;
 using Ixnetra.News.Server;
 using Ixnetra.News.ExceptionsManager;
@@ -18,13 +17,10 @@ using Ixnetra.News.Olap.Helper;
 using Ixnetra.News.Olap.Helper.Functions;
 using Ixnetra.News.Resources;
 using Ixnetra.News.Editor.FullCubeActions;
-using Ixnetra.News.LabelLibrary;
 using Ixnetra.News.Scripting;
 using Ixnetra.Remoter;
 using Ixnetra.UI.Controls;
-using Ixnetra.UI.Controls.Design;
 using Ixnetra.UI.Controls.Grid;
-using Ixnetra.Compression;
 
 namespace Ixnetra.News.UI.Controls
 {
@@ -33,7 +29,7 @@ namespace Ixnetra.News.UI.Controls
 	/// </summary>
 	[ControlView(typeof(PivotTableView))]
 	[Serializable]
-	public partial class PivotTable : BaseControl, Ixnetra.UI.Controls.IFormattableControl, Ixnetra.News.UI.Controls.INavigatable, ICalculatedMemberCapable, IOlapCubesEnumeratable
+	public partial class PivotTable : BaseControl, Ixnetra.UI.Controls.IFormattableControl, Ixnetra.News.UI.INavigatable, ICalculatedMemberCapable, IOlapCubesEnumeratable
 	{
 
         protected const int A_COLUMNS = 0;
@@ -224,7 +220,7 @@ namespace Ixnetra.News.UI.Controls
         #region Variables impresc. de formateo --------------------------------------
         // El formato por defecto de la celdas del pivot
         [DoNotSave]
-        public Ixnetra.UI.Controls.Grid.CellVisualProperties DefaultCellFormat = Ixnetra.UI.Controls.FormatDefaults.GenerateCellDefault();
+        public Ixnetra.UI.Controls.Grid.CellVisualProperties DefaultCellFormat = FormatDefaults.GenerateCellDefault();
 
         // Formatos por defecto de las celdas usadas en el DrillThrough
         private Ixnetra.UI.Controls.Grid.CellVisualProperties DrillHeaderFormat;
@@ -925,7 +921,7 @@ namespace Ixnetra.News.UI.Controls
 
             if (this.DefaultCellFormat == null ||
                 !this.DefaultCellFormat.Format.IsInitialized)
-                this.DefaultCellFormat = Ixnetra.UI.Controls.FormatDefaults.GenerateCellDefault();
+                this.DefaultCellFormat = FormatDefaults.GenerateCellDefault();
         }
 
         /// <summary>
@@ -1231,7 +1227,7 @@ namespace Ixnetra.News.UI.Controls
                 int TuplesCount = 0;
 
                 // No se convierte en un manager parcial
-                if  (Axes[n].Encabezado == TablaEncabezado.Completo)
+                if  (Axes[n].Encabezado == EncabezadoEnum.Completo)
                 {
                     this.PivotAxes[n].TuplesManager = this.PivotAxes[n].FormalTuplesManager;
                     TuplesCount = this.PivotAxes[n].TuplesManager.GetTupleCount();
@@ -2515,10 +2511,10 @@ namespace Ixnetra.News.UI.Controls
             // The grid was emptied while exporting, so it is refreshed to repaint.
             Refresh();
 
-            Ixnetra.News.Types.CellToExport[][] ret = new Ixnetra.News.Types.CellToExport[r.Count][];
+            Ixnetra.News.UI.CellToExport[][] ret = new Ixnetra.News.UI.CellToExport[r.Count][];
             for (int i = 0; i < r.Count; i++)
             {
-                ret[i] = (Ixnetra.News.Types.CellToExport[])((ArrayList)r[i]).ToArray(typeof(Ixnetra.News.Types.CellToExport));
+                ret[i] = (Ixnetra.News.UI.CellToExport[])((ArrayList)r[i]).ToArray(typeof(Ixnetra.News.UI.CellToExport));
             }
             return ret;
         }
@@ -3274,10 +3270,10 @@ namespace Ixnetra.News.UI.Controls
 
             }
 
-            Ixnetra.News.Types.CellToExport[][] ret = new Ixnetra.News.Types.CellToExport[r.Count][];
+            Ixnetra.News.UI.CellToExport[][] ret = new Ixnetra.News.UI.CellToExport[r.Count][];
             for (int i = 0; i < r.Count; i++)
             {
-                ret[i] = (Ixnetra.News.Types.CellToExport[])((ArrayList)r[i]).ToArray(typeof(Ixnetra.News.Types.CellToExport));
+                ret[i] = (Ixnetra.News.UI.CellToExport[])((ArrayList)r[i]).ToArray(typeof(Ixnetra.News.UI.CellToExport));
             }
             return ret;
         }
@@ -3340,12 +3336,12 @@ namespace Ixnetra.News.UI.Controls
                 {
                     if (this.gridContent.Rows != this.gridRowHeaders.Rows) 
                         this.gridContent.Rows = this.gridRowHeaders.Rows;
-                    this.Invoker.DoInvoke(new IntArrayDelegate(this.Invoker.AddColsToContent), e.SortedPositions);
+                    this.Invoker.DoInvoke(new IntArrayDelegate(this.Invoker.AddColsToContent), new object[] { e.SortedPositions });
                 }
                 else
                 {
                     if (this.gridContent.Cols != this.gridColumnHeaders.Cols) this.gridContent.Cols = this.gridColumnHeaders.Cols;
-                    this.Invoker.DoInvoke(new IntArrayDelegate(this.Invoker.AddRowsToContent), e.SortedPositions);
+                    this.Invoker.DoInvoke(new IntArrayDelegate(this.Invoker.AddRowsToContent), new object[] { e.SortedPositions });
                 }
             }
             ClearRectangles();

@@ -5,11 +5,7 @@ namespace Ixnetra.News.UI.Controls
 	using System.Runtime.Remoting;
 	using System.Threading;
 	
-	using Ixnetra.Grid;
-	using Ixnetra.Grid.Event;
 	
-	using Ixnetra.News.Entities.Query;
-	using Ixnetra.News.Exceptions;
 	
 	/// <summary>
 	/// Querys launcher to execute parallel the differents PivotTable querys

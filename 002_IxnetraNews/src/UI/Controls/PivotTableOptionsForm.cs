@@ -4,7 +4,6 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using Ixnetra.News.UI.Controls;
 using Ixnetra.UI.Controls;
-using Ixnetra.News.Types.DrillThrough;
 using Ixnetra.News.Resources ;
 
 namespace Ixnetra.News.UI.Controls

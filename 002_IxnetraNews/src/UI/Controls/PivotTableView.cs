@@ -8,17 +8,14 @@ using System.Data;
 using System.Windows.Forms;
 using System.Reflection;
 using Ixnetra.News.Windows.Forms;
-using Ixnetra.News.Types;
 using Ixnetra.UI.Controls;
 using Ixnetra.UI.Controls.Grid;
 using Ixnetra.News.Resources;
 using Ixnetra.News.Olap.Helper;
 using Ixnetra.News.Entities;
-using Ixnetra.News.LabelLibrary;
 using Font=System.Drawing.Font;
 using Ixnetra.News.Serializing;
 using Ixnetra.News.Scripting;
-using Ixnetra.News.ExceptionsManagerBase;
 
 namespace Ixnetra.News.UI.Controls
 {
@@ -43,7 +40,7 @@ namespace Ixnetra.News.UI.Controls
 		private GridView gridContentView;
 		private Panel panSeccionSuperior;
 		protected Panel panContenedorTabla;
-		private VScrollBar vs;
+		private System.Windows.Forms.VScrollBar vs;
 		protected Panel panFiltros;
 		protected Panel panLinea;
 		private nPanelBordered nPanelBordered1;

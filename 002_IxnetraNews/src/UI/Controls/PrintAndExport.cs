@@ -5,20 +5,8 @@ using System.Drawing.Printing;
 using System.Windows.Forms;
 using System.IO;
 using System.Security.Cryptography.X509Certificates;
-using Ixnetra.News.Errors;
-using Ixnetra.Framework.Reflection_Util;
-using Ixnetra.Framework.Session;
-using Ixnetra.News.ApplicationData;
-using Ixnetra.News.Database;
-using Ixnetra.News.Database.DBQuery;
-using Ixnetra.News.Database.Serializing;
-using Ixnetra.News.Globalization;
 using Ixnetra.News.PageLayout;
 using Ixnetra.News.UI.Controls;
-using Ixnetra.News.UI.PublishColumns;
-using Ixnetra.News.UI.ReportGridControls;
-using Ixnetra.News.UI.TypeEditors;
-using Ixnetra.News.Utils;
 using Ixnetra.News.Windows.Forms;
 
 

@@ -6,8 +6,8 @@ using System.IO;
 using System.Reflection;
 using System.Runtime.Serialization;
 
-using Ixnetra.Compression.Zip.Compression;
-using Ixnetra.Compression.Zip.Compression.Streams;
+using ICSharpCode.SharpZipLib.Zip.Compression;
+using ICSharpCode.SharpZipLib.Zip.Compression.Streams;
 
 using Ixnetra.News.Serializing;
 

@@ -1,7 +1,6 @@
 namespace Ixnetra.News.UI.Controls
 {
 	using Ixnetra.News.Entities;
-	using Ixnetra.News.Entities.Query;
 	using Ixnetra.News.Olap;
 	using Ixnetra.News.Olap.Helper;
 	using Ixnetra.News.Olap.Helper.Functions;

@@ -7,14 +7,10 @@ namespace Ixnetra.News.UI.Controls
 	using System.Text;
 	using System.Threading;
 	using System.Windows.Forms;
-	using Ixnetra.Compression;
 	using Ixnetra.News.UI.Components;
 	using Ixnetra.News.PageLayout;
-	using Ixnetra.News.Types;
-	using Ixnetra.News.Collections;
 	using Ixnetra.News.Serializing;
 	using Ixnetra.News.Scripting;
-	using Ixnetra.News.Metadata;
 	using Ixnetra.News.ExceptionsManager;
 	using Ixnetra.News.Entities;
 
@@ -604,7 +600,7 @@ namespace Ixnetra.News.UI.Controls
 				{
 					if (e.Message.IndexOf("The process cannot access the file") != -1)
 					{
-						Ixnetra.News.UI.Components.ErrorBox.Show("LBL_CANNOT_EXPORT_FILE_USED");
+						Ixnetra.News.UI.ErrorBox.Show("LBL_CANNOT_EXPORT_FILE_USED");
 						return;
 					}
 					else
@@ -622,26 +618,26 @@ namespace Ixnetra.News.UI.Controls
 				Excel8.ExcelFormat excelFormat;
 
 				Excel8.ExcelCellStyle styleHeader = new Excel8.ExcelCellStyle();
-				styleHeader.BorderColour = Excel8.Enums.enumColours.Black;
-				styleHeader.BorderLineStyle = Excel8.Enums.enumLineStyle.Thin;
-				styleHeader.Pattern = Excel8.Enums.enumFill.Solid;
-				styleHeader.PatternForeColour = Excel8.Enums.enumColours.Gray25;
-				styleHeader.VerticalAlignment = Excel8.Enums.enum_V_Alignment.Top;
-				styleHeader.HorizontalAlignment = Excel8.Enums.enum_H_Alignment.Left;
+				styleHeader.BorderColour = Excel8.Enums.enumColours.cBlack;
+				styleHeader.BorderLineStyle = Excel8.Enums.enumLineStyle.xfbtThin;
+				styleHeader.Pattern = Excel8.Enums.enumFill.xffSolid;
+				styleHeader.PatternForeColour = Excel8.Enums.enumColours.cGrey_25;
+				styleHeader.VerticalAlignment = Excel8.Enums.enum_V_Alignment.xfvaTop;
+				styleHeader.HorizontalAlignment = Excel8.Enums.enum_H_Alignment.xfhaLeft;
 
 				Excel8.ExcelCellStyle styleText = new Excel8.ExcelCellStyle();
-				styleText.BorderColour = Excel8.Enums.enumColours.Black;
-				styleText.BorderLineStyle = Excel8.Enums.enumLineStyle.Thin;
-				styleText.PatternForeColour = Excel8.Enums.enumColours.White;
-				styleText.Pattern = Excel8.Enums.enumFill.Solid;
+				styleText.BorderColour = Excel8.Enums.enumColours.cBlack;
+				styleText.BorderLineStyle = Excel8.Enums.enumLineStyle.xfbtThin;
+				styleText.PatternForeColour = Excel8.Enums.enumColours.cWhite;
+				styleText.Pattern = Excel8.Enums.enumFill.xffSolid;
 
 				Excel8.ExcelCellStyle styleNumeric = new Excel8.ExcelCellStyle();
-				styleNumeric.BorderColour = Excel8.Enums.enumColours.Black;
-				styleNumeric.BorderLineStyle = Excel8.Enums.enumLineStyle.Thin;
-				styleNumeric.Pattern = Excel8.Enums.enumFill.Solid;
-				styleNumeric.PatternForeColour = Excel8.Enums.enumColours.White;
-				styleNumeric.VerticalAlignment = Excel8.Enums.enum_V_Alignment.Bottom;
-				styleNumeric.HorizontalAlignment = Excel8.Enums.enum_H_Alignment.Right;
+				styleNumeric.BorderColour = Excel8.Enums.enumColours.cBlack;
+				styleNumeric.BorderLineStyle = Excel8.Enums.enumLineStyle.xfbtThin;
+				styleNumeric.Pattern = Excel8.Enums.enumFill.xffSolid;
+				styleNumeric.PatternForeColour = Excel8.Enums.enumColours.cWhite;
+				styleNumeric.VerticalAlignment = Excel8.Enums.enum_V_Alignment.xfvaBottom;
+				styleNumeric.HorizontalAlignment = Excel8.Enums.enum_H_Alignment.xfhaRight;
 
 				excel = new Excel8.ExcelWorkbook();
 				for(int ci = 0; ci < reportToExport.Sheets.Count; ci++)

@@ -8,12 +8,8 @@ using System.Collections;
 using System.IO;
 using System.Runtime.InteropServices;
 
-using Ixnetra.News.Types;
-using Ixnetra.News.LabelLibrary;
 using Ixnetra.News.Serializing;
-using Ixnetra.Compression;
 using Ixnetra.News.Entities;
-using Ixnetra.News.Utils;
 using Ixnetra.UI.Controls;
 using Ixnetra.UI.Controls.Grid;
 
@@ -36,6 +32,26 @@ namespace Ixnetra.News.UI.Controls {
         private float _Zoom;
         public ReportView() {
             InitializeComponent();
+        }
+        /// <summary>
+        /// A view of the editor's report: its lists of page views and selection frames start
+        /// empty, the web canvas (hidden until the web style shows it) goes into the workspace and
+        /// follows the moves of the control views put on it, and the tab control of the control
+        /// style reports tab changes and right clicks. Zoom starts at 100%.
+        /// </summary>
+        public ReportView(Ixnetra.News.Editor.ApplicationEditor application) {
+            this.Application = application;
+            this.PageViews = new System.Collections.ArrayList();
+            this.SelectionViews = new System.Collections.ArrayList();
+            this._Zoom = 1F;
+            InitializeComponent();
+            this._PageContent = new PageContent();
+            this._PageContent.Visible = false;
+            this._PageContent.ControlAdded += new ControlEventHandler(this._PageContent_ControlAdded);
+            this._PageContent.ControlRemoved += new ControlEventHandler(this._PageContent_ControlRemoved);
+            this.Workspace.Controls.Add(this._PageContent);
+            this.tabViews.SelectedIndexChanged += new EventHandler(this.tabViews_SelectedIndexChanged);
+            this.tabViews.RightClick += new MouseEventHandler(this.tabViews_RightClick);
         }
         
         // Connected with ReportView
@@ -695,7 +711,7 @@ namespace Ixnetra.News.UI.Controls {
                                 }
                             // New selection frames are created only in free-form layout. Existing
                             // frames are kept in any layout.
-                            if (!found && this.Content.Layout == LayoutEnum.FreeForm) {
+                            if (!found && this.Content.Layout == Ixnetra.News.UI.Controls.Layout.Custom) {
                                 // Create a view
                                 SelectionView v = new SelectionView(cview);
                                 this.SelectionViews.Add(v);
@@ -743,8 +759,8 @@ namespace Ixnetra.News.UI.Controls {
             Control cevent = (Control)sender; //Get control from Event Sender
             Point MousePosScreen = cevent.PointToScreen(new System.Drawing.Point(e.X, e.Y));
             Page MousePage = null;
-            if (cevent is Ixnetra.News.UI.Controls.PageView)
-                MousePage = ((Ixnetra.News.UI.Controls.PageView)cevent).Content;
+            if (cevent is Ixnetra.News.UI.PageView)
+                MousePage = ((Ixnetra.News.UI.PageView)cevent).Content;
             while (cevent != null
                 && !(cevent is Ixnetra.News.UI.Controls.BaseControlView)
                 && !(cevent is Ixnetra.News.UI.Controls.SelectionRectangle)
@@ -1217,15 +1233,15 @@ namespace Ixnetra.News.UI.Controls {
             if (this.ViewStyle == ViewStyleEnum.PageLayout) {
                 this.rulerTop.PageSize = pview.Width - 4;
                 this.rulerTop.StartPagePos = pview.Left + 1;
-                this.rulerTop.MarginLeft = (int)(Ixnetra.News.UI.Controls.Converter.UnitToPixelX(this.CurrentPage.Margins.Left) * this.Zoom);
-                this.rulerTop.MarginRight = (int)(Ixnetra.News.UI.Controls.Converter.UnitToPixelX(this.CurrentPage.Margins.Right) * this.Zoom);
+                this.rulerTop.MarginLeft = (int)(Converter.UnitToPixelX(this.CurrentPage.Margins.Left) * this.Zoom);
+                this.rulerTop.MarginRight = (int)(Converter.UnitToPixelX(this.CurrentPage.Margins.Right) * this.Zoom);
                 this.rulerTop.ZoomFactor = this.Zoom;
                 this.rulerTop.Scroll = -this.hs.hScroll.Value;
 
                 this.rulerLeft.PageSize = pview.Height - 4;
                 this.rulerLeft.StartPagePos = pview.Top + 1;
-                this.rulerLeft.MarginTop = (int)(Ixnetra.News.UI.Controls.Converter.UnitToPixelY(this.CurrentPage.Margins.Top) * this.Zoom);
-                this.rulerLeft.MarginBottom = (int)(Ixnetra.News.UI.Controls.Converter.UnitToPixelY(this.CurrentPage.Margins.Bottom) * this.Zoom);
+                this.rulerLeft.MarginTop = (int)(Converter.UnitToPixelY(this.CurrentPage.Margins.Top) * this.Zoom);
+                this.rulerLeft.MarginBottom = (int)(Converter.UnitToPixelY(this.CurrentPage.Margins.Bottom) * this.Zoom);
                 this.rulerLeft.ZoomFactor = this.Zoom;
                 this.rulerLeft.Scroll = -this.vs.vScroll.Value;
             }
@@ -1561,10 +1577,10 @@ namespace Ixnetra.News.UI.Controls {
 		private void ruler_MarginChanged(object sender, MarginsEnum Margin, int Value) {
 
 			switch (Margin) {
-				case MarginsEnum.Top: this.Content.Margins.Top = Ixnetra.News.UI.Controls.Converter.PixelToUnitY(Value); break;
-				case MarginsEnum.Bottom: this.Content.Margins.Bottom = Ixnetra.News.UI.Controls.Converter.PixelToUnitY(Value); break;
-				case MarginsEnum.Left: this.Content.Margins.Left = Ixnetra.News.UI.Controls.Converter.PixelToUnitX(Value); break;
-				case MarginsEnum.Right: this.Content.Margins.Right = Ixnetra.News.UI.Controls.Converter.PixelToUnitX(Value); break;
+				case MarginsEnum.Top: this.Content.Margins.Top = Converter.PixelToUnitY(Value); break;
+				case MarginsEnum.Bottom: this.Content.Margins.Bottom = Converter.PixelToUnitY(Value); break;
+				case MarginsEnum.Left: this.Content.Margins.Left = Converter.PixelToUnitX(Value); break;
+				case MarginsEnum.Right: this.Content.Margins.Right = Converter.PixelToUnitX(Value); break;
 			}
 			this.Application.panPrinting.frmPageSetup1.InitNumerics();
 

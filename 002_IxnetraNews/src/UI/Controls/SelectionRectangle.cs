@@ -189,7 +189,7 @@ namespace Ixnetra.News.UI.Controls
 		protected override void OnMouseDown(MouseEventArgs e)
 		{
 			// layout
-			if (SelectionView._ContentView.ReportView.Content.Layout != LayoutEnum.Standard)
+			if (SelectionView._ContentView.ReportView.Content.Layout != Ixnetra.News.UI.Controls.Layout.Custom)
 				return;
 			Point globalPt = PointToScreen(new Point(e.X, e.Y));
 			MouseAction Action = new MouseAction(MouseActionTypeEnum.Move);
@@ -229,7 +229,7 @@ namespace Ixnetra.News.UI.Controls
 		private void Circ_MouseDown(object sender, MouseEventArgs e)
 		{
 			// layout
-			if (SelectionView._ContentView.ReportView.Content.Layout != LayoutEnum.Standard)
+			if (SelectionView._ContentView.ReportView.Content.Layout != Ixnetra.News.UI.Controls.Layout.Custom)
 				return;
 			
 			// corners

@@ -1,5 +1,4 @@
 using System;
-using Ixnetra.News.Desktop.Views;
 
 namespace Ixnetra.News.UI.Controls
 {
@@ -22,7 +21,7 @@ namespace Ixnetra.News.UI.Controls
             {
                 _RTFText = value;
                 // Raised on every assignment, even when the value is unchanged.
-                this.RaiseNotify(Ixnetra.News.Types.NotifyEnum.CONTROL_CHANGED);
+                this.RaiseNotify(NotifyEnum.CONTROL_CHANGED);
             }
         }
 
