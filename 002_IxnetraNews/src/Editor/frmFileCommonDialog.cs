@@ -25,6 +25,8 @@ namespace Ixnetra.News.Editor
 		private ApplicationEditor _application;
 		private bool _save;
 		private TreeNode _personalRoot;
+		// the node last selected: Mono's TreeView gives its first selection back once the dialog is closed
+		private TreeNode _selected;
 		/// <summary>
 		/// Required designer variable.
 		/// </summary>
@@ -49,7 +51,7 @@ namespace Ixnetra.News.Editor
 			if (permissions == null || permissions.CanReadPersonalReports)
 				AddRoot("Personal", true);
 			if (treeFolders.Nodes.Count > 0)
-				treeFolders.SelectedNode = treeFolders.Nodes[0];
+				treeFolders.SelectedNode = _selected = treeFolders.Nodes[0];
 		}
 
 		#region Properties
@@ -64,12 +66,12 @@ namespace Ixnetra.News.Editor
 		/// </summary>
 		public Folder Folder
 		{
-			get { return treeFolders.SelectedNode == null ? null : (Folder)treeFolders.SelectedNode.Tag; }
+			get { return _selected == null ? null : (Folder)_selected.Tag; }
 		}
 
 		public bool FolderIsPersonal
 		{
-			get { return treeFolders.SelectedNode != null && IsPersonal(treeFolders.SelectedNode); }
+			get { return _selected != null && IsPersonal(_selected); }
 		}
 		#endregion
 
@@ -253,6 +255,7 @@ namespace Ixnetra.News.Editor
 
 		private void treeFolders_AfterSelect(object sender, TreeViewEventArgs e)
 		{
+			_selected = e.Node;
 			try
 			{
 				LoadReports(e.Node);

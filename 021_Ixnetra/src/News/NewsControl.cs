@@ -289,7 +289,7 @@ namespace News
 
 		private bool GetVersionExists(string[] versionInfo)
 		{
-			string commonAppDataPath = Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData);
+			string commonAppDataPath = Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData);
 			string clientFolder = commonAppDataPath + @"\NEWS\Client";
 			string versionPath = clientFolder + @"\" + versionInfo[0] + @"\" + versionInfo[1];
 			if (!Path.GetFullPath(versionPath).StartsWith(Path.GetFullPath(clientFolder + @"\"), StringComparison.OrdinalIgnoreCase))
