@@ -198,7 +198,7 @@ namespace Ixnetra.News
 
 		private static string GetFileNameInFolder(string path, string fileName)
 		{
-			string baseFolder=Path.GetFullPath(path+"\\").TrimEnd('\\', '/')+"\\";
+			string baseFolder=Path.GetFullPath(path+"\\").TrimEnd('\\', '/')+Path.DirectorySeparatorChar;
 			string fullFileName=Path.GetFullPath(path+"\\"+fileName);
 			if (!fullFileName.StartsWith(baseFolder, StringComparison.OrdinalIgnoreCase))
 				throw new Exception("Invalid file name: "+fileName);

@@ -73,7 +73,7 @@ namespace Ixnetra.News.Editor
       MySelf = true;
       try
       {
-        return Assembly.LoadFile(assPath + "\\" + name + ".dll");
+        return Assembly.LoadFile(Path.GetFullPath(assPath + "\\" + name + ".dll"));
       }
       catch (Exception ex)
       {

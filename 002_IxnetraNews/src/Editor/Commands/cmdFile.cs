@@ -611,16 +611,18 @@ namespace Ixnetra.News.Editor.Commands
             }
             int currentPage = this.CurrentPage;
             Metafile metafile = (Metafile)this.EMFs[currentPage - 1];
+            // Mono's GDI+ records nothing into a metafile: the page is then drawn from the print view.
+            Image page = metafile.GetMetafileHeader().MetafileSize > 0 ? (Image)metafile : this.reportViewPrint.GetPageImage(currentPage);
             if (e.Graphics.PageUnit == GraphicsUnit.Millimeter)
             {
                 // Integer division by 100 happens before the cast to float, so these values are
                 // truncated to whole units.
                 RectangleF destRect = new RectangleF((float)(e.MarginBounds.Left / 100), (float)(e.MarginBounds.Top / 100), (float)(e.MarginBounds.Width / 100), (float)(e.MarginBounds.Height / 100));
-                e.Graphics.DrawImage(metafile, destRect);
+                e.Graphics.DrawImage(page, destRect);
             }
             else
             {
-                e.Graphics.DrawImage(metafile, e.MarginBounds);
+                e.Graphics.DrawImage(page, e.MarginBounds);
             }
             e.HasMorePages = currentPage < this.Application.ActiveViewPort.Content.Pages.Count;
             if (e.HasMorePages)

@@ -1110,7 +1110,7 @@ namespace Ixnetra.News.UI.Controls {
 
             if (format != ExportFormatEnum.EMF) {
                 int w, h;
-                Image imagen = Image.FromFile(sTempName);
+                Image imagen = new FileInfo(sTempName).Length > 0 ? Image.FromFile(sTempName) : this.GetPageImage(Page);
                 w = imagen.Width; h = imagen.Height;
                 // The bitmap is copied before the source image is disposed. Image.FromFile keeps
                 // the file locked until then, so the delete comes last.
@@ -1174,6 +1174,22 @@ namespace Ixnetra.News.UI.Controls {
             // The metafile lives in a memory stream and is returned to the caller, who owns it
             // from then on.
             return report.OutputMetafile;
+        }
+
+        /// <summary>
+        /// The page drawn straight into a bitmap, for a GDI+ that records nothing into a metafile
+        /// (Mono's libgdiplus leaves it empty).
+        /// </summary>
+        public Image GetPageImage(int Page) {
+            PrintAndExport report = new PrintAndExport();
+            report.ReportView = this;
+            Size pagesize = ((PageView)this.PageViews[Page - 1]).PageContentSize;
+            Bitmap bitmap = new Bitmap(pagesize.Width, pagesize.Height);
+            Graphics g = Graphics.FromImage(bitmap);
+            g.Clear(Color.White);
+            report.RenderToGraphics(g, pagesize, Page);
+            g.Dispose();
+            return bitmap;
         }
 
         public void RenderToGraphics(Graphics g, int PageNumber) {

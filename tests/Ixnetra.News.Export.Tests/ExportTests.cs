@@ -1,0 +1,192 @@
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Drawing.Printing;
+using System.IO;
+using System.Linq;
+using System.Text;
+using System.Text.RegularExpressions;
+using System.Threading;
+using System.Windows.Forms;
+using Xunit;
+
+namespace Ixnetra.News.Export.Tests
+{
+	/// <summary>
+	/// Each export of the editor's File commands (as its buttons and its script commands call them) on the
+	/// fixture's report: a Sales view (Geography in columns, the measures in rows) and the same view as a chart.
+	/// The stand-in computes USA 1829 / 197 and Canada 1177 / 115 (Sales / Units) from sales.csv; Mexico has none.
+	/// </summary>
+	public class ExportTests : IClassFixture<EditorFixture>
+	{
+		readonly EditorFixture fx;
+
+		public ExportTests(EditorFixture fx)
+		{
+			this.fx = fx;
+		}
+
+		/// <summary>Pixels of the chart's first series (the blue USA bars).</summary>
+		static int BluePixels(Image image)
+		{
+			int n = 0;
+			using (Bitmap b = new Bitmap(image))
+				for (int y = 0; y < b.Height; y++)
+					for (int x = 0; x < b.Width; x++)
+					{
+						Color c = b.GetPixel(x, y);
+						if (c.B > c.R + 80 && c.B > c.G + 40) n++;
+					}
+			return n;
+		}
+
+		/// <summary>The cells of a BIFF8 workbook by "sheet:row,col" (LABEL and NUMBER records).</summary>
+		static Dictionary<string, string> XlsCells(string file)
+		{
+			byte[] data;
+			using (OpenMcdf.RootStorage root = OpenMcdf.RootStorage.OpenRead(file, OpenMcdf.StorageModeFlags.None))
+			using (Stream s = root.OpenStream("Workbook"))
+			using (MemoryStream ms = new MemoryStream())
+			{
+				s.CopyTo(ms);
+				data = ms.ToArray();
+			}
+			Dictionary<string, string> cells = new Dictionary<string, string>();
+			int sheet = -1;
+			for (int pos = 0; pos < data.Length; pos += 4 + BitConverter.ToUInt16(data, pos + 2))
+			{
+				int id = BitConverter.ToUInt16(data, pos), at = pos + 4;
+				Func<string> cell = () => sheet + ":" + BitConverter.ToUInt16(data, at) + "," + BitConverter.ToUInt16(data, at + 2);
+				if (id == 0x809) sheet++;
+				else if (id == 0x204)
+				{
+					int chars = BitConverter.ToUInt16(data, at + 6);
+					cells[cell()] = (data[at + 8] & 1) != 0 ? Encoding.Unicode.GetString(data, at + 9, chars * 2) : Encoding.GetEncoding(28591).GetString(data, at + 9, chars);
+				}
+				else if (id == 0x203) cells[cell()] = BitConverter.ToDouble(data, at + 6).ToString();
+			}
+			return cells;
+		}
+
+		[Fact]
+		public void Text_export_writes_every_view_as_tab_separated_rows()
+		{
+			string file = Path.Combine(fx.Work, "report.txt");
+			fx.Ui(() => fx.Editor.cmdFile.ExportText(file));
+
+			string text = File.ReadAllText(file);
+			Assert.Equal(2, Regex.Matches(text, "\tUSA\tCanada\tMexico\t\r\nSales\t1829\t1177\t\t\r\nUnits\t197\t115\t").Count);
+		}
+
+		[Fact]
+		public void Xls_export_installs_the_excel_module_from_the_service_and_writes_a_sheet_per_view()
+		{
+			string file = Path.Combine(fx.Work, "report.xls");
+			fx.Ui(() => { fx.Editor.cmdFile.ExportXLS(file); fx.Editor.cmdFile.WaitExport(); });
+
+			Assert.True(File.Exists(Path.Combine(fx.ClientFolder, "Excel Filter", "Excel8.dll")));
+			Dictionary<string, string> cells = XlsCells(file);
+			foreach (int sheet in new int[] { 1, 2 })
+			{
+				Assert.Equal("All Time", cells[sheet + ":0,1"]);
+				Assert.Equal("Mexico", cells[sheet + ":2,3"]);
+				Assert.Equal("1829", cells[sheet + ":3,1"]);
+				Assert.Equal("115", cells[sheet + ":4,2"]);
+			}
+		}
+
+		[Fact]
+		public void Excel_2000_export_writes_the_frameset_and_the_sheet_pages_from_the_server_templates()
+		{
+			// the file name follows the last backslash, as a Windows save dialog gives it
+			fx.Ui(() => fx.Editor.cmdFile.ExportMHT(fx.Work + @"\web.xls"));
+
+			string main = File.ReadAllText(Path.Combine(fx.Work, "web.xls"));
+			Assert.Contains("<x:Name>Sales</x:Name><x:WorksheetSource HRef=\"web_Files/sheet001.htm\"/>", main);
+			Assert.Contains("<x:Name>Sales_1</x:Name><x:WorksheetSource HRef=\"web_Files/sheet002.htm\"/>", main);
+			string sheet = File.ReadAllText(Path.Combine(fx.Work, "web_Files", "sheet002.htm"));
+			Assert.Contains(">All Time</td>", sheet);
+			Assert.Contains("<td class=\"xlHeader\" >Mexico</td>", sheet);
+			Assert.Contains("<td class=\"xlNumber\"  x:num=\"1177\">1177</td>", sheet);
+			Assert.Contains("<a href=\"sheet002.htm\" target=\"frSheet\">Sales_1</a>", File.ReadAllText(Path.Combine(fx.Work, "web_Files", "tabstrip.htm")));
+			Assert.Contains("<o:File HRef=\"sheet002.htm\"/>", File.ReadAllText(Path.Combine(fx.Work, "web_Files", "filelist.xml")));
+			Assert.True(File.Exists(Path.Combine(fx.Work, "web_Files", "stylesheet.css")));
+		}
+
+		[Fact]
+		public void Gif_export_draws_the_page_with_the_table_and_the_chart()
+		{
+			string file = Path.Combine(fx.Work, "page.gif");
+			fx.Ui(() =>
+			{
+				Type format = ((object)fx.Editor).GetType().Assembly.GetType("Ixnetra.News.UI.Controls.ExportFormatEnum");
+				fx.Editor.cmdFile.ExportTable((dynamic)Enum.Parse(format, "GIF"), file);
+			});
+
+			using (Image gif = Image.FromFile(file))
+			{
+				Assert.Equal(System.Drawing.Imaging.ImageFormat.Gif, gif.RawFormat);
+				Assert.True(BluePixels(gif) > 1000);
+			}
+		}
+
+		[Fact]
+		public void Pdf_export_installs_the_pdf_module_from_the_service_and_writes_a_pdf_page_per_report_page()
+		{
+			string file = Path.Combine(fx.Work, "report.pdf");
+			fx.Ui(() => fx.Editor.cmdFile.ExportPDF(file));
+
+			Assert.True(File.Exists(Path.Combine(fx.ClientFolder, "PDF Filter", "wPDF.dll")));
+			string pdf = File.ReadAllText(file);
+			Assert.StartsWith("%PDF-", pdf);
+			Assert.Contains("/Type /Pages /Kids [ 3 0 R ] /Count 1", pdf);
+			Assert.Contains("/MediaBox [0 0 595 840]", pdf);
+		}
+
+		[Fact]
+		public void Print_preview_shows_the_page_with_the_table_and_the_chart()
+		{
+			PreviewPageInfo[] pages = null;
+			fx.Ui(() =>
+			{
+				EditorFixture.WhenOpen("PrintPreviewDialog", f =>
+				{
+					PrintDocument document = ((PrintPreviewDialog)f).Document;
+					PreviewPrintController preview = new PreviewPrintController();
+					document.PrintController = preview;
+					document.Print();
+					pages = preview.GetPreviewPageInfo();
+					f.Close();
+				});
+				fx.Editor.cmdFile.PrintPreview();
+			});
+
+			Assert.Single(pages);
+			Assert.True(BluePixels(pages[0].Image) > 1000);
+		}
+
+		[Fact]
+		public void Print_to_the_pdf_printer_writes_the_page()
+		{
+			DateTime start = DateTime.Now.AddSeconds(-1);
+			fx.Ui(() =>
+			{
+				EditorFixture.WhenOpen("Print", f => f.AcceptButton.PerformClick());
+				fx.Editor.cmdFile.Print();
+			});
+
+			// CUPS-PDF writes the job to ~/PDF
+			string pdf = null;
+			for (int i = 0; pdf == null && i < 120; i++, Thread.Sleep(500))
+				foreach (string printed in Directory.Exists(fx.PrinterFolder) ? Directory.GetFiles(fx.PrinterFolder, "*.pdf") : new string[0])
+					if (File.GetLastWriteTime(printed) >= start && File.ReadAllText(printed, Encoding.GetEncoding(28591)).TrimEnd().EndsWith("%%EOF"))
+					{
+						pdf = File.ReadAllText(printed, Encoding.GetEncoding(28591));
+						File.Delete(printed);
+					}
+			Assert.NotNull(pdf);
+			Assert.StartsWith("%PDF-", pdf);
+			Assert.Matches("/Subtype\\s*/Image", pdf);
+		}
+	}
+}
