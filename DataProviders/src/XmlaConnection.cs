@@ -201,7 +201,7 @@ namespace Ixnetra.News.DataProviders
 				if (name == "") name = XmlConvert.DecodeName(column.GetAttribute("name"));
 				string type = column.GetAttribute("type");
 				DataColumn dc = table.Columns.Add(name, ColumnType(type.Substring(type.IndexOf(':') + 1)));
-				dc.Caption = column.GetAttribute("name");
+				dc.Caption = name;
 			}
 			foreach (XmlElement row in root.SelectNodes("r:row", ns))
 			{

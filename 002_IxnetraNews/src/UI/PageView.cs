@@ -432,6 +432,9 @@ namespace Ixnetra.News.UI
 			System.Windows.Forms.TabPage NewPage = new TabPage(Title);
 			NewPage.BackColor = Paleta.BlancoFondo;
 			NewPage.ToolTipText = ToolTip;
+			// The page gets its window before the view goes in: Mono moves a view whose window exists
+			// only into a parent whose window exists (else the view stays off screen).
+			NewPage.CreateControl();
 			NewPage.Controls.Add(ControlView);
 
 			// Y ajustamos las medidas y posición

@@ -473,31 +473,31 @@ namespace Ixnetra.News.UI.Controls
 
 		#region SetPositions
 		/// <summary>
-		/// The slots a position takes in a two by two grid: Center is the top left quarter,
-		/// RightUp, LeftDown and RightDown the other quarters, Top, Bottom, Left and Right a half.
+		/// The side a panel at this position docks to (Center and the corners name the same sides).
 		/// </summary>
-		private static Rectangle PositionCells(Ixnetra.UI.Controls.LayoutPosition position) {
+		private static DockStyle PositionSide(Ixnetra.UI.Controls.LayoutPosition position) {
 			switch (position) {
-				case Ixnetra.UI.Controls.LayoutPosition.Center:		return new Rectangle(0, 0, 1, 1);
-				case Ixnetra.UI.Controls.LayoutPosition.RightUp:	return new Rectangle(1, 0, 1, 1);
-				case Ixnetra.UI.Controls.LayoutPosition.LeftDown:	return new Rectangle(0, 1, 1, 1);
-				case Ixnetra.UI.Controls.LayoutPosition.RightDown:	return new Rectangle(1, 1, 1, 1);
-				case Ixnetra.UI.Controls.LayoutPosition.Top:		return new Rectangle(0, 0, 2, 1);
-				case Ixnetra.UI.Controls.LayoutPosition.Bottom:		return new Rectangle(0, 1, 2, 1);
-				case Ixnetra.UI.Controls.LayoutPosition.Left:		return new Rectangle(0, 0, 1, 2);
-				case Ixnetra.UI.Controls.LayoutPosition.Right:		return new Rectangle(1, 0, 1, 2);
-				default:											return Rectangle.Empty;
+				case Ixnetra.UI.Controls.LayoutPosition.Top:		return DockStyle.Top;
+				case Ixnetra.UI.Controls.LayoutPosition.Bottom:	return DockStyle.Bottom;
+				case Ixnetra.UI.Controls.LayoutPosition.Left:		return DockStyle.Left;
+				case Ixnetra.UI.Controls.LayoutPosition.Right:		return DockStyle.Right;
+				default:											return DockStyle.None;
 			}
+		}
+
+		private static bool Opposite(DockStyle a, DockStyle b) {
+			return (a == DockStyle.Left && b == DockStyle.Right) || (a == DockStyle.Right && b == DockStyle.Left)
+				|| (a == DockStyle.Top && b == DockStyle.Bottom) || (a == DockStyle.Bottom && b == DockStyle.Top);
 		}
 
 		/// <summary>
 		/// Docks the panels in panOrder order, each at the position of the same index: every shown
-		/// panel but the last docks on the side of its slot that faces away from the slots of the
-		/// panels after it, with a splitter beside it, and the last fills what is left; a panel
-		/// at None is hidden. Returns false, changing nothing, when two panels share a slot or a
-		/// panel's slot has no side clear of the later ones (the order does not fit). The sizes
-		/// returned, in panOrder order, keep a docked panel's current size while it leaves room
-		/// for the rest, and otherwise give it half the room left.
+		/// panel but the last docks to the side of its position with a splitter beside it, and the
+		/// last fills what is left; a panel at None is hidden. As in the preview, the first of three
+		/// shown panels takes its whole side, so the order does not fit (false, nothing changed) when
+		/// a later panel sits on the opposite side, or when two panels share a position. The sizes
+		/// returned, in panOrder order, keep a docked panel's current size while it leaves room for
+		/// the rest, and otherwise give it half the room left.
 		/// </summary>
 		private bool SetPositions(Ixnetra.UI.Controls.LayoutPosition Position0, Ixnetra.UI.Controls.LayoutPosition Position1, Ixnetra.UI.Controls.LayoutPosition Position2, Panel[] panOrder, out UnitX[] Widths, out UnitY[] Heights) {
 			Ixnetra.UI.Controls.LayoutPosition[] positions = { Position0, Position1, Position2 };
@@ -507,29 +507,19 @@ namespace Ixnetra.News.UI.Controls
 			System.Collections.ArrayList shown = new System.Collections.ArrayList();
 			for (int i = 0; i < panOrder.Length; i++) {
 				if (positions[i] == Ixnetra.UI.Controls.LayoutPosition.None) continue;
+				if (PositionSide(positions[i]) == DockStyle.None) return false;
 				foreach (int j in shown)
-					if (PositionCells(positions[i]).IntersectsWith(PositionCells(positions[j])))
+					if (positions[i] == positions[j])
 						return false;
 				shown.Add(i);
 			}
+			if (shown.Count == 3 && (Opposite(PositionSide(positions[(int)shown[0]]), PositionSide(positions[(int)shown[1]]))
+				|| Opposite(PositionSide(positions[(int)shown[0]]), PositionSide(positions[(int)shown[2]]))))
+				return false;
 
 			DockStyle[] docks = new DockStyle[panOrder.Length];
-			for (int k = 0; k < shown.Count; k++) {
-				int i = (int)shown[k];
-				if (k == shown.Count - 1) {
-					docks[i] = DockStyle.Fill;
-					break;
-				}
-				Rectangle own = PositionCells(positions[i]);
-				Rectangle later = PositionCells(positions[(int)shown[k + 1]]);
-				for (int l = k + 2; l < shown.Count; l++)
-					later = Rectangle.Union(later, PositionCells(positions[(int)shown[l]]));
-				if (own.Right <= later.Left) docks[i] = DockStyle.Left;
-				else if (own.Left >= later.Right) docks[i] = DockStyle.Right;
-				else if (own.Bottom <= later.Top) docks[i] = DockStyle.Top;
-				else if (own.Top >= later.Bottom) docks[i] = DockStyle.Bottom;
-				else return false;
-			}
+			for (int k = 0; k < shown.Count; k++)
+				docks[(int)shown[k]] = k == shown.Count - 1 ? DockStyle.Fill : PositionSide(positions[(int)shown[k]]);
 
 			Splitter[] splitters = { this.splitter1, this.splitter2 };
 			int width = this.ClientSize.Width;

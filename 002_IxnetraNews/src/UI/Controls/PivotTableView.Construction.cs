@@ -67,6 +67,9 @@ namespace Ixnetra.News.UI.Controls
 			this.Resize += new EventHandler(PivotTableView_Resize);
 
 			DimensionsChanged();
+			// a rebuild or a resize changes what the header grids hold: the grids are laid out again
+			Content.gridColumnHeaders.RecalculateScrollBarEvent += delegate { gridColumnHeaders_Resized(); };
+			Content.gridRowHeaders.RecalculateScrollBarEvent += delegate { gridRowHeaders_Resized(); };
 		}
 
 		/// <summary>

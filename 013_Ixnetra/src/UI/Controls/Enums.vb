@@ -4,8 +4,9 @@ Namespace UI.Controls
 
 ''' <summary>
 ''' Where a part of a pivot (table, chart, drill-through) sits. Up, Down and Remove are the names
-''' the preview uses for Top, Bottom and None; Center and the corners are the working positions of
-''' the chart view.
+''' the preview uses for Top, Bottom and None; Center and the corners are the chart view's names
+''' for the same four sides, paired as opposites (Center/LeftDown, RightUp/RightDown), Center being
+''' the table's default side.
 ''' </summary>
 Public Enum LayoutPosition
     None = 0
@@ -13,10 +14,10 @@ Public Enum LayoutPosition
     Bottom = 2
     Left = 3
     Right = 4
-    Center = 5
-    LeftDown = 6
-    RightUp = 7
-    RightDown = 8
+    Center = Left
+    LeftDown = Right
+    RightUp = Top
+    RightDown = Bottom
     Remove = None
     Up = Top
     Down = Bottom

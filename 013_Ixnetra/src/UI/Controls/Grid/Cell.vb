@@ -384,13 +384,13 @@ Namespace UI.Controls.Grid
         Public Sub InvokeMouseEnter(ByVal e As EventArgs)
             Dim view As GridView = ActiveView()
             If Not view Is Nothing Then view.CellsContainerToolTipText = ToolTipText
-            If m_Grid.HyperLinkCells Then m_Grid.CellHyperLinked = Me
+            If m_Grid IsNot Nothing AndAlso m_Grid.HyperLinkCells Then m_Grid.CellHyperLinked = Me
         End Sub
 
         Public Sub InvokeMouseLeave(ByVal e As EventArgs)
             Dim view As GridView = ActiveView()
             If Not view Is Nothing Then view.CellsContainerToolTipText = String.Empty
-            If m_Grid.HyperLinkCells AndAlso m_Grid.m_CellHyperLinked Is Me Then m_Grid.CellHyperLinked = Nothing
+            If m_Grid IsNot Nothing AndAlso m_Grid.HyperLinkCells AndAlso m_Grid.m_CellHyperLinked Is Me Then m_Grid.CellHyperLinked = Nothing
         End Sub
 
         ''' <summary>
