@@ -14,8 +14,8 @@ namespace Ixnetra.News.Export.Tests
 {
 	/// <summary>
 	/// Each export of the editor's File commands (as its buttons and its script commands call them) on the
-	/// fixture's report: a Sales view (Geography in columns, the measures in rows) and the same view as a chart.
-	/// The stand-in computes USA 1829 / 197 and Canada 1177 / 115 (Sales / Units) from sales.csv; Mexico has none.
+	/// fixture's report: a Sales view (the years in columns, the measures in rows) and the same view as a chart.
+	/// The stand-in computes 2004 1424 / 156 and 2005 1582 / 156 (Sales / Units) from sales.csv.
 	/// </summary>
 	public class ExportTests : IClassFixture<EditorFixture>
 	{
@@ -26,7 +26,7 @@ namespace Ixnetra.News.Export.Tests
 			this.fx = fx;
 		}
 
-		/// <summary>Pixels of the chart's first series (the blue USA bars).</summary>
+		/// <summary>Pixels of the chart's first series (the blue bars).</summary>
 		static int BluePixels(Image image)
 		{
 			int n = 0;
@@ -75,7 +75,7 @@ namespace Ixnetra.News.Export.Tests
 			fx.Ui(() => fx.Editor.cmdFile.ExportText(file));
 
 			string text = File.ReadAllText(file);
-			Assert.Equal(2, Regex.Matches(text, "\tUSA\tCanada\tMexico\t\r\nSales\t1829\t1177\t\t\r\nUnits\t197\t115\t").Count);
+			Assert.Equal(2, Regex.Matches(text, "\t2004\t2005\t\r\nSales\t1424\t1582\t\r\nUnits\t156\t156\t").Count);
 		}
 
 		[Fact]
@@ -88,10 +88,10 @@ namespace Ixnetra.News.Export.Tests
 			Dictionary<string, string> cells = XlsCells(file);
 			foreach (int sheet in new int[] { 1, 2 })
 			{
-				Assert.Equal("All Time", cells[sheet + ":0,1"]);
-				Assert.Equal("Mexico", cells[sheet + ":2,3"]);
-				Assert.Equal("1829", cells[sheet + ":3,1"]);
-				Assert.Equal("115", cells[sheet + ":4,2"]);
+				Assert.Equal("All Geography", cells[sheet + ":0,1"]);
+				Assert.Equal("2005", cells[sheet + ":2,2"]);
+				Assert.Equal("1424", cells[sheet + ":3,1"]);
+				Assert.Equal("156", cells[sheet + ":4,2"]);
 			}
 		}
 
@@ -105,9 +105,9 @@ namespace Ixnetra.News.Export.Tests
 			Assert.Contains("<x:Name>Sales</x:Name><x:WorksheetSource HRef=\"web_Files/sheet001.htm\"/>", main);
 			Assert.Contains("<x:Name>Sales_1</x:Name><x:WorksheetSource HRef=\"web_Files/sheet002.htm\"/>", main);
 			string sheet = File.ReadAllText(Path.Combine(fx.Work, "web_Files", "sheet002.htm"));
-			Assert.Contains(">All Time</td>", sheet);
-			Assert.Contains("<td class=\"xlHeader\" >Mexico</td>", sheet);
-			Assert.Contains("<td class=\"xlNumber\"  x:num=\"1177\">1177</td>", sheet);
+			Assert.Contains(">All Geography</td>", sheet);
+			Assert.Contains("<td class=\"xlHeader\" >2005</td>", sheet);
+			Assert.Contains("<td class=\"xlNumber\"  x:num=\"1582\">1582</td>", sheet);
 			Assert.Contains("<a href=\"sheet002.htm\" target=\"frSheet\">Sales_1</a>", File.ReadAllText(Path.Combine(fx.Work, "web_Files", "tabstrip.htm")));
 			Assert.Contains("<o:File HRef=\"sheet002.htm\"/>", File.ReadAllText(Path.Combine(fx.Work, "web_Files", "filelist.xml")));
 			Assert.True(File.Exists(Path.Combine(fx.Work, "web_Files", "stylesheet.css")));
