@@ -3040,9 +3040,9 @@ namespace Ixnetra.News.Editor {
 
 		public string GetCurrentScript()
 		{
-			if (Ixnetra.News.Scripting.Console.Current == null)
+			if (this.host == null)
 				return "";
-			return Ixnetra.News.Scripting.Console.Current.Script;
+			return this.host.Console.Script;
 		}
 
 		public void SetCurrentScript(string script)

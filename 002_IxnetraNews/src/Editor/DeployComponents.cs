@@ -115,7 +115,7 @@ namespace Ixnetra.News.Editor
     public static string GetPath()
     {
       string path = Assembly.GetExecutingAssembly().Location;
-      return path.Substring(0, path.LastIndexOf("\\"));
+      return Path.GetDirectoryName(path);
     }
 
     public static bool InstallModule(Ixnetra.News.Modules.IModule mod)

@@ -801,7 +801,7 @@ namespace Ixnetra.News.UI.Controls
                             // back to avoid skipping the next one. Once an axis is filled, later
                             // dimensions of the same type stay in filters and are stepped over the
                             // same way.
-                            n--;
+                            if (!this.FilterDimensionSelections.Contains(ds)) n--;
                             break;
 
                         case (int) Ixnetra.News.Olap.Helper.DimensionTypeEnum.Accounts:
@@ -809,7 +809,7 @@ namespace Ixnetra.News.UI.Controls
                             {
                                 AddDimensionToRows(ds, false);
                             }
-                            n--;
+                            if (!this.FilterDimensionSelections.Contains(ds)) n--;
                             break;
                     }
 

@@ -390,7 +390,7 @@ Namespace UI.Controls.Grid
         Public Sub InvokeMouseLeave(ByVal e As EventArgs)
             Dim view As GridView = ActiveView()
             If Not view Is Nothing Then view.CellsContainerToolTipText = String.Empty
-            If m_Grid.HyperLinkCells AndAlso m_Grid.m_CellHyperLinked Is Me Then m_Grid.CellHyperLinked = Nothing
+            If Not m_Grid Is Nothing AndAlso m_Grid.HyperLinkCells AndAlso m_Grid.m_CellHyperLinked Is Me Then m_Grid.CellHyperLinked = Nothing
         End Sub
 
         ''' <summary>
