@@ -2074,6 +2074,16 @@ namespace Ixnetra.News.Editor {
 						else
 							this.ActiveViewPort.ResetActions();
 						break;
+					case "cmdCreateTextbox":
+						if (e.Button.Pushed)
+						{
+							this.ActiveViewPort.ResetActions();
+							e.Button.Pushed = true;
+							this.ActiveViewPort.StartCreate(typeof(Ixnetra.News.UI.Controls.Textbox));
+						}
+						else
+							this.ActiveViewPort.ResetActions();
+						break;
 					case "cmdBorrar":
 						this.ActiveViewPort.ResetActions();
 						this.ActiveViewPort.Content.ActiveSelection.Delete();

@@ -837,7 +837,7 @@ namespace Ixnetra.News.Editor
             // The bar colours are copied into a new dictionary, so edits in the picker do not
             // change _formatDefault until SaveValues assigns them back.
             System.Collections.Specialized.ListDictionary logos = new System.Collections.Specialized.ListDictionary();
-            foreach (object k in _formatDefault.BarColors)
+            foreach (object k in _formatDefault.BarColors.Keys)
             {
                 logos.Add(k, _formatDefault.BarColors[k]);
             }

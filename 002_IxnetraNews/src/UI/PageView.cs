@@ -148,8 +148,9 @@ namespace Ixnetra.News.UI
 		{
 			base.OnPaint(e);
 			// The border and shadow are drawn only in PageLayout mode; in other view styles only
-			// the base painting happens.
-			if (ReportView._ViewStyle == ViewStyleEnum.PageLayout)
+			// the base painting happens. Mono may still paint a view its report view has just
+			// removed (no longer in a ReportView), which Windows parks unpainted.
+			if (ReportView != null && ReportView._ViewStyle == ViewStyleEnum.PageLayout)
 			{
 				Pen pen = new Pen(Color.Black);
 				// The outline is 3 pixels smaller than the control, which leaves a 2-pixel strip
@@ -432,6 +433,9 @@ namespace Ixnetra.News.UI
 			System.Windows.Forms.TabPage NewPage = new TabPage(Title);
 			NewPage.BackColor = Paleta.BlancoFondo;
 			NewPage.ToolTipText = ToolTip;
+			// The page gets its window before the view goes in: Mono moves a view whose window exists
+			// only into a parent whose window exists (else the view stays off screen).
+			NewPage.CreateControl();
 			NewPage.Controls.Add(ControlView);
 
 			// Y ajustamos las medidas y posición

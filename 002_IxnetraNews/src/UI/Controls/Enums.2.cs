@@ -38,7 +38,8 @@ namespace Ixnetra.News.UI.Controls
 	public delegate void ItemHandlerEdit(object sender, int ListIndex, string NewText);
 
 	/// <summary>
-	/// Custom is zero, so a default Layout value is Custom; the others equal their count.
+	/// Custom is zero, so a default Layout value is Custom; the others equal their count. None is
+	/// Custom: a free-form report is not rearranged.
 	/// </summary>
 	public enum Layout
 	{
@@ -46,7 +47,7 @@ namespace Ixnetra.News.UI.Controls
 		Two		= 2,
 		Four	= 4,
 		Custom	= 0,
-		None	= -1
+		None	= Custom
 	}
 
 	public enum LineTypes

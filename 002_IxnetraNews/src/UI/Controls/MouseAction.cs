@@ -103,10 +103,11 @@ namespace Ixnetra.News.UI.Controls
 				}
 			}
 
+			// the finished action stays the view's active one, as None: selection frames read it
+			// whenever the view changes
 			this.Type = MouseActionTypeEnum.None;
 			foreach (SelectionView sview in View.SelectionViews)
 				sview.Changing();
-			View.ActiveMouseAction = null;
 
 			if (created != null)
 			{

@@ -910,8 +910,9 @@ namespace Ixnetra.News.UI.Controls {
         private void dummyFocus_MouseDown(object sender, MouseEventArgs e) {
             if (this.ActionCreating) {
                 // A creation drag starts only when the cursor had been switched to a cross, which
-                // happens over a page. In every case the create mode ends after this click.
-                if (Cursor.Current == Cursors.Cross) {
+                // happens over a page. In every case the create mode ends after this click. (The
+                // button's own cursor: Mono's Cursor.Current does not follow a control's cursor.)
+                if (this.dummyFocus.Cursor == Cursors.Cross) {
                     MouseAction act = new MouseAction(MouseActionTypeEnum.Create);
                     act.StartPoint = this.dummyFocus.PointToScreen(new Point(e.X, e.Y));
                     act.Corner = MouseActionCornerEnum.BottomRight;
@@ -1610,7 +1611,7 @@ namespace Ixnetra.News.UI.Controls {
 				EnableWindow(this.Application.Handle.ToInt32(), 1);
 		}
 
-        public MouseAction ActiveMouseAction;
+        public MouseAction ActiveMouseAction = new MouseAction(MouseActionTypeEnum.None);
         private RadioButton dummyFocus;
         private Panel Workspace;
         private Panel panel1;

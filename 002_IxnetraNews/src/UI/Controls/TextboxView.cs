@@ -20,6 +20,9 @@ namespace Ixnetra.News.UI.Controls
         public TextboxView(BaseControl Control): base(Control)
         {
             InitializeComponent();
+            // The base constructor already made the window (CreateGraphics), and Mono raises no
+            // Load for a control whose window exists before it is shown: the content is loaded here.
+            TextboxView_Load(this, EventArgs.Empty);
         }
 
         /// <summary>

@@ -55,6 +55,6 @@ namespace Ixnetra.News.Olap.Helper
         NoCubeMembers,
         News_CubesDimension,
         Accounts,
-        Time = TimeDimension
+        Time
     }
 }

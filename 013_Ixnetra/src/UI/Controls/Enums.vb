@@ -23,34 +23,38 @@ Public Enum LayoutPosition
 End Enum
 
 ''' <summary>
-''' What a format applies to. The members are flags, so a control reports several at once.
+''' What a format applies to. The members are flags, so a control reports several at once. The
+''' controls report their items under one name and the format panel offers them under another:
+''' a pivot's Whole, Rows, Columns, Members and Values are the panel's All, RowHeader, ColumnHeader,
+''' Selection and Content; a chart's Scale and ValueInBars its Axis and Reference, its series (bars,
+''' or slices of a pie) SeriesIn and Slices.
 ''' </summary>
 <Flags()> _
 Public Enum FormattableItemsEnum
     None = 0
     [Nothing] = None
     All = &H1
-    Whole = &H2
-    Rows = &H4
-    Columns = &H8
-    Members = &H10
-    Values = &H20
+    Whole = All
     RowHeader = &H40
+    Rows = RowHeader
     ColumnHeader = &H80
+    Columns = ColumnHeader
     Selection = &H100
+    Members = Selection
     Content = &H200
+    Values = Content
     ContentElements = &H400
     Axis = &H800
+    Scale = Axis
     Reference = &H1000
+    ValueInBars = Reference
     Title = &H2000
-    TitleSeries = &H4000
     SeriesIn = &H8000
-    NumberMethod = &H10000
-    ValueInBars = &H20000
-    Scale = &H40000
-    Bars = &H80000
+    TitleSeries = SeriesIn
+    Bars = SeriesIn
     Lines = &H100000
     Slices = &H200000
+    NumberMethod = Slices
 End Enum
 
 ''' <summary>
