@@ -85,7 +85,7 @@ namespace Ixnetra.News.Client.Tests
 				{
 					MatchCubes row = EditorOnService.Field<Panel>((frmMatchCubes)f, "panCubes").Controls.Cast<MatchCubes>().Single();
 					ComboBox cubes = EditorOnService.Field<ComboBox>(row, "cmbCubeList");
-					offered = cubes.Items.Cast<string>().Skip(1).ToArray();
+					offered = cubes.Items.Cast<string>().Skip(1).Where(c => c.StartsWith(EditorOnService.ServerName + "/")).ToArray(); // other servers may be stored too
 					row.SetSelectedIndex(cubes.Items.IndexOf(Sales));
 					EditorOnService.Click(f, "btnOK");
 					return true;
