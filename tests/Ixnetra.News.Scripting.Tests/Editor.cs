@@ -118,6 +118,7 @@ namespace Ixnetra.News.Scripting.Tests
 			string[] run = Run("User '%server%/Foodmart/Sales' alice pw\n"
 				+ "Explore '%server%/Foodmart/Sales'\n"
 				+ "Add Rows [Time]\n"
+				+ "Add Columns [Geography]\n"
 				+ "Remove Dimension [Measures]\n"
 				+ "SaveAs '%folder%Sales by year' /Y\n");
 			if (run[1] != "") throw new Exception(run[1]);

@@ -198,8 +198,8 @@ namespace Ixnetra.News.Scripting.Tests
 			Assert.Equal("", run[1]);
 			Assert.Equal("no", allowSave);
 			Assert.Equal("yes", editor.On(() => editor.Control.AllowSave));
-			// budget (USA, all years) 500 + 950; merged with sales: 904 + 500, 925 + 950
-			Assert.Equal("925\r\n2005 USA\r\n1450\r\n904\r\n1404 1875\r\n", run[0]);
+			// budget 2004 (the explored view's first column, all geography) 500 + 300 + 150; merged with sales: 904 + 500, 925 + 950
+			Assert.Equal("925\r\n2005 USA\r\n950\r\n904\r\n1404 1875\r\n", run[0]);
 		}
 
 		[Fact]
