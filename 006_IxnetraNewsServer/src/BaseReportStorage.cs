@@ -66,7 +66,8 @@ namespace Ixnetra.News.Server
 		internal bool baseExistsFolder(string path)
 		{
 			Folder folder=null;
-			folder=this.baseGetFolder(path, true);
+			try { folder=this.baseGetFolder(path, false); }
+			catch (System.IO.FileNotFoundException) { return false; }
 			if (folder == null)
 				return false;
 			return true;
@@ -471,6 +472,7 @@ namespace Ixnetra.News.Server
 		internal void baseCopyReport(string path, string name, string newpath, string newname)
 		{
 			Report report=this.baseGetReport(path, name);
+			report.Name=newname;
 			this.baseCopyReport(report, newpath);
 		}
 		
@@ -482,12 +484,14 @@ namespace Ixnetra.News.Server
 			if (report.Parent == folder.id)
 				throw new Exception("Report cannot copy into itself");
 			
-			// The passed object itself gets a new id and is saved as new; its ChildId is
-			// unchanged, so the copy points at the same content row.
+			// The passed object itself gets a new id and is saved as new, with a copy of its
+			// content under a new id, so deleting either leaves the other whole.
+			ReportContent content=this.baseGetReportContent(report);
+			content.id=Guid.NewGuid();
+			BaseManager.setNew(content, true);
 			report.id=Guid.NewGuid();
-			report.Parent=folder.id;
 			BaseManager.setNew(report, true);
-			this.baseSaveReport(report);
+			this.baseSaveReport(report, content, folder.id);
 		
 		}
 		

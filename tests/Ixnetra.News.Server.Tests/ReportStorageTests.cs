@@ -90,9 +90,12 @@ namespace Ixnetra.News.Server.Tests
 			service.Go(storage + ".MoveReport", a, "Final", b);
 			Assert.Empty(Reports(storage, a));
 			Assert.Equal(new[] { "Final" }, Reports(storage, b));
-			service.Go(storage + ".CopyReport", b, "Final", a, "Final");
-			Assert.Equal(new[] { "Final" }, Reports(storage, a));
-			Assert.Equal(new byte[] { 1, 2, 3 }, ((ReportContent)service.Go(storage + ".GetReportContent", a, "Final")).Blob);
+			// the copy takes the new name and its own content: deleting it leaves the original whole
+			service.Go(storage + ".CopyReport", b, "Final", a, "Copy");
+			Assert.Equal(new[] { "Copy" }, Reports(storage, a));
+			Assert.Equal(new byte[] { 1, 2, 3 }, ((ReportContent)service.Go(storage + ".GetReportContent", a, "Copy")).Blob);
+			service.Go(storage + ".DeleteReport", a, "Copy");
+			Assert.Equal(new byte[] { 1, 2, 3 }, ((ReportContent)service.Go(storage + ".GetReportContent", b, "Final")).Blob);
 			Folder folderB = (Folder)service.Go(storage + ".GetFolder", b);
 			service.Go(storage + ".DeleteReport", folderB, "Final");
 			Assert.Empty(Reports(storage, b));
@@ -121,6 +124,9 @@ namespace Ixnetra.News.Server.Tests
 			service.Go(storage + ".DeleteFolder", b);
 			Assert.Equal(new[] { "C" }, Folders(storage, top));
 			Assert.Throws<FileNotFoundException>(() => service.Go(storage + ".GetFolder", b + "/C"));
+			// asking for a missing folder creates nothing
+			Assert.False((bool)service.Go(storage + ".ExistsFolder", top + "/Missing"));
+			Assert.Equal(new[] { "C" }, Folders(storage, top));
 		}
 	}
 }

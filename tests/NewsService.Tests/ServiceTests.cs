@@ -60,6 +60,18 @@ namespace NewsService.Tests
 				Assert.DoesNotContain((Report[])Rules.Call("SystemReportStorage.GetReports", "/"), x => x.Name == r.Name);
 
 				Assert.ThrowsAny<Exception>(() => Rules.Call("SystemOptions.GetTemplate", "../secret"));
+
+				// without a local installer the download pages send the browser to the public download pages
+				foreach (string page in new[] { "DownloadFramework.aspx", "DownloadIE.aspx" })
+				{
+					HttpWebRequest request = (HttpWebRequest)WebRequest.Create("http://127.0.0.1:" + port + "/" + page);
+					request.AllowAutoRedirect = false;
+					using (HttpWebResponse response = (HttpWebResponse)request.GetResponse())
+					{
+						Assert.Equal(HttpStatusCode.Found, response.StatusCode);
+						Assert.StartsWith("https://", response.Headers["Location"]);
+					}
+				}
 			}
 			finally
 			{
