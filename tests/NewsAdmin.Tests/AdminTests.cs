@@ -50,6 +50,9 @@ namespace NewsAdmin.Tests
 			browser.Get("Default.aspx");
 			// the licence stand-in reports no licence: 0 connections and an empty expiry (a trial)
 			Assert.Equal(Tx.Get("LBL_LICENSES_INFO_TRIAL").Replace("%1", "0").Replace("%2", ""), browser.Text("lblLicenseInfo"));
+			// the site template's footer and the links by their labels
+			Assert.Contains(Tx.Get("LBL_COPYRIGHT_FOOTER"), browser.Html);
+			Assert.Contains(">" + Tx.Get("LBL_MANAGE_SERVERS") + "</a>", browser.Html);
 			browser.Get("Servers_Edit.aspx?Server=");
 			Assert.Contains("<option selected=\"selected\" value=\"MS Analysis Services\">", browser.Html);
 		}
