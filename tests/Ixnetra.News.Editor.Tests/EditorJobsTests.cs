@@ -104,14 +104,22 @@ namespace Ixnetra.News.Editor.Tests
 				SavedReport saved = (SavedReport)Rules.Call("SystemReportStorage.GetReport", "/" + Folder, name);
 				s.Click("cmdGuardar");
 				Assert.Equal(saved.id, ((SavedReport)Rules.Call("SystemReportStorage.GetReport", "/" + Folder, name)).id);
-
-				string atRoot = NewName();
-				s.Click("cmdNuevo");
-				s.Answer(atRoot, "Common");
-				s.Click("cmdGuardarComo");
-				Assert.Equal("Common/" + atRoot, s.Control.Report);
-				Rules.Call("SystemReportStorage.DeleteReport", (SavedReport)Rules.Call("SystemReportStorage.GetReport", "/", atRoot));
 				Assert.Empty(s.Unexpected);
+			}
+		}
+
+		[Fact]
+		public void Save_as_takes_no_report_at_the_top_of_common()
+		{
+			using (Session s = new Session(service))
+			{
+				string atTop = NewName();
+				s.Click("cmdNuevo");
+				s.Answer(atTop, "Common");
+				s.Click("cmdGuardarComo");
+
+				Assert.StartsWith(Tx.Get("LBL_UNTITLED", ""), s.Control.Report);
+				Assert.False((bool)Rules.Call("SystemReportStorage.ExistsReport", "/", atTop));
 			}
 		}
 
@@ -159,6 +167,24 @@ namespace Ixnetra.News.Editor.Tests
 				s.Answer(name, "Common", Folder);
 				Session.Invoke(home, "Boton_Clicked", Session.Field(home, "boton2"));
 				Assert.Equal("Common/" + Folder + "/" + name, s.Control.Report);
+			}
+		}
+
+		[Fact]
+		public void The_home_panel_lists_no_deleted_report()
+		{
+			using (Session s = new Session(service))
+			{
+				SaveNew(s);
+				s.Click("cmdNuevo");
+				SavedReport[] deleted = (SavedReport[])Rules.Call("SystemReportStorage.GetReports", service.TestFolder);
+				foreach (SavedReport r in deleted)
+					s.App.cmdFile.Delete("Common/" + Folder + "/" + r.Name);
+				s.Click("cmdNuevo");
+
+				panHome home = s.App.panHome;
+				LinkLabel[] listed = ((LinkLabel[])Session.Field(home, "RecientesLabels")).Concat((LinkLabel[])Session.Field(home, "TopLabels")).Where(l => l.Visible).ToArray();
+				Assert.DoesNotContain(listed, l => deleted.Any(r => r.Name == l.Text));
 			}
 		}
 

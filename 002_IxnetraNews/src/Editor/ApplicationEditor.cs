@@ -1824,21 +1824,22 @@ namespace Ixnetra.News.Editor {
 
 		#region Home
 		/// <summary>
-		/// Fills at most four recent and four top reports into the home panel. It then disables the
-		/// panels and the toolbar until a report is chosen.
+		/// Fills at most four recent and four top reports into the home panel, the slots past the
+		/// returned ones emptied (from the last, so an empty list ends on the first slot's "no
+		/// reports" text). It then disables the panels and the toolbar until a report is chosen.
 		/// </summary>
 		internal void ShowHome()
 		{
 			Ixnetra.News.Entities.Report[] history;
 			history = (Ixnetra.News.Entities.Report[])Rules.Call("UserOptions.GetRecent", 0, 4);
-			for (int w1 = 0; w1 < history.Length; w1++)
+			for (int w1 = 3; w1 >= 0; w1--)
 			{
-				panHome.SetRecent(w1, history[w1]);
+				panHome.SetRecent(w1, w1 < history.Length ? history[w1] : null);
 			}
 			history = (Ixnetra.News.Entities.Report[])Rules.Call("SystemOptions.GetTop", 0, 4);
-			for (int t1 = 0; t1 < history.Length; t1++)
+			for (int t1 = 3; t1 >= 0; t1--)
 			{
-				panHome.SetTop(t1, history[t1]);
+				panHome.SetTop(t1, t1 < history.Length ? history[t1] : null);
 			}
 
 			panPreContainer.Controls.Clear();

@@ -280,7 +280,8 @@ namespace Ixnetra.News.Editor
 
 		/// <summary>
 		/// Open takes a report listed in the selected folder; save takes any non-empty name in a
-		/// folder of a side the user may write.
+		/// folder of a side the user may write, below the top of Common (a report's full name needs
+		/// a folder there).
 		/// </summary>
 		private void btnOK_Click(object sender, EventArgs e)
 		{
@@ -288,6 +289,8 @@ namespace Ixnetra.News.Editor
 				return;
 			if (_save)
 			{
+				if (_selected.Parent == null && !FolderIsPersonal)
+					return;
 				Permissions permissions = (_application.UserSettings != null) ? _application.UserSettings.Permissions : null;
 				if (permissions != null && !(FolderIsPersonal ? permissions.CanWritePersonalReports : permissions.CanWriteCommonReports))
 				{
