@@ -40,6 +40,7 @@ namespace Ixnetra.News.Client.Tests
 		[InlineData("2 * 3 ^ 2", 18)]
 		[InlineData("10 - 4 - 3", 3)]
 		[InlineData("8 / 4 / 2", 1)]
+		[InlineData("2 / 4 * 10", 5)]
 		[InlineData("-2 * 3", -6)]
 		[InlineData("2 - -3", 5)]
 		[InlineData("1 + 2 > 2", 1)]
@@ -89,9 +90,10 @@ namespace Ixnetra.News.Client.Tests
 			Assert.Equal(1m, Eval("IsZero(2 - 2)"));
 			Assert.Equal(0m, Eval("False()"));
 			Assert.Equal(1m, Eval("True()"));
-			// If returns its second argument when the condition is false (or missing), else its third
-			Assert.Equal(20m, Eval("If(1 > 2, 20, 30)"));
-			Assert.Equal(30m, Eval("If(2 > 1, 20, 30)"));
+			// If returns its third argument when the condition is false or missing, else its second
+			Assert.Equal(30m, Eval("If(1 > 2, 20, 30)"));
+			Assert.Equal(20m, Eval("If(2 > 1, 20, 30)"));
+			Assert.Equal(30m, Eval("If(Count(), 20, 30)"));
 		}
 
 		[Fact]

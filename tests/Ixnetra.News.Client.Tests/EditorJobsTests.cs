@@ -99,7 +99,7 @@ namespace Ixnetra.News.Client.Tests
 			Assert.Equal(new[] { decimal.Round(1424m / 156, 6), decimal.Round(1582m / 156, 6) }, Row("Price"));
 			Assert.Equal(new[] { decimal.Round((decimal)(634 * Math.Sqrt(2)), 6), decimal.Round((decimal)(713 * Math.Sqrt(2)), 6) }, Row("Spread"));
 			Assert.Equal(new[] { decimal.Round(156m / 1424 * 100, 6), decimal.Round(156m / 1582 * 100, 6) }, Row("Units %"));
-			Assert.Equal(new[] { 1m, 2m }, Row("Big year"));
+			Assert.Equal(new[] { 2m, 1m }, Row("Big year"));
 			Assert.Equal(new[] { 12.49m, 12.49m }, Row("Root"));
 			Assert.Equal(new[] { 1424m, 1424m }, Row("Sales 2004"));
 

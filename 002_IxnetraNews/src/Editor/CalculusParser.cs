@@ -246,6 +246,13 @@ namespace Ixnetra.News.Editor
 					string aux = tempFormula.Clone().ToString();
 					aux = KillContent(aux, 0, Direction.LeftToRight, "[", "]");
 					i = aux.IndexOf(Catalog.Operators[j]);
+					// Operators of equal precedence are taken left to right: the leftmost of them first.
+					for (int k = j + 1; (i != -1) && (k < Catalog.Operators.Length) && (Catalog.GetFunctionByOperator(Catalog.Operators[k]).Precedence == Catalog.GetFunctionByOperator(Catalog.Operators[j]).Precedence); k++)
+						if ((aux.IndexOf(Catalog.Operators[k]) != -1) && (aux.IndexOf(Catalog.Operators[k]) < i))
+						{
+							i = aux.IndexOf(Catalog.Operators[k]);
+							j = k;
+						}
 					if ((i != -1) && (i != tempFormula.Length)) 
 					{
 							// Finds the operands next to the operator: the left one ends at the

@@ -44,9 +44,9 @@ namespace Ixnetra.News.Olap.Helper.Functions
 		{
 			//if vacio o es falso
 			if (Arguments[0]==null || Arguments[0].Value==0)
-				return Arguments[1];
-			else //si no es un valor
 				return Arguments[2];
+			else //si no es un valor
+				return Arguments[1];
 		}
 
 		public override FunctionCategory Category() { return FunctionCategory.Logical; }
