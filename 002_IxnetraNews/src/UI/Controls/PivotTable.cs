@@ -1379,7 +1379,16 @@ namespace Ixnetra.News.UI.Controls
                     Axe.Resizer.DEFAULT_WIDTH);
 
                 if (Axe.Direction == FillDirection.COLUMNS)
+                {
                     this.gridContent.AutoSizeColumns(Axe.Resizer.DEFAULT_WIDTH);
+                    // A column takes the wider of its header and its values in both grids, so they stay aligned.
+                    for (int i = 0; i < this.gridContent.Cols && i < Axe.gridHeader.Cols; i++)
+                    {
+                        int w = Math.Max(this.gridContent.GetColWidth(i), Axe.gridHeader.GetColWidth(i));
+                        Axe.gridHeader.SetColWidth(i, w);
+                        this.gridContent.SetColWidth(i, w);
+                    }
+                }
                 else
                     this.gridContent.AutoSizeRows(Axe.Resizer.DEFAULT_HEIGHT);                
             }

@@ -515,13 +515,13 @@ Namespace UI.Controls.Grid
             Dim above As Boolean = Not t.AboveValueIsNull AndAlso _
                 (v > t.AboveValue OrElse (v = t.AboveValue AndAlso t.AboveSelection = TrafficSelectionOptions.IncludeValue))
             If below Then
-                If Not t.BelowTextColorIsNull Then p_ForeColor = t.BelowTextColor
+                If Not t.BelowTextColorIsNull AndAlso Not t.BelowTextColor.IsEmpty Then p_ForeColor = t.BelowTextColor
                 If Not t.BelowBackColorIsNull Then p_BackColor = t.BelowBackColor
             ElseIf above Then
-                If Not t.AboveTextColorIsNull Then p_ForeColor = t.AboveTextColor
+                If Not t.AboveTextColorIsNull AndAlso Not t.AboveTextColor.IsEmpty Then p_ForeColor = t.AboveTextColor
                 If Not t.AboveBackColorIsNull Then p_BackColor = t.AboveBackColor
             Else
-                If Not t.BetweenTextColorIsNull Then p_ForeColor = t.BetweenTextColor
+                If Not t.BetweenTextColorIsNull AndAlso Not t.BetweenTextColor.IsEmpty Then p_ForeColor = t.BetweenTextColor
                 If Not t.BetweenBackColorIsNull Then p_BackColor = t.BetweenBackColor
             End If
         End Sub
