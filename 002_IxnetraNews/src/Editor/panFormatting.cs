@@ -128,12 +128,12 @@ namespace Ixnetra.News.Editor
 		{
 			Accept (Formats, fie);
 			// Display reloads the form, so the selected tab and apply-to choice are saved here and
-			// restored after it.
+			// restored after it. The choice is kept by its item: a new chart type can offer fewer items.
 			int tabindex = frmFormat1.tabControl1.SelectedIndex;
-			int indexcombo = frmFormat1.cmbApplyTo.SelectedIndex;
+			object itemcombo = frmFormat1.cmbApplyTo.SelectedItem;
 			Display (true);
 			frmFormat1.tabControl1.SelectedIndex = tabindex;
-			frmFormat1.cmbApplyTo.SelectedIndex = indexcombo;
+			frmFormat1.cmbApplyTo.SelectedItem = itemcombo;
 
 		}
 	}
