@@ -204,7 +204,8 @@ namespace Ixnetra.News.UI.Controls
             Int32 startsAt = 0;
             // e is dereferenced here, so the parameterless overload that passes null would throw;
             // only the MouseMove path is usable.
-            startsAt = Manager.Parser.GetStartingWordIndex(richTextBox1.GetCharIndexFromPosition(new Point(e.X, e.Y)));
+            // Mono answers one past the last character for a point beyond the text (Windows: the last one).
+            startsAt = Manager.Parser.GetStartingWordIndex(Math.Min(richTextBox1.GetCharIndexFromPosition(new Point(e.X, e.Y)), richTextBox1.Text.Length - 1));
             Int32 endsAt = Manager.Parser.GetEndingWordIndex(startsAt);
 
             Int32 lines = 0;
