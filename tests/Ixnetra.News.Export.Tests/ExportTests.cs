@@ -4,6 +4,7 @@ using System.Drawing;
 using System.Drawing.Printing;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Threading;
@@ -143,8 +144,8 @@ namespace Ixnetra.News.Export.Tests
 			Assert.Contains("/MediaBox [0 0 595 840]", pdf);
 		}
 
-		[Fact]
-		public void Print_preview_shows_the_page_with_the_table_and_the_chart()
+		/// <summary>The pages of the editor's print preview, as its preview dialog draws them.</summary>
+		PreviewPageInfo[] Preview()
 		{
 			PreviewPageInfo[] pages = null;
 			fx.Ui(() =>
@@ -160,13 +161,11 @@ namespace Ixnetra.News.Export.Tests
 				});
 				fx.Editor.cmdFile.PrintPreview();
 			});
-
-			Assert.Single(pages);
-			Assert.True(BluePixels(pages[0].Image) > 1000);
+			return pages;
 		}
 
-		[Fact]
-		public void Print_to_the_pdf_printer_writes_the_page()
+		/// <summary>Prints through the print dialog and returns the PDF that CUPS-PDF writes to ~/PDF.</summary>
+		string Print()
 		{
 			DateTime start = DateTime.Now.AddSeconds(-1);
 			fx.Ui(() =>
@@ -174,8 +173,6 @@ namespace Ixnetra.News.Export.Tests
 				EditorFixture.WhenOpen("Print", f => f.AcceptButton.PerformClick());
 				fx.Editor.cmdFile.Print();
 			});
-
-			// CUPS-PDF writes the job to ~/PDF
 			string pdf = null;
 			for (int i = 0; pdf == null && i < 120; i++, Thread.Sleep(500))
 				foreach (string printed in Directory.Exists(fx.PrinterFolder) ? Directory.GetFiles(fx.PrinterFolder, "*.pdf") : new string[0])
@@ -184,9 +181,53 @@ namespace Ixnetra.News.Export.Tests
 						pdf = File.ReadAllText(printed, Encoding.GetEncoding(28591));
 						File.Delete(printed);
 					}
+			return pdf;
+		}
+
+		[Fact]
+		public void Print_preview_shows_the_page_with_the_table_and_the_chart()
+		{
+			PreviewPageInfo[] pages = Preview();
+
+			Assert.Single(pages);
+			Assert.True(BluePixels(pages[0].Image) > 1000);
+		}
+
+		[Fact]
+		public void Print_to_the_pdf_printer_writes_the_page()
+		{
+			string pdf = Print();
 			Assert.NotNull(pdf);
 			Assert.StartsWith("%PDF-", pdf);
 			Assert.Matches("/Subtype\\s*/Image", pdf);
+		}
+
+		/// <summary>Chooses the orientation (its option's name) in the page setup of the Printing panel and applies it.</summary>
+		void PageSetup(string option)
+		{
+			fx.Ui(() =>
+			{
+				object editor = fx.Editor;
+				Func<object, string, object> field = (o, name) => o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
+				fx.Editor.SelectPanelButton((dynamic)Enum.Parse(editor.GetType().GetNestedType("PanelButton"), "Printing"));
+				object frm = field(field(editor, "panPrinting"), "frmPageSetup1");
+				((RadioButton)field(frm, option)).Checked = true;
+				frm.GetType().GetMethod("btnApply_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(frm, new object[] { null, EventArgs.Empty });
+			});
+		}
+
+		[Fact]
+		public void A_landscape_report_prints_and_previews_on_landscape_pages()
+		{
+			PageSetup("optHorizontal");
+			try
+			{
+				Size preview = Preview()[0].Image.Size;
+				Match box = Regex.Match(Print(), "/MediaBox \\[0 0 (\\d+) (\\d+)\\]");
+				Assert.True(preview.Width > preview.Height, "preview " + preview);
+				Assert.True(int.Parse(box.Groups[1].Value) > int.Parse(box.Groups[2].Value), box.Value);
+			}
+			finally { PageSetup("optVertical"); }
 		}
 	}
 }

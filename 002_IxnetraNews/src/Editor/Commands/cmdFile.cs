@@ -504,9 +504,9 @@ namespace Ixnetra.News.Editor.Commands
 
                 }
                 pageSettings.PaperSize = ps;
-                // Orientation is set per page in p_QueryPageSettings; this is only the starting
-                // value.
-                pageSettings.Landscape = false;
+                // Orientation is set per page in p_QueryPageSettings; the job starts in the first
+                // page's (Mono's printing keeps this one for the whole job).
+                pageSettings.Landscape = (report.Pages[0].PaperOrientation == PageOrientationEnum.Landscape);
                 pageSettings.Margins = new Margins(
                     (int)(100 * Converter.UnitToInchX(report.Margins.Left)),
                     (int)(100 * Converter.UnitToInchX(report.Margins.Right)),
@@ -644,6 +644,13 @@ namespace Ixnetra.News.Editor.Commands
         {
             int currentPage = this.CurrentPage;
             e.PageSettings.Landscape = (this.Application.ActiveViewPort.Content.Pages[currentPage - 1].PaperOrientation == PageOrientationEnum.Landscape);
+            // Mono's preview makes each page of the paper size as given, whatever the orientation:
+            // a landscape page is previewed on its paper turned.
+            if (e.PageSettings.Landscape && ((PrintDocument)sender).PrintController.IsPreview)
+            {
+                e.PageSettings.Landscape = false;
+                e.PageSettings.PaperSize = new PaperSize(e.PageSettings.PaperSize.PaperName, e.PageSettings.PaperSize.Height, e.PageSettings.PaperSize.Width);
+            }
         }
         #endregion
 
