@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
+using System.Drawing;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
@@ -318,7 +319,16 @@ namespace Ixnetra.News.Client.Tests
 		[Fact]
 		public void OptionsHideEmptyRowsAndAddTheChart()
 		{
+			// Food in 2005 by country and quarter: Canada has nothing in Q1 and Q3, Mexico nothing at all
 			ExploreSalesByGeography();
+			ed.Ui(() =>
+			{
+				ed.App.cmdPivot.Add("Time", FillDirection.ROWS);
+				ed.App.cmdPivot.Add("Measures", FillDirection.COLUMNS);
+				ed.App.cmdPivot.Filter(E("[Product].[Food]"));
+				ed.App.cmdPivot.RemoveMember(E("[Time].[2004]"));
+				ed.App.cmdPivot.DrillDown(E("[Time].[2005]"));
+			});
 			bool previewOk = false;
 			ed.OnDialog = f =>
 			{
@@ -333,9 +343,36 @@ namespace Ixnetra.News.Client.Tests
 			ed.Ui(() => ((IOptionable)View).ShowOptions());
 
 			Assert.True(previewOk);
-			Assert.Equal(new[] { "USA", "Canada" }, RowHeaders());
+			Assert.Equal(new[] { "USA|Q1|60|20", "USA|Q2|33|11", "USA|Q3|150|6", "USA|Q4|100|4", "Canada|Q2|300|12", "Canada|Q4|27|9" }, Table().Skip(3));
 			Assert.Equal("Both: table chart", Shown());
 			Assert.Equal(Ixnetra.UI.Controls.LayoutPosition.Right, ed.Ui(() => Pivot.GraphPosition));
+		}
+
+		[Fact]
+		public void TheChartTakesTheSideOfTheTableChosenInTheOptions()
+		{
+			Explore();
+			string[] sides = { "top", "bottom", "left", "right" }; // as the dialog offers them
+			for (int side = 0; side < sides.Length; side++)
+			{
+				string preview = null;
+				ed.OnDialog = f =>
+				{
+					((PivotTableOptionsForm)f).chkShowGraph.Checked = true;
+					// the table stays on the left unless the chart takes that side (one part a side)
+					EditorOnService.Field<ComboBox>(f, "cmbTablePosition").SelectedIndex = side == 2 ? 3 : 2;
+					EditorOnService.Field<ComboBox>(f, "cmbGraphPosition").SelectedIndex = side;
+					preview = ChartSide(EditorOnService.Field<PivotPreview>(f, "pivotPreview1"));
+					EditorOnService.Click(f, "btnOK");
+					return true;
+				};
+				ed.Ui(() => ((IOptionable)View).ShowOptions());
+
+				Rectangle table = ed.Ui(() => EditorOnService.Field<Panel>(View, "panContenedorTabla").Bounds);
+				Rectangle chart = ed.Ui(() => EditorOnService.Field<Panel>(View, "panContenedorGrafico").Bounds);
+				Assert.Equal(sides[side], chart.Bottom <= table.Top ? "top" : chart.Top >= table.Bottom ? "bottom" : chart.Right <= table.Left ? "left" : chart.Left >= table.Right ? "right" : "over");
+				Assert.Equal(sides[side], preview);
+			}
 		}
 
 		[Fact]
@@ -440,6 +477,31 @@ namespace Ixnetra.News.Client.Tests
 		static string GridRow(GridContent grid, int row)
 		{
 			return string.Join("|", Enumerable.Range(0, grid.Cols).Select(c => grid[row, c].ValueText));
+		}
+
+		/// <summary>
+		/// The half of the options' preview the chart's letter is drawn in (the table's and the
+		/// drill's letters blanked; the lines through the middle and along the border left out).
+		/// </summary>
+		static string ChartSide(PivotPreview preview)
+		{
+			foreach (string letter in new[] { "_letterTable", "_letterGraph", "_letterDrill" })
+				typeof(PivotPreview).GetField(letter, BindingFlags.Instance | BindingFlags.NonPublic).SetValue(preview, letter == "_letterGraph" ? "G" : "");
+			using (Bitmap b = new Bitmap(preview.Width, preview.Height))
+			{
+				preview.DrawToBitmap(b, preview.ClientRectangle);
+				int w = b.Width, h = b.Height;
+				int[] ink = new int[4];
+				for (int x = 2; x < w - 2; x++)
+					for (int y = 2; y < h - 2; y++)
+						if (Math.Abs(x - w / 2) > 1 && Math.Abs(y - h / 2) > 1 && b.GetPixel(x, y).R < 128)
+						{
+							ink[y < h / 2 ? 0 : 1]++;
+							ink[x < w / 2 ? 2 : 3]++;
+						}
+				string[] sides = { "top", "bottom", "left", "right" };
+				return string.Join(" ", Enumerable.Range(0, 4).Where(i => ink[i] > 0 && ink[i ^ 1] == 0).Select(i => sides[i]));
+			}
 		}
 
 		/// <summary>The pivot's view mode and the panels its view shows.</summary>

@@ -472,6 +472,9 @@ namespace Ixnetra.News.UI.Controls
 		#endregion
 
 		#region SetPositions
+		// The splitters' width in the designer.
+		private const int SplitterThickness = 2;
+
 		/// <summary>
 		/// The side a panel at this position docks to (Center and the corners name the same sides).
 		/// </summary>
@@ -485,19 +488,14 @@ namespace Ixnetra.News.UI.Controls
 			}
 		}
 
-		private static bool Opposite(DockStyle a, DockStyle b) {
-			return (a == DockStyle.Left && b == DockStyle.Right) || (a == DockStyle.Right && b == DockStyle.Left)
-				|| (a == DockStyle.Top && b == DockStyle.Bottom) || (a == DockStyle.Bottom && b == DockStyle.Top);
-		}
-
 		/// <summary>
-		/// Docks the panels in panOrder order, each at the position of the same index: every shown
-		/// panel but the last docks to the side of its position with a splitter beside it, and the
-		/// last fills what is left; a panel at None is hidden. As in the preview, the first of three
-		/// shown panels takes its whole side, so the order does not fit (false, nothing changed) when
-		/// a later panel sits on the opposite side, or when two panels share a position. The sizes
-		/// returned, in panOrder order, keep a docked panel's current size while it leaves room for
-		/// the rest, and otherwise give it half the room left.
+		/// Docks the panels in panOrder order, each at the position of the same index: the first
+		/// shown panel fills what the others leave, and each other shown panel, in order, docks to
+		/// the side of its position with a splitter beside it, so it sits on that side of the first
+		/// (as in the preview); a panel at None is hidden. The order does not fit (false, nothing
+		/// changed) when two panels share a position. The sizes returned, in panOrder order, keep a
+		/// docked panel's current size while it leaves room for the rest, and otherwise give it half
+		/// the room left.
 		/// </summary>
 		private bool SetPositions(Ixnetra.UI.Controls.LayoutPosition Position0, Ixnetra.UI.Controls.LayoutPosition Position1, Ixnetra.UI.Controls.LayoutPosition Position2, Panel[] panOrder, out UnitX[] Widths, out UnitY[] Heights) {
 			Ixnetra.UI.Controls.LayoutPosition[] positions = { Position0, Position1, Position2 };
@@ -513,9 +511,11 @@ namespace Ixnetra.News.UI.Controls
 						return false;
 				shown.Add(i);
 			}
-			if (shown.Count == 3 && (Opposite(PositionSide(positions[(int)shown[0]]), PositionSide(positions[(int)shown[1]]))
-				|| Opposite(PositionSide(positions[(int)shown[0]]), PositionSide(positions[(int)shown[2]]))))
-				return false;
+			// The first shown panel is docked last, to fill.
+			if (shown.Count > 1) {
+				shown.Add(shown[0]);
+				shown.RemoveAt(0);
+			}
 
 			DockStyle[] docks = new DockStyle[panOrder.Length];
 			for (int k = 0; k < shown.Count; k++)
@@ -539,11 +539,11 @@ namespace Ixnetra.News.UI.Controls
 				int w = width, h = height;
 				if (docks[i] == DockStyle.Left || docks[i] == DockStyle.Right) {
 					w = (pan.Width > 0 && pan.Width < width - 20) ? pan.Width : width / 2;
-					width -= w + this.splitter1.Width;
+					width -= w + SplitterThickness;
 				}
 				else if (docks[i] == DockStyle.Top || docks[i] == DockStyle.Bottom) {
 					h = (pan.Height > 0 && pan.Height < height - 20) ? pan.Height : height / 2;
-					height -= h + this.splitter1.Width;
+					height -= h + SplitterThickness;
 				}
 				pan.Dock = docks[i];
 				pan.Visible = true;
@@ -553,6 +553,11 @@ namespace Ixnetra.News.UI.Controls
 				if (docks[i] != DockStyle.Fill && nSplitter < splitters.Length) {
 					Splitter splitter = splitters[nSplitter++];
 					splitter.Dock = docks[i];
+					// Mono's splitter keeps its size when its side changes: it gets its thickness back.
+					if (docks[i] == DockStyle.Top || docks[i] == DockStyle.Bottom)
+						splitter.Height = SplitterThickness;
+					else
+						splitter.Width = SplitterThickness;
 					splitter.Visible = true;
 					splitter.BringToFront();
 				}
