@@ -488,14 +488,20 @@ namespace Ixnetra.News.UI.Controls
 			}
 		}
 
+		private static bool Opposite(DockStyle a, DockStyle b) {
+			return (a == DockStyle.Left && b == DockStyle.Right) || (a == DockStyle.Right && b == DockStyle.Left)
+				|| (a == DockStyle.Top && b == DockStyle.Bottom) || (a == DockStyle.Bottom && b == DockStyle.Top);
+		}
+
 		/// <summary>
-		/// Docks the panels in panOrder order, each at the position of the same index: the first
-		/// shown panel fills what the others leave, and each other shown panel, in order, docks to
-		/// the side of its position with a splitter beside it, so it sits on that side of the first
-		/// (as in the preview); a panel at None is hidden. The order does not fit (false, nothing
-		/// changed) when two panels share a position. The sizes returned, in panOrder order, keep a
-		/// docked panel's current size while it leaves room for the rest, and otherwise give it half
-		/// the room left.
+		/// Docks the panels in panOrder order, each at the position of the same index: every shown
+		/// panel but the last docks to the side of its position with a splitter beside it, and the
+		/// last fills what is left (of two, as in the preview, the first fills and the second docks
+		/// on its side); a panel at None is hidden. As in the preview, the first of three
+		/// shown panels takes its whole side, so the order does not fit (false, nothing changed) when
+		/// a later panel sits on the opposite side, or when two panels share a position. The sizes
+		/// returned, in panOrder order, keep a docked panel's current size while it leaves room for
+		/// the rest, and otherwise give it half the room left.
 		/// </summary>
 		private bool SetPositions(Ixnetra.UI.Controls.LayoutPosition Position0, Ixnetra.UI.Controls.LayoutPosition Position1, Ixnetra.UI.Controls.LayoutPosition Position2, Panel[] panOrder, out UnitX[] Widths, out UnitY[] Heights) {
 			Ixnetra.UI.Controls.LayoutPosition[] positions = { Position0, Position1, Position2 };
@@ -511,11 +517,11 @@ namespace Ixnetra.News.UI.Controls
 						return false;
 				shown.Add(i);
 			}
-			// The first shown panel is docked last, to fill.
-			if (shown.Count > 1) {
-				shown.Add(shown[0]);
-				shown.RemoveAt(0);
-			}
+			if (shown.Count == 3 && (Opposite(PositionSide(positions[(int)shown[0]]), PositionSide(positions[(int)shown[1]]))
+				|| Opposite(PositionSide(positions[(int)shown[0]]), PositionSide(positions[(int)shown[2]]))))
+				return false;
+			if (shown.Count == 2)
+				shown.Reverse();
 
 			DockStyle[] docks = new DockStyle[panOrder.Length];
 			for (int k = 0; k < shown.Count; k++)

@@ -105,10 +105,9 @@ namespace Ixnetra.News.UI.Controls
 			// Cleared before layout so IsOK reads false if no ordering produces rectangles.
 			_ret= false;
 
-			// Up to six orderings are tried, as the view tries them, so that the part the others
-			// sit around (the table when shown) is the one that fills; the first ordering that
-			// yields a layout wins, and the branch then maps the placeholder digits back to the
-			// right letters.
+			// Up to six orderings are tried so that whichever element owns the anchoring position
+			// is passed as "first"; the first ordering that yields a layout wins, and the branch
+			// then maps the placeholder digits back to the right letters.
 			if(FindPositions(this.TablePosition, this.GraphPosition, this.DrillPosition, ref r, ref letras))
 			{
 				// The placeholders "1", "2" and "3" stand for the first, second and third argument
@@ -228,8 +227,7 @@ namespace Ixnetra.News.UI.Controls
 			switch (first)
 			{
 				// With first removed, a visible second or third gets the whole area alone, and
-				// when both are visible they split it in halves, third on its side of second, as the view
-				// docks them.
+				// when both are visible they split it in halves, third on its side of second.
 				case LayoutPosition.Remove:
 					if(second == LayoutPosition.Remove)
 					{
@@ -280,49 +278,101 @@ namespace Ixnetra.News.UI.Controls
 						}
 					}
 					return true;
-				// All three present: as the view docks them, second takes half of the area on its
-				// side, third half of what is left on its side, and first fills the rest.
-				default:
-					if(second == LayoutPosition.Remove || third == LayoutPosition.Remove)
+				// A three-way layout needs all three present and the other two off the opposite
+				// side; first takes the half on its side and the others stack in the other
+				// half, second on its side of third when Down (Right), else on the other.
+				case LayoutPosition.Right: 
+					if(second == LayoutPosition.Left || third==LayoutPosition.Left ||
+						second == LayoutPosition.Remove || third ==LayoutPosition.Remove)
 					{
 						return false;
 					}
-					RectangleF rest= new RectangleF(0, 0, this.Width-1, this.Height-1);
 					r= new RectangleF[3];
-					r[1]= Dock(ref rest, second);
-					r[2]= Dock(ref rest, third);
-					r[0]= rest;
+					r[0]= new Rectangle(this.Width/2, 0, this.Width/2-1, this.Height-1);
+					r[1]= new Rectangle(0, this.Height/2, this.Width/2, this.Height/2-1);
+					r[2]= new Rectangle(0, 0, this.Width/2, this.Height/2);
 					letras[0]= "1";
-					letras[1]= "2";
-					letras[2]= "3";
+					if(second==LayoutPosition.Down )
+					{
+						letras[1]= "2";
+						letras[2]= "3";
+					}
+					else
+					{
+						letras[2]= "2";
+						letras[1]= "3";
+					}
 					return true;
+				case LayoutPosition.Left:
+					if(second == LayoutPosition.Right || third == LayoutPosition.Right ||
+						second == LayoutPosition.Remove || third == LayoutPosition.Remove)
+					{
+						return false;
+					}
+					r= new RectangleF[3];
+					r[0]= new Rectangle(0, 0, this.Width/2, this.Height-1);
+					r[1]= new Rectangle(this.Width/2, this.Height/2, this.Width/2-1, this.Height/2-1);
+					r[2]= new Rectangle(this.Width/2, 0, this.Width/2-1, this.Height/2);
+					letras[0]= "1";
+					if(second==LayoutPosition.Down )
+					{
+						letras[1]= "2";
+						letras[2]= "3";
+					}
+					else
+					{
+						letras[2]= "2";
+						letras[1]= "3";
+					}
+					return true;
+				case LayoutPosition.Down:
+					if(second == LayoutPosition.Up || third==LayoutPosition.Up||
+						second == LayoutPosition.Remove || third == LayoutPosition.Remove)
+					{
+						return false;
+					}
+					r= new RectangleF[3];
+					r[0]= new Rectangle(0, this.Height/2, this.Width-1, this.Height/2-1);
+					r[1]= new Rectangle(this.Width/2, 0, this.Width/2-1, this.Height/2);
+					r[2]= new Rectangle(0, 0, this.Width/2, this.Height/2);
+					letras[0]= "1"; 
+					if(second==LayoutPosition.Right)
+					{
+						letras[1]= "2";
+						letras[2]= "3";
+					}
+					else
+					{
+						letras[2]= "2";
+						letras[1]= "3";
+					}
+					return true;
+				case LayoutPosition.Up:
+					if(second == LayoutPosition.Down || third == LayoutPosition.Down||
+						second == LayoutPosition.Remove || third == LayoutPosition.Remove)
+					{
+						return false;
+					}
+					r= new RectangleF[3];
+					r[0]= new Rectangle(0, 0, this.Width-1, this.Height/2);
+					r[1]= new Rectangle(this.Width/2, this.Height/2, this.Width/2-1, this.Height/2-1);
+					r[2]= new Rectangle(0, this.Height/2, this.Width/2, this.Height/2-1);
+					letras[0]= "1";
+					if(second==LayoutPosition.Right)
+					{
+						letras[1]= "2";
+						letras[2]= "3";
+					}
+					else
+					{
+						letras[2]= "2";
+						letras[1]= "3";
+					}
+
+					return true;
+				default:
+					return false;
 			}
-		}
-		/// <summary>
-		/// Takes the half of rest on the side given and leaves the other half in rest.
-		/// </summary>
-		private RectangleF Dock(ref RectangleF rest, LayoutPosition side)
-		{
-			RectangleF half= rest;
-			if(side == LayoutPosition.Left || side == LayoutPosition.Right)
-			{
-				half.Width= rest.Width/2;
-				rest.Width-= half.Width;
-				if(side == LayoutPosition.Right)
-					half.X= rest.Right;
-				else
-					rest.X= half.Right;
-			}
-			else
-			{
-				half.Height= rest.Height/2;
-				rest.Height-= half.Height;
-				if(side == LayoutPosition.Down)
-					half.Y= rest.Bottom;
-				else
-					rest.Y= half.Bottom;
-			}
-			return half;
 		}
 		/// <summary>
 		/// Layout depends on Width and Height, so any resize needs a full redraw.
