@@ -472,6 +472,9 @@ namespace Ixnetra.News.UI.Controls
 		#endregion
 
 		#region SetPositions
+		// The splitters' width in the designer.
+		private const int SplitterThickness = 2;
+
 		/// <summary>
 		/// The side a panel at this position docks to (Center and the corners name the same sides).
 		/// </summary>
@@ -493,7 +496,8 @@ namespace Ixnetra.News.UI.Controls
 		/// <summary>
 		/// Docks the panels in panOrder order, each at the position of the same index: every shown
 		/// panel but the last docks to the side of its position with a splitter beside it, and the
-		/// last fills what is left; a panel at None is hidden. As in the preview, the first of three
+		/// last fills what is left (of two, as in the preview, the first fills and the second docks
+		/// on its side); a panel at None is hidden. As in the preview, the first of three
 		/// shown panels takes its whole side, so the order does not fit (false, nothing changed) when
 		/// a later panel sits on the opposite side, or when two panels share a position. The sizes
 		/// returned, in panOrder order, keep a docked panel's current size while it leaves room for
@@ -516,6 +520,8 @@ namespace Ixnetra.News.UI.Controls
 			if (shown.Count == 3 && (Opposite(PositionSide(positions[(int)shown[0]]), PositionSide(positions[(int)shown[1]]))
 				|| Opposite(PositionSide(positions[(int)shown[0]]), PositionSide(positions[(int)shown[2]]))))
 				return false;
+			if (shown.Count == 2)
+				shown.Reverse();
 
 			DockStyle[] docks = new DockStyle[panOrder.Length];
 			for (int k = 0; k < shown.Count; k++)
@@ -539,11 +545,11 @@ namespace Ixnetra.News.UI.Controls
 				int w = width, h = height;
 				if (docks[i] == DockStyle.Left || docks[i] == DockStyle.Right) {
 					w = (pan.Width > 0 && pan.Width < width - 20) ? pan.Width : width / 2;
-					width -= w + this.splitter1.Width;
+					width -= w + SplitterThickness;
 				}
 				else if (docks[i] == DockStyle.Top || docks[i] == DockStyle.Bottom) {
 					h = (pan.Height > 0 && pan.Height < height - 20) ? pan.Height : height / 2;
-					height -= h + this.splitter1.Width;
+					height -= h + SplitterThickness;
 				}
 				pan.Dock = docks[i];
 				pan.Visible = true;
@@ -553,6 +559,11 @@ namespace Ixnetra.News.UI.Controls
 				if (docks[i] != DockStyle.Fill && nSplitter < splitters.Length) {
 					Splitter splitter = splitters[nSplitter++];
 					splitter.Dock = docks[i];
+					// Mono's splitter keeps its size when its side changes: it gets its thickness back.
+					if (docks[i] == DockStyle.Top || docks[i] == DockStyle.Bottom)
+						splitter.Height = SplitterThickness;
+					else
+						splitter.Width = SplitterThickness;
 					splitter.Visible = true;
 					splitter.BringToFront();
 				}

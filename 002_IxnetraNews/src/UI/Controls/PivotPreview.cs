@@ -227,7 +227,7 @@ namespace Ixnetra.News.UI.Controls
 			switch (first)
 			{
 				// With first removed, a visible second or third gets the whole area alone, and
-				// when both are visible they split it in halves along the second one's axis.
+				// when both are visible they split it in halves, third on its side of second.
 				case LayoutPosition.Remove:
 					if(second == LayoutPosition.Remove)
 					{
@@ -244,14 +244,14 @@ namespace Ixnetra.News.UI.Controls
 						return true;
 					}
 					r= new RectangleF[2];
-					if(second==LayoutPosition.Right || second ==LayoutPosition.Left)
+					if(third==LayoutPosition.Right || third ==LayoutPosition.Left)
 					{
 						// On a 200 by 100 control this gives 0..100 and 100..199 wide; the right
 						// half is one pixel narrower so its edge stays inside the border drawn at
 						// Width-1.
 						r[0]= new Rectangle(0,0,this.Width/2,this.Height);
 						r[1]= new Rectangle(this.Width/2,0,this.Width/2-1,this.Height-1);
-						if(second==LayoutPosition.Right)
+						if(third==LayoutPosition.Right)
 						{
 							letras[0]= "2";
 							letras[1]= "3";
@@ -266,7 +266,7 @@ namespace Ixnetra.News.UI.Controls
 					{
 						r[0]= new Rectangle(0,0,this.Width-1,this.Height/2);
 						r[1]= new Rectangle(0,this.Height/2,this.Width-1,this.Height/2-1);
-						if(second==LayoutPosition.Down)
+						if(third==LayoutPosition.Down)
 						{
 							letras[0]= "2";
 							letras[1]= "3";
@@ -279,8 +279,8 @@ namespace Ixnetra.News.UI.Controls
 					}
 					return true;
 				// A three-way layout needs all three present and the other two off the opposite
-				// side; first takes the full-height half and the others stack in the remaining
-				// half, ordered by Down versus any other value.
+				// side; first takes the half on its side and the others stack in the other
+				// half, second on its side of third when Down (Right), else on the other.
 				case LayoutPosition.Right: 
 					if(second == LayoutPosition.Left || third==LayoutPosition.Left ||
 						second == LayoutPosition.Remove || third ==LayoutPosition.Remove)
@@ -288,9 +288,9 @@ namespace Ixnetra.News.UI.Controls
 						return false;
 					}
 					r= new RectangleF[3];
-					r[0]= new Rectangle(0, 0, this.Width/2, this.Height-1);
-					r[1]= new Rectangle(this.Width/2, 0, this.Width/2-1, this.Height/2);
-					r[2]= new Rectangle(this.Width/2, this.Height/2, this.Width/2-1, this.Height/2-1);
+					r[0]= new Rectangle(this.Width/2, 0, this.Width/2-1, this.Height-1);
+					r[1]= new Rectangle(0, this.Height/2, this.Width/2, this.Height/2-1);
+					r[2]= new Rectangle(0, 0, this.Width/2, this.Height/2);
 					letras[0]= "1";
 					if(second==LayoutPosition.Down )
 					{
@@ -310,9 +310,9 @@ namespace Ixnetra.News.UI.Controls
 						return false;
 					}
 					r= new RectangleF[3];
-					r[0]= new Rectangle(this.Width/2, 0, this.Width/2-1, this.Height-1);
-					r[1]= new Rectangle(0, 0, this.Width/2, this.Height/2);
-					r[2]= new Rectangle(0, this.Height/2, this.Width/2, this.Height/2-1);
+					r[0]= new Rectangle(0, 0, this.Width/2, this.Height-1);
+					r[1]= new Rectangle(this.Width/2, this.Height/2, this.Width/2-1, this.Height/2-1);
+					r[2]= new Rectangle(this.Width/2, 0, this.Width/2-1, this.Height/2);
 					letras[0]= "1";
 					if(second==LayoutPosition.Down )
 					{
@@ -332,9 +332,9 @@ namespace Ixnetra.News.UI.Controls
 						return false;
 					}
 					r= new RectangleF[3];
-					r[0]= new Rectangle(0, 0, this.Width-1, this.Height/2);
-					r[1]= new Rectangle(0, this.Height/2, this.Width/2, this.Height/2-1);
-					r[2]= new Rectangle(this.Width/2, this.Height/2, this.Width/2-1, this.Height/2-1);
+					r[0]= new Rectangle(0, this.Height/2, this.Width-1, this.Height/2-1);
+					r[1]= new Rectangle(this.Width/2, 0, this.Width/2-1, this.Height/2);
+					r[2]= new Rectangle(0, 0, this.Width/2, this.Height/2);
 					letras[0]= "1"; 
 					if(second==LayoutPosition.Right)
 					{
@@ -354,9 +354,9 @@ namespace Ixnetra.News.UI.Controls
 						return false;
 					}
 					r= new RectangleF[3];
-					r[0]= new Rectangle(0, this.Height/2, this.Width-1, this.Height/2);
-					r[1]= new Rectangle(0, 0, this.Width/2, this.Height/2);
-					r[2]= new Rectangle(this.Width/2, 0, this.Width/2, this.Height/2);
+					r[0]= new Rectangle(0, 0, this.Width-1, this.Height/2);
+					r[1]= new Rectangle(this.Width/2, this.Height/2, this.Width/2-1, this.Height/2-1);
+					r[2]= new Rectangle(0, this.Height/2, this.Width/2, this.Height/2-1);
 					letras[0]= "1";
 					if(second==LayoutPosition.Right)
 					{
