@@ -4,6 +4,8 @@ set -o pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build Ixnetra.sln -nologo -v q || exit 1
+# the Windows DLL stand-in for assemblies loaded from anywhere (the downloaded client)
+stubs/win32/install.sh || exit 1
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: *//')
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 out=$(mktemp)

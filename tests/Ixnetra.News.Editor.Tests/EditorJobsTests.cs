@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using Ixnetra.News.Entities;
+using Ixnetra.News.Olap.Helper;
 using Ixnetra.News.Resources;
 using Ixnetra.News.Windows.Forms;
 using Ixnetra.Remoter;
@@ -244,6 +245,42 @@ namespace Ixnetra.News.Editor.Tests
 				Assert.Equal(service.TestFolder.id, folder.id);
 				Assert.Equal("Mixed Case", file);
 				Assert.False(personal);
+			}
+		}
+
+		[Fact]
+		public void The_downloaded_editor_filters_a_view_through_the_win32_stand_in()
+		{
+			OlapProvider provider = new OlapProvider();
+			provider.Name = "XMLA " + NewName();
+			provider.Type = "Ixnetra.News.DataProviders.XmlaConnection, Ixnetra.News.DataProviders";
+			provider.QueryGenType = "Ixnetra.News.Server.MDX.MDX, Ixnetra.News.Server.MDX";
+			provider.ConnectionTemplate = "Data Source={$SERVER};Initial Catalog={$CATALOG};User Id={$USER};Password={$PASSWORD}";
+			Rules.Call("OlapProviders.AddProvider", provider);
+			OlapServer server = new OlapServer();
+			server.Name = "Stand-in " + NewName();
+			server.Server = service.Olap;
+			server.Provider = provider.Name;
+			Rules.Call("OlapServers.AddServer", server);
+			server = ((OlapServer[])Rules.Call("OlapServers.GetServers")).Single(x => x.Name == server.Name);
+			Rules.Call("UserCredentials.SaveCredential", server.Cubes.Single(c => c.CubeName == "Sales"), "reader", "pw");
+			try
+			{
+				using (Session s = new Session(service))
+				{
+					s.App.cmdPivot.InsertView(server.Name + "/Foodmart/Sales", false);
+					// its query asks user32 (IsWindowEnabled) from the downloaded client, which carries no dllmap
+					s.App.cmdPivot.Filter(TextEncoding.Encode("[Product].[Drinks]"));
+
+					string[] table = s.App.ActiveViewPort.Content.ActivePivotTable.GetCellsToExport().Select(r => string.Join("|", r.Select(c => c == null ? "" : c.Value))).ToArray();
+					Assert.Equal(new[] { "Geography:|All Geography|Product:|Drinks", "", "|2004|2005", "Sales|750|912" }, table.Take(4));
+					Assert.Empty(s.Unexpected);
+				}
+			}
+			finally
+			{
+				Rules.Call("OlapServers.RemoveServer", server);
+				Rules.Call("OlapProviders.RemoveProvider", provider);
 			}
 		}
 

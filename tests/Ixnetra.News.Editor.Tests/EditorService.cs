@@ -26,6 +26,8 @@ namespace Ixnetra.News.Editor.Tests
 		public static readonly string[] VersionInfo = { "1.0", "ES", "0", "test" };
 		public string Address;
 		public string ClientFolder;
+		/// <summary>The OLAP stand-in started with the service (host:port).</summary>
+		public string Olap;
 		public Folder TestFolder;
 		protected string Tree;
 		/// <summary>The service's client download folder (006 Deployment reads it).</summary>
@@ -62,7 +64,7 @@ namespace Ixnetra.News.Editor.Tests
 			psi.UseShellExecute = false;
 			psi.EnvironmentVariables["NEWS_SERVICE_PORT"] = port.ToString();
 			psi.EnvironmentVariables["NEWS_SERVICE_FCGI_PORT"] = FreePort().ToString();
-			psi.EnvironmentVariables["NEWS_OLAP_PORT"] = FreePort().ToString();
+			Olap = "127.0.0.1:" + (psi.EnvironmentVariables["NEWS_OLAP_PORT"] = FreePort().ToString());
 			web = Process.Start(psi);
 			Address = "http://127.0.0.1:" + port;
 			AppSettings.SetHttpServer(Address);
