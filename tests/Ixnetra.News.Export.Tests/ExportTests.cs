@@ -41,6 +41,17 @@ namespace Ixnetra.News.Export.Tests
 			return n;
 		}
 
+		/// <summary>Pixels of text (dark ones).</summary>
+		static int DarkPixels(Image image)
+		{
+			int n = 0;
+			using (Bitmap b = new Bitmap(image))
+				for (int y = 0; y < b.Height; y++)
+					for (int x = 0; x < b.Width; x++)
+						if (b.GetPixel(x, y).GetBrightness() < 0.3) n++;
+			return n;
+		}
+
 		/// <summary>The cells of a BIFF8 workbook by "sheet:row,col" (LABEL and NUMBER records).</summary>
 		static Dictionary<string, string> XlsCells(string file)
 		{
@@ -228,6 +239,60 @@ namespace Ixnetra.News.Export.Tests
 				Assert.True(int.Parse(box.Groups[1].Value) > int.Parse(box.Groups[2].Value), box.Value);
 			}
 			finally { PageSetup("optVertical"); }
+		}
+
+		/// <summary>Inserts page 2 (after page 1, the current one) through the editor's new page dialog, in the orientation of that option.</summary>
+		dynamic InsertPage(string option)
+		{
+			dynamic page = null;
+			fx.Ui(() =>
+			{
+				fx.Editor.ActiveViewPort.CurrentPage = fx.Editor.ActiveViewPort.Content.Pages[0];
+				EditorFixture.WhenOpen("frmNewPage", f => { ((RadioButton)f.Controls.Find(option, true)[0]).Checked = true; f.AcceptButton.PerformClick(); });
+				fx.Editor.cmdInsert.InsertPage();
+				page = fx.Editor.ActiveViewPort.Content.Pages[1];
+			});
+			return page;
+		}
+
+		void RemovePage2()
+		{
+			fx.Ui(() => fx.Editor.ActiveViewPort.Content.RemovePage(2));
+		}
+
+		[Fact]
+		public void A_landscape_page_after_a_portrait_one_previews_in_its_own_orientation()
+		{
+			InsertPage("opLandscape");
+			try
+			{
+				Assert.Equal(new[] { false, true }, Preview().Select(p => p.Image.Width > p.Image.Height).ToArray());
+			}
+			finally { RemovePage2(); }
+		}
+
+		[Fact]
+		public void A_text_box_prints_its_text()
+		{
+			dynamic page = InsertPage("opPortrait");
+			try
+			{
+				fx.Ui(() =>
+				{
+					// a text box as a saved report brings it: its text, place and size (8 x 3 cm, 15 cm down)
+					Assembly client = ((object)fx.Editor).GetType().Assembly;
+					Type converter = client.GetType("Ixnetra.News.PageLayout.Converter");
+					Func<string, float, float, object> cm = (type, x, y) => Activator.CreateInstance(client.GetType("Ixnetra.News.PageLayout." + type),
+						converter.GetMethod("CmToUnitX").Invoke(null, new object[] { x }), converter.GetMethod("CmToUnitY").Invoke(null, new object[] { y }));
+					dynamic box = Activator.CreateInstance(client.GetType("Ixnetra.News.UI.Controls.Textbox"));
+					box.RTFText = @"{\rtf1\ansi\deff0{\fonttbl{\f0 Arial;}}\f0\fs40 Sales by year\par}";
+					box.Location = (dynamic)cm("PointUnit", 2, 15);
+					box.Size = (dynamic)cm("SizeUnit", 8, 3);
+					page.Controls.Add(box);
+				});
+				Assert.True(DarkPixels(Preview()[1].Image) > 50);
+			}
+			finally { RemovePage2(); }
 		}
 	}
 }

@@ -1761,6 +1761,9 @@ namespace Ixnetra.News.Editor {
 				nTitulo.Dock = DockStyle.Top;
 				lblZoom.Visible = true;
 				cmbZoom.Visible = true;
+				separatorPageLayout.Visible = true;
+				cmdSendToBack.Visible = true;
+				cmdBringToFront.Visible = true;
 
 				reportViewPageLayout.Dock = DockStyle.Fill;
 				reportViewPageLayout.Content.ActivePageViewLayout = PageViewLayout.PrintLayout;

@@ -553,6 +553,9 @@ namespace Ixnetra.News.UI.Controls
 				if (docks[i] != DockStyle.Fill && nSplitter < splitters.Length) {
 					Splitter splitter = splitters[nSplitter++];
 					splitter.Dock = docks[i];
+					// Mono's splitter keeps its old size when docked to another side (one docked
+					// at the bottom stays as tall as it was at the left): its thickness is set.
+					if (docks[i] == DockStyle.Top || docks[i] == DockStyle.Bottom) splitter.Height = 2; else splitter.Width = 2;
 					splitter.Visible = true;
 					splitter.BringToFront();
 				}

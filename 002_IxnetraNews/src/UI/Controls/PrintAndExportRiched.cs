@@ -38,7 +38,12 @@ namespace Ixnetra.News.UI.Controls
 				area.Width * g.DpiX / 1440f, area.Height * g.DpiY / 1440f);
 
 			string part = text.Substring(charFrom, charTo - charFrom);
-			using (StringFormat format = new StringFormat(StringFormat.GenericDefault))
+			// The rectangles are in the device's own coordinates, as a rich edit control prints a
+			// range on a device context: the Graphics' transform is left out while drawing. The
+			// format is a fresh one: GenericDefault is shared, and the buttons centre it.
+			System.Drawing.Drawing2D.Matrix transform = g.Transform;
+			g.ResetTransform();
+			using (StringFormat format = new StringFormat())
 			{
 				format.Trimming = StringTrimming.Word;
 				int charsFitted, linesFilled;
@@ -48,6 +53,7 @@ namespace Ixnetra.News.UI.Controls
 					using (Brush brush = new SolidBrush(_richTextBox.ForeColor))
 						g.DrawString(part.Substring(0, charsFitted), _richTextBox.Font, brush, layout, format);
 				}
+				g.Transform = transform;
 				return charFrom + charsFitted;
 			}
 		}

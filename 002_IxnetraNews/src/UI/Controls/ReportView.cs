@@ -343,6 +343,7 @@ namespace Ixnetra.News.UI.Controls {
             this.hs.Name = "hs";
             this.hs.Size = new Size(408, 16);
             this.hs.TabIndex = 5;
+            this.hs.hScroll.Scroll += new ScrollEventHandler(this.hScroll_Scroll);
             // 
             // panel1
             // 
@@ -363,6 +364,7 @@ namespace Ixnetra.News.UI.Controls {
             this.vs.Name = "vs";
             this.vs.Size = new Size(16, 288);
             this.vs.TabIndex = 7;
+            this.vs.vScroll.Scroll += new ScrollEventHandler(this.vScroll_Scroll);
             // 
             // tabContextMenu
             // 
@@ -557,6 +559,7 @@ namespace Ixnetra.News.UI.Controls {
             // from an unscrolled origin. The saved fractions above are then used to scroll back.
             this.vs.vScroll.Value = 0;
             this.hs.hScroll.Value = 0;
+            this.scrolledX = this.scrolledY = 0;
 
             // The gap between pages scales with zoom. At zoom 1.5 the 10 px gap becomes 15 px; the
             // cast truncates.
@@ -807,6 +810,10 @@ namespace Ixnetra.News.UI.Controls {
 			    //Inside clicks leave the focus to the control itself.
 			    this.SetNeutralFocus();
 			}
+			else if (!((Control)sender).Focused)
+			    // Mono moves the focus on a click only while the form holds it, and leaves it on a
+			    // control taken out of the form (the tab layout's, once the page view replaces it).
+			    ((Control)sender).Focus();
 			// A Ctrl-click on the only selected control is treated as a plain click, so it stays
 			// selected instead of leaving an empty selection.
 			if (ctrlKey && 
@@ -953,24 +960,26 @@ namespace Ixnetra.News.UI.Controls {
         }
 
         /// <summary>
-        /// Scrolling is done by moving the pages themselves by the difference between the old and
-        /// the new scroll value. This must run before vScroll.Value changes, or the difference is
-        /// lost.
+        /// Scrolling is done by moving the pages themselves by the difference between the value
+        /// they stand at and the new scroll value. That value is kept here rather than read from
+        /// vScroll.Value: Mono raises a dragged thumb's Scroll after Value has changed.
         /// </summary>
+        private int scrolledX, scrolledY;
         private void vScroll_Scroll(object sender, ScrollEventArgs e) {
             //Move Pages to simulate scroll
             switch (this.ViewStyle) {
                 case ViewStyleEnum.PageLayout:
                     foreach (PageView view in this.PageViews)
-                        view.Top += this.vs.vScroll.Value - e.NewValue;
-                    this.rulerLeft.Scroll = this.vs.vScroll.Value - e.NewValue;
+                        view.Top += this.scrolledY - e.NewValue;
+                    this.rulerLeft.Scroll = this.scrolledY - e.NewValue;
                     break;
                 case ViewStyleEnum.ControlLayout:
                     break;
                 case ViewStyleEnum.WebLayout:
-                    this._PageContent.Top += this.vs.vScroll.Value - e.NewValue;
+                    this._PageContent.Top += this.scrolledY - e.NewValue;
                     break;
             }
+            this.scrolledY = e.NewValue;
         }
 
         /// <summary>
@@ -988,15 +997,16 @@ namespace Ixnetra.News.UI.Controls {
             switch (this.ViewStyle) {
                 case ViewStyleEnum.PageLayout:
                     foreach (PageView view in this.PageViews)
-                        view.Left += this.hs.hScroll.Value - e.NewValue;
+                        view.Left += this.scrolledX - e.NewValue;
                     this.rulerTop.Scroll = -e.NewValue;
                     break;
                 case ViewStyleEnum.ControlLayout:
                     break;
                 case ViewStyleEnum.WebLayout:
-                    this._PageContent.Left += this.hs.hScroll.Value - e.NewValue;
+                    this._PageContent.Left += this.scrolledX - e.NewValue;
                     break;
             }
+            this.scrolledX = e.NewValue;
         }
 
         /// <summary>
