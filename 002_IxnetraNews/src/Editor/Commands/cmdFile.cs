@@ -613,6 +613,12 @@ namespace Ixnetra.News.Editor.Commands
             Metafile metafile = (Metafile)this.EMFs[currentPage - 1];
             // Mono's GDI+ records nothing into a metafile: the page is then drawn from the print view.
             Image page = metafile.GetMetafileHeader().MetafileSize > 0 ? (Image)metafile : this.reportViewPrint.GetPageImage(currentPage);
+            // Mono prints a whole job on the first page's sheet: a page of the other orientation is turned onto it.
+            if (!((PrintDocument)sender).PrintController.IsPreview && e.PageSettings.Landscape != ((PrintDocument)sender).DefaultPageSettings.Landscape)
+            {
+                e.Graphics.TranslateTransform(e.PageBounds.Height, 0);
+                e.Graphics.RotateTransform(90);
+            }
             if (e.Graphics.PageUnit == GraphicsUnit.Millimeter)
             {
                 // Integer division by 100 happens before the cast to float, so these values are
