@@ -184,6 +184,28 @@ namespace Ixnetra.News.Client.Tests
 			Assert.Equal(Color.DarkRed, ed.Ui(() => p.chartContent.AxisFormat.FontColor));
 		}
 
+		[Fact]
+		public void AStackedChartKeepsItsSeriesItemSoItsTypeCanBeSetBack()
+		{
+			PivotChart p = (PivotChart)NewSalesView();
+			ed.Ui(() => EditorSession.Call(ed.App, "cmdViewChart"));
+			foreach (int type in new[] { 2, 3, 0 })
+			{
+				ed.Ui(() => ed.App.SelectPanelButton(ApplicationEditor.PanelButton.Formatting));
+				frmFormat frm = ed.Ui(() => EditorSession.Field<frmFormat>(EditorSession.Field<panFormatting>(ed.App, "panFormatting"), "frmFormat1"));
+				Assert.Contains("LBL_BARS", ed.Ui(() => frm.cmbApplyTo.Items.Cast<object>().ToArray()));
+				ed.Ui(() =>
+				{
+					frm.cmbApplyTo.SelectedItem = "LBL_ALL";
+					EditorSession.Field<ComboBox>(frm, "cmbType").SelectedIndex = type;
+					((ColorPicker)EditorSession.Field<Control>(frm, "multiColorPicker1").Controls.Find("2005", true)[0]).Color = Color.FromArgb(255, 0, type * 40, 0);
+					EditorSession.Call(frm, "btnApply_Click", null, EventArgs.Empty);
+				});
+				Assert.Equal((ChartType)type, ed.Ui(() => p.chartContent.Type));
+				Assert.Equal(Color.FromArgb(255, 0, type * 40, 0), ed.Ui(() => p.chartContent.Format.BarColors["2005"]));
+			}
+		}
+
 		frmPageSetup PageSetup()
 		{
 			ed.Ui(() => ed.App.SelectPanelButton(ApplicationEditor.PanelButton.Printing));

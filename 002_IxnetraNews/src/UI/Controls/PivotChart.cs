@@ -649,6 +649,8 @@ namespace Ixnetra.News.UI.Controls
                 case ChartType.Columns:
                 case ChartType.Lines:
                 case ChartType.Bars:
+                case ChartType.HorizontalWithStack:
+                case ChartType.VerticalWithStack:
                     fie = fie | FormattableItemsEnum.TitleSeries;
                     break;
                 case ChartType.Radar:
