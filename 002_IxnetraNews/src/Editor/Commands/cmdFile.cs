@@ -503,10 +503,12 @@ namespace Ixnetra.News.Editor.Commands
                         (int)(100 * Converter.UnitToInchY(report.PaperSize.Height)));
 
                 }
+                // Orientation is set per page in p_QueryPageSettings by turning the paper; the job
+                // starts on the first page's (Mono prints the whole job on it; Landscape would make CUPS turn every page).
+                if (report.Pages[0].PaperOrientation == PageOrientationEnum.Landscape)
+                    ps = new PaperSize(ps.PaperName, ps.Height, ps.Width);
                 pageSettings.PaperSize = ps;
-                // Orientation is set per page in p_QueryPageSettings; the job starts in the first
-                // page's (Mono's printing keeps this one for the whole job).
-                pageSettings.Landscape = (report.Pages[0].PaperOrientation == PageOrientationEnum.Landscape);
+                pageSettings.Landscape = false;
                 pageSettings.Margins = new Margins(
                     (int)(100 * Converter.UnitToInchX(report.Margins.Left)),
                     (int)(100 * Converter.UnitToInchX(report.Margins.Right)),
@@ -614,8 +616,9 @@ namespace Ixnetra.News.Editor.Commands
             // Mono's GDI+ records nothing into a metafile: the page is then drawn from the print view.
             Image page = metafile.GetMetafileHeader().MetafileSize > 0 ? (Image)metafile : this.reportViewPrint.GetPageImage(currentPage);
             // Mono prints a whole job on the first page's sheet: a page of the other orientation is turned onto it.
-            if (!((PrintDocument)sender).PrintController.IsPreview && e.PageSettings.Landscape != ((PrintDocument)sender).DefaultPageSettings.Landscape)
+            if (!((PrintDocument)sender).PrintController.IsPreview && e.PageSettings.PaperSize.Width != ((PrintDocument)sender).DefaultPageSettings.PaperSize.Width)
             {
+                // the page's paper is the sheet turned: its height is the sheet's width
                 e.Graphics.TranslateTransform(e.PageBounds.Height, 0);
                 e.Graphics.RotateTransform(90);
             }
@@ -649,12 +652,11 @@ namespace Ixnetra.News.Editor.Commands
         private void p_QueryPageSettings(object sender, QueryPageSettingsEventArgs e)
         {
             int currentPage = this.CurrentPage;
-            e.PageSettings.Landscape = (this.Application.ActiveViewPort.Content.Pages[currentPage - 1].PaperOrientation == PageOrientationEnum.Landscape);
+            bool landscape = (this.Application.ActiveViewPort.Content.Pages[currentPage - 1].PaperOrientation == PageOrientationEnum.Landscape);
             // Mono's preview makes each page of the paper size as given, whatever the orientation:
-            // a landscape page is previewed on its paper turned.
-            if (e.PageSettings.Landscape && ((PrintDocument)sender).PrintController.IsPreview)
+            // a page is previewed (and printed, see p_PrintPage) on its paper turned to its orientation.
+            if (landscape != (e.PageSettings.PaperSize.Width > e.PageSettings.PaperSize.Height))
             {
-                e.PageSettings.Landscape = false;
                 e.PageSettings.PaperSize = new PaperSize(e.PageSettings.PaperSize.PaperName, e.PageSettings.PaperSize.Height, e.PageSettings.PaperSize.Width);
             }
         }

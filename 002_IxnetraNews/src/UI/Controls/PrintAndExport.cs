@@ -170,7 +170,8 @@ namespace Ixnetra.News.UI.Controls
 					// rendered, and each is placed relative to the page's top-left corner.
 					Rectangle pageSize = new Rectangle(PV.PageContentLocation, PV.PageContentSize);
 					// 15/03/2006 Cambiado ReportView por PageContent para mejorar las exportaciones
-					for (int i = 0; i < this.ReportView._PageContent.Controls.Count; i++)
+					// back to front (index 0 is the front view), as RenderControl paints children
+					for (int i = this.ReportView._PageContent.Controls.Count - 1; i >= 0; i--)
 					{
 						Control c = this.ReportView._PageContent.Controls[i];
 						if (c is BaseControlView && c.Visible)
