@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.Drawing;
 using System.Drawing.Printing;
 using System.IO;
@@ -39,6 +40,27 @@ namespace Ixnetra.News.Export.Tests
 						if (c.B > c.R + 80 && c.B > c.G + 40) n++;
 					}
 			return n;
+		}
+
+		/// <summary>The box of the blue pixels, as shares of the image's width and height.</summary>
+		static RectangleF BlueBox(Image image)
+		{
+			int left = image.Width, top = image.Height, right = 0, bottom = 0;
+			using (Bitmap b = new Bitmap(image))
+				for (int y = 0; y < b.Height; y++)
+					for (int x = 0; x < b.Width; x++)
+					{
+						Color c = b.GetPixel(x, y);
+						if (c.B > c.R + 80 && c.B > c.G + 40) { left = Math.Min(left, x); top = Math.Min(top, y); right = Math.Max(right, x); bottom = Math.Max(bottom, y); }
+					}
+			return RectangleF.FromLTRB((float)left / image.Width, (float)top / image.Height, (float)right / image.Width, (float)bottom / image.Height);
+		}
+
+		/// <summary>The printed page's chart stands where the preview's does (within 2% of the page).</summary>
+		static void SamePlace(Image preview, Image printed)
+		{
+			RectangleF a = BlueBox(preview), b = BlueBox(printed);
+			Assert.True(new[] { a.Left - b.Left, a.Top - b.Top, a.Right - b.Right, a.Bottom - b.Bottom }.All(d => Math.Abs(d) < 0.02), a + " printed " + b);
 		}
 
 		/// <summary>Pixels of text (dark ones).</summary>
@@ -195,6 +217,15 @@ namespace Ixnetra.News.Export.Tests
 			return pdf;
 		}
 
+		/// <summary>A page of the printed PDF as pdftoppm draws it.</summary>
+		Image PrintedPage(string pdf, int page)
+		{
+			string file = Path.Combine(fx.Work, "printed.pdf");
+			File.WriteAllText(file, pdf, Encoding.GetEncoding(28591));
+			Process.Start("pdftoppm", "-f " + page + " -l " + page + " -r 50 -png -singlefile " + file + " " + file).WaitForExit();
+			return Image.FromFile(file + ".png");
+		}
+
 		[Fact]
 		public void Print_preview_shows_the_page_with_the_table_and_the_chart()
 		{
@@ -231,14 +262,20 @@ namespace Ixnetra.News.Export.Tests
 		public void A_landscape_report_prints_and_previews_on_landscape_pages()
 		{
 			PageSetup("optHorizontal");
+			InsertPage("opLandscape");
+			InsertChart();
 			try
 			{
-				Size preview = Preview()[0].Image.Size;
-				Match box = Regex.Match(Print(), "/MediaBox \\[0 0 (\\d+) (\\d+)\\]");
-				Assert.True(preview.Width > preview.Height, "preview " + preview);
+				PreviewPageInfo[] preview = Preview();
+				string pdf = Print();
+				Match box = Regex.Match(pdf, "/MediaBox \\[0 0 (\\d+) (\\d+)\\]");
+				Assert.All(preview, p => Assert.True(p.Image.Width > p.Image.Height, "preview " + p.Image.Size));
 				Assert.True(int.Parse(box.Groups[1].Value) > int.Parse(box.Groups[2].Value), box.Value);
+				Image printed = PrintedPage(pdf, 2);
+				Assert.True(printed.Width > printed.Height, "page 2 " + printed.Size);
+				SamePlace(preview[1].Image, printed);
 			}
-			finally { PageSetup("optVertical"); }
+			finally { RemovePage2(); PageSetup("optVertical"); }
 		}
 
 		/// <summary>Inserts page 2 (after page 1, the current one) through the editor's new page dialog, in the orientation of that option.</summary>
@@ -255,6 +292,18 @@ namespace Ixnetra.News.Export.Tests
 			return page;
 		}
 
+		/// <summary>Inserts a view of the Sales cube on the last page, shown as a chart, by the editor's commands.</summary>
+		void InsertChart()
+		{
+			fx.Ui(() =>
+			{
+				dynamic view = fx.Editor.ActiveViewPort.Content.Pages[0].Controls[0];
+				fx.Editor.cmdPivot.InsertView((dynamic)view.OlapCube[0], false);
+				fx.Editor.cmdPivot.ShowChart();
+				fx.Editor.cmdPivot.HideTable();
+			});
+		}
+
 		void RemovePage2()
 		{
 			fx.Ui(() => fx.Editor.ActiveViewPort.Content.RemovePage(2));
@@ -264,11 +313,30 @@ namespace Ixnetra.News.Export.Tests
 		public void A_landscape_page_after_a_portrait_one_previews_in_its_own_orientation()
 		{
 			InsertPage("opLandscape");
+			InsertChart();
 			try
 			{
-				Assert.Equal(new[] { false, true }, Preview().Select(p => p.Image.Width > p.Image.Height).ToArray());
+				PreviewPageInfo[] preview = Preview();
+				Assert.Equal(new[] { false, true }, preview.Select(p => p.Image.Width > p.Image.Height).ToArray());
+				// printed turned onto the first page's portrait sheet: turned back, it is the preview's page
+				Image printed = PrintedPage(Print(), 2);
+				printed.RotateFlip(RotateFlipType.Rotate270FlipNone);
+				SamePlace(preview[1].Image, printed);
 			}
 			finally { RemovePage2(); }
+		}
+
+		[Fact]
+		public void The_view_in_front_is_drawn_over_the_one_behind()
+		{
+			// the chart, the view inserted last and so in front, moved over the table
+			object top = null;
+			fx.Ui(() => { dynamic views = fx.Editor.ActiveViewPort.Content.Pages[0].Controls; top = views[1].Top; views[1].Top = views[0].Top; });
+			try
+			{
+				Assert.True(BluePixels(Preview()[0].Image) > 1000);
+			}
+			finally { fx.Ui(() => { fx.Editor.ActiveViewPort.Content.Pages[0].Controls[1].Top = (dynamic)top; }); }
 		}
 
 		[Fact]
