@@ -615,8 +615,9 @@ namespace Ixnetra.News.Editor.Commands
             Metafile metafile = (Metafile)this.EMFs[currentPage - 1];
             // Mono's GDI+ records nothing into a metafile: the page is then drawn from the print view.
             Image page = metafile.GetMetafileHeader().MetafileSize > 0 ? (Image)metafile : this.reportViewPrint.GetPageImage(currentPage);
-            // Mono prints a whole job on the first page's sheet: a page of the other orientation is turned onto it.
-            if (!((PrintDocument)sender).PrintController.IsPreview && e.PageSettings.PaperSize.Width != ((PrintDocument)sender).DefaultPageSettings.PaperSize.Width)
+            // Mono prints a whole job on the first page's sheet: a page of the other orientation is turned onto it
+            // (the PDF export makes each page its own size).
+            if (!(sender is PrintDocumentPDF) && !((PrintDocument)sender).PrintController.IsPreview && e.PageSettings.PaperSize.Width != ((PrintDocument)sender).DefaultPageSettings.PaperSize.Width)
             {
                 // the page's paper is the sheet turned: its height is the sheet's width
                 e.Graphics.TranslateTransform(e.PageBounds.Height, 0);
