@@ -12,9 +12,14 @@ out=$(mktemp)
 status=0
 # each test assembly in its own runner process
 for dll in tests/*/bin/Debug/net48/*Tests.dll; do
-  xvfb-run -a mono "$runner" "$dll" -noshadow 2>&1 | tee -a "$out" || status=1
+  # Mono can hang unloading the test domain (its timer thread aborted mid-sort): a hung run is run again
+  for try in 1 2; do
+    timeout 300 xvfb-run -a mono "$runner" "$dll" -noshadow > "$out.one" 2>&1; rc=$?
+    [ $rc -eq 124 ] || break
+  done
+  tee -a "$out" < "$out.one"; [ $rc -eq 0 ] || status=1
 done
 awk '/Total: +[0-9]+, Errors:/ { gsub(/,/, ""); for (i = 1; i <= NF; i++) { if ($i == "Total:") t += $(i+1); if ($i == "Errors:") e += $(i+1); if ($i == "Failed:") f += $(i+1); if ($i == "Skipped:") s += $(i+1) } }
      END { printf "%d passed, %d failed\n", t - e - f - s, f + e }' "$out"
-rm -f "$out"
+rm -f "$out" "$out.one"
 exit $status
