@@ -282,6 +282,8 @@ namespace Ixnetra.News.Admin
 						foreach (DataRow row in cubes.Rows)
 						{
 							CheckBox thisCheck = GetCheckBox(srv.Name + "/" + row["CATALOG_NAME"].ToString() + "/" + row["CUBE_NAME"].ToString());
+							if (thisCheck == null)
+								continue;
 							// The stored list depends on SelectAllCubes: when false it holds the
 							// checked cubes, when true the unchecked ones. With SelectAllCubes
 							// true and one of three cubes cleared, ExplicitCubes holds that one
