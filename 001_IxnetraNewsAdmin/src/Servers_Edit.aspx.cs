@@ -74,7 +74,7 @@ namespace Ixnetra.News.Admin
 			}
 			if (!IsPostBack) this.InitializeControlValues();
 			if (_isEditing && txtPassword.Text != string.Empty && txtPassword.Text != stars)
-				this.ViewState.Add("Pass", txtPassword.Text);
+				this.Session[this.PassKey] = txtPassword.Text;
 
 
 
@@ -89,6 +89,16 @@ namespace Ixnetra.News.Admin
 
 			this.messages.Text = "";
 
+		}
+
+		private string PassKey
+		{
+			get
+			{
+				if (ViewState["PassKey"] == null)
+					ViewState["PassKey"] = "Pass_" + Guid.NewGuid().ToString();
+				return (string)ViewState["PassKey"];
+			}
 		}
 
 		private void Page_PreRender(object sender, EventArgs e)
@@ -252,7 +262,7 @@ namespace Ixnetra.News.Admin
 		private void btnUpdate_Click(object sender, EventArgs e)
 		{
 			if (!this.validateFields()) return;
-			if (this.ExistsAlias(this.txtName.Text.Trim()) > 1)
+			if (this.ExistsAlias(this.txtName.Text.Trim()) > (this.txtName.Text.Trim().ToLower() == this._olapServer.Name.Trim().ToLower() ? 1 : 0))
 				AddMessage("ERR_EXISTS_ALIAS");
 			else
 			{
@@ -295,10 +305,10 @@ namespace Ixnetra.News.Admin
 					editedServer.Username = this.txtUser.Text;
 				if (txtPassword.Text != stars)
 					editedServer.Password = this.txtPassword.Text;
-				else if (ViewState["Pass"] != null)
-					editedServer.Password = (string) this.ViewState["Pass"];
+				else if (Session[this.PassKey] != null)
+					editedServer.Password = (string) this.Session[this.PassKey];
 
-				ViewState["Pass"] = editedServer.Password;
+				Session[this.PassKey] = editedServer.Password;
 
 				editedServer.Provider = this.listBoxProviders.SelectedItem.ToString();
 				return editedServer;

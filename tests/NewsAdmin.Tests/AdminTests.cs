@@ -106,6 +106,25 @@ namespace NewsAdmin.Tests
 		}
 
 		[Fact]
+		public void ServerIsNotRenamedToTheAliasOfAnother()
+		{
+			string alias = NewAlias(), other = NewAlias();
+			AddServer(alias);
+			AddServer(other);
+			try
+			{
+				browser.Get("Servers_Edit.aspx?Server=" + other);
+				PostServer(alias, site.OlapServer, "stand-in", "btnAdd");
+				Assert.Equal("ERR_EXISTS_ALIAS", browser.Text("messages"));
+			}
+			finally
+			{
+				DeleteServer(other);
+				DeleteServer(alias);
+			}
+		}
+
+		[Fact]
 		public void CheckedServerIsDeleted()
 		{
 			string alias = NewAlias();
