@@ -64,8 +64,8 @@ static unsigned long ed_keysym(int vk)
     }
 }
 
-/* The editor declares the key as a C# long (64 bits). */
-EXPORT short GetAsyncKeyState(int64_t vKey)
+/* The key is a 32-bit int, as user32's GetAsyncKeyState takes it. */
+EXPORT short GetAsyncKeyState(int vKey)
 {
     int vk = (int)(vKey & 0xff);
     short state = 0;
