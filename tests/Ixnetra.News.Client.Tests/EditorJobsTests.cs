@@ -110,6 +110,21 @@ namespace Ixnetra.News.Client.Tests
 			Assert.Null(ed.Ui(() => Pivot.SearchForMember("Bad", out Ixnetra.News.Olap.Helper.DimensionSelection ds)));
 		}
 
+		[Fact]
+		public void AMemberUsedTwiceInAFormulaIsNoCircularReference()
+		{
+			NewSalesView();
+			frmCalculus frm = CalculusPanel();
+			string refused = null;
+			ed.OnDialog = f => { refused = string.Join(" ", Texts(f)); f.DialogResult = DialogResult.Cancel; return true; };
+
+			Calculate(frm, "Price", "[Sales] / [Units]");
+			Calculate(frm, "Twice", "[Price] + [Price]");
+
+			Assert.Null(refused);
+			Assert.Equal(decimal.Round(1424m / 156 * 2, 6), Row("Twice")[0]);
+		}
+
 		static System.Collections.Generic.IEnumerable<string> Texts(Control c)
 		{
 			yield return c.Text;

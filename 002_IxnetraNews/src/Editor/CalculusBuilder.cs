@@ -71,6 +71,7 @@ namespace Ixnetra.News.Editor
 					else
                         _calculatedMembersIDs.Add(newID);
 					CheckCircularReferences(cm.RootFunction);
+					_calculatedMembersIDs.Remove(newID);
                 }
 				return obj;
 			}
@@ -87,6 +88,8 @@ namespace Ixnetra.News.Editor
 						throw new Exception(Tx.Get("ERR_CIRCULAR_REFERENCE"));
 					else
 						_calculatedMembersIDs.Add(id);
+					CheckCircularReferences(((CalculatedMember)((MemberRef)arg).Member).RootFunction);
+					_calculatedMembersIDs.Remove(id);
 				}
 				else if(arg is Function)
 					CheckCircularReferences((Function)arg);
