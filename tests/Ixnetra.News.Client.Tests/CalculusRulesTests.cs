@@ -96,6 +96,16 @@ namespace Ixnetra.News.Client.Tests
 			Assert.Equal(30m, Eval("If(Count(), 20, 30)"));
 		}
 
+		/// <summary>Apply parses the formula while the box holds it, so the box is filled first.</summary>
+		[Theory]
+		[InlineData("2 * (3 + -4)", -2)]
+		[InlineData("(1 + 2) * (3 - -4)", 21)]
+		public void ANegativeNumberAfterRewrittenPartsKeepsItsSign(string formula, double value)
+		{
+			box.Text = formula;
+			Assert.Equal((decimal)value, Eval(formula));
+		}
+
 		[Fact]
 		public void BadSyntaxIsMarkedAndSolvingErrorsAreReported()
 		{

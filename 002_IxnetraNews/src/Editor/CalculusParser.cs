@@ -573,7 +573,8 @@ namespace Ixnetra.News.Editor
 		/// <summary>
 		/// Returns the last index of the word that contains index, which is the position just
 		/// before the next separator token. A '-' followed by a number is not treated as a
-		/// separator, so "-5" stays one word.
+		/// separator in the text box's own text, so "-5" stays one word there; parsed strings
+		/// keep the sign apart for IsMinus.
 		/// </summary>
 		public int GetEndingWordIndex(int index, string str, bool ignoreWhiteSpace)
 		{						
@@ -583,6 +584,7 @@ namespace Ixnetra.News.Editor
 			if (str.Substring(index, 1) == " ")
 				return index;
 
+			bool isBoxText = str == ((Control)Manager.FormulaTextBox).Text;
 			str = this.KillContent(str, index, Direction.LeftToRight, "[", "]");			
 			
 			int tmpIndex = int.MaxValue, tmpMin = int.MaxValue;
@@ -592,7 +594,7 @@ namespace Ixnetra.News.Editor
 
 				if (str.Substring(index, 1) == token)
 				{
-						if (token == "-" && Manager.Syntax.IsNumber(GetNextCharacter(index)))
+						if (token == "-" && isBoxText && Manager.Syntax.IsNumber(GetNextCharacter(index, str)))
 							continue;
 						else
 							return index;
