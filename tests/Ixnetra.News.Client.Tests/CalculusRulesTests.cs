@@ -107,6 +107,17 @@ namespace Ixnetra.News.Client.Tests
 		}
 
 		[Fact]
+		public void EmptyParenthesesAreMarked()
+		{
+			foreach (string bad in new[] { "2 * ()", "2 * (  )" })
+			{
+				box.Text = bad;
+				manager.Syntax.ValidateSyntaxAndDisplayErrors();
+				Assert.False(box.IsValid, bad);
+			}
+		}
+
+		[Fact]
 		public void BadSyntaxIsMarkedAndSolvingErrorsAreReported()
 		{
 			foreach (string bad in new[] { "2 + * 3", "Avg(2, 3", "Foo(2)", "2 3" })

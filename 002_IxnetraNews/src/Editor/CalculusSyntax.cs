@@ -413,8 +413,8 @@ namespace Ixnetra.News.Editor
 				return false;
 			}
 							
-			else if (index == closingIndex + 1 || 
-				Manager.FormulaTextBox.Text.Substring(index, (closingIndex-index)+1).Trim() == string.Empty)
+			else if (closingIndex == index + 1 || 
+				Manager.FormulaTextBox.Text.Substring(index + 1, closingIndex-index-1).Trim() == string.Empty)
 			{
 				return false;
 			}
