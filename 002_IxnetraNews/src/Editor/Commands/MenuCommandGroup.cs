@@ -26,7 +26,8 @@ namespace Ixnetra.News.Editor.Commands
             {
                 // Pending viewport actions are reset before the selection is removed.
                 Application.ActiveViewPort.ResetActions();
-                Application.ActiveViewPort.Content.ActiveSelection.Delete();
+                if (Application.ActiveViewPort.Content != null && Application.ActiveViewPort.Content.ActiveSelection != null)
+                    Application.ActiveViewPort.Content.ActiveSelection.Delete();
             }
 		}
 
