@@ -66,6 +66,17 @@ namespace Ixnetra.News.Client.Tests
 		}
 
 		[Fact]
+		public void MergingACubeTheViewAlreadyHasOpensANewView()
+		{
+			Explore();
+			PivotTable first = Pivot;
+			ed.Ui(() => ed.App.cmdPivot.InsertView(Sales, true));
+
+			Assert.NotSame(first, Pivot);
+			Assert.Equal(new[] { 1, 1 }, ed.Ui(() => new[] { first.OlapCubeCount, Pivot.OlapCubeCount }));
+		}
+
+		[Fact]
 		public void AReportWhoseCubeIsGoneIsMatchedToAnotherWhenOpened()
 		{
 			OlapServer old = new OlapServer();

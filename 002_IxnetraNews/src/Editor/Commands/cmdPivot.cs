@@ -364,9 +364,9 @@ namespace Ixnetra.News.Editor.Commands
                     }
                 }
                 
-                // This reuse means that when a duplicate cube is found, the cube is added again to
-                // the active pivot and that same pivot is then placed on a page.
-                if (newPivot == null)
+                // The active pivot is reused only when merging; otherwise a new pivot is built and
+                // placed on a page.
+                if (newPivot == null || create)
                     newPivot = new PivotChart();
 
                 newPivot.AddOlapCube(cube);
@@ -379,13 +379,14 @@ namespace Ixnetra.News.Editor.Commands
                 try
                 {
                     // A failed connection leaves the command before any placement. If Connect
-                    // throws, the error is shown and the code carries on.
+                    // throws, the error is shown and the command ends.
                     if (!newPivot.Connect(true)) return;
                 }
                 catch (Exception ex)
                 {
                     this.Application.ResetWait();
                     ErrorBox.Show(ex);
+                    return;
                 }
 
                 if (create)
