@@ -1957,8 +1957,8 @@ namespace Ixnetra.News.Editor
 								Manager.Syntax.ClearFoundMembers();
 								this.formulaTextBox.Text = Manager.Parser.ReverseEngineerFormula(_selectedMemberInControl);
 								Manager.Syntax.SearchDimensions(_selectedMemberInControl.Name);
+								this.txtName.Text = Ixnetra.News.Olap.Helper.TextEncoding.Decode(_selectedMemberInControl.Name);
 								_originalName = _selectedMemberInControl.Name;
-								this.txtName.Text = Ixnetra.News.Olap.Helper.TextEncoding.Decode(_originalName);
 							}
 							else			
 							{//If is not a CalculatedMember then disable Delete and New and clear formula textbox
