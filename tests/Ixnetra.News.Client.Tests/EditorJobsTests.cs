@@ -221,6 +221,27 @@ namespace Ixnetra.News.Client.Tests
 			}
 		}
 
+		[Fact]
+		public void SwitchingFromPercentageToNumberKeepsOnlyTheMinusSign()
+		{
+			PivotTable p = NewSalesView();
+			ed.Ui(() => ed.App.SelectPanelButton(ApplicationEditor.PanelButton.Formatting));
+			frmFormat frm = ed.Ui(() => EditorSession.Field<frmFormat>(EditorSession.Field<panFormatting>(ed.App, "panFormatting"), "frmFormat1"));
+
+			ed.Ui(() =>
+			{
+				frm.cmbApplyTo.SelectedItem = "LBL_CONTENT";
+				// the user picks the minus-sign style, then Percentage, then Number again
+				EditorSession.Field<ListView>(frm, "lstvExamples").Items[0].Focused = true;
+				EditorSession.Call(frm, "lstvExamples_SelectedIndexChanged", null, EventArgs.Empty);
+				EditorSession.Field<ListBox>(frm, "lstCategory").SelectedItem = "LBL_PERCENTAGE";
+				EditorSession.Field<ListBox>(frm, "lstCategory").SelectedItem = "LBL_NUMBER";
+				EditorSession.Call(frm, "btnApply_Click", null, EventArgs.Empty);
+			});
+			Format cell = ed.Ui(() => p.gridContent[0, 0].VisualProperties.Format);
+			Assert.Equal(new[] { "-", "", "" }, new[] { cell.Negatives.Prefix, cell.Negatives.Suffix, cell.Zeros.Suffix });
+		}
+
 		frmPageSetup PageSetup()
 		{
 			ed.Ui(() => ed.App.SelectPanelButton(ApplicationEditor.PanelButton.Printing));

@@ -497,7 +497,7 @@ namespace Ixnetra.News.Editor
 		private void init()
 		{
 			// Stops cmbApplyTo and tab events from acting while the combos are filled. It is
-			// cleared at the end, but the early return on an invalid form leaves it set.
+			// cleared at the end and before the early return on an invalid form.
 			_initializing = true;
 
 			this.SuspendLayout();
@@ -505,6 +505,8 @@ namespace Ixnetra.News.Editor
             if (_valid == false)
 			{
 				NotValid();
+				this.ResumeLayout();
+				_initializing = false;
 				return;
 			}
            
@@ -673,14 +675,15 @@ namespace Ixnetra.News.Editor
 			{
 				udScalingFactor.Value = _formatDefault.ScalingFactor;
 				// The stored factor becomes the baseline for the next step's direction.
-				// _scalingFactorActualValue is not updated here, so the exponent and the shown
-				// value can differ after loading a factor other than 1.
+				// _scalingFactorActualValue is synced from the loaded value below.
 				_scalingLastValue = _formatDefault.ScalingFactor;
 			}
 			else
 			{
 				udScalingFactor.Value = 1;
 			}
+			_scalingLastValue = udScalingFactor.Value;
+			_scalingFactorActualValue = (int)Math.Round(Math.Log10((double)udScalingFactor.Value));
 			_cancelChanged = false;
 
 			cmbAlignment.SelectedIndex = 0;
@@ -2736,6 +2739,11 @@ namespace Ixnetra.News.Editor
 				{
 					txtPrefix.Text = string.Empty;
 					txtSuffix.Text = string.Empty;
+					if (_symbol != string.Empty)
+						txtPrefixNegative.Text = txtPrefixNegative.Text.Replace(_symbol, string.Empty);
+					txtSuffixNegative.Text = txtSuffixNegative.Text.Replace("%", string.Empty);
+					txtPrefixZero.Text = string.Empty;
+					txtSuffixZero.Text = string.Empty;
 					panThousandSeparator.Visible = true;
 					panNegativeNumbers.Visible = true;
 					GenerateNumberExamples(false);
@@ -2800,8 +2808,7 @@ namespace Ixnetra.News.Editor
 			// current culture.
 			string s_3030 = chkThousandSeparator.Checked ? "," : "";
 			// _symbol is kept because the negative-style handler adds it to the negative prefix.
-			// Calls with false clear it, so an example list rebuilt from the decimals or separator
-			// control drops the currency symbol from the preview.
+			// Calls with false clear it.
 			_symbol = isCurrency ? cmbSymbol.SelectedItem.ToString() : "";
 			string s_dp = string.Empty;
 			if (udDecimalPositions.Value != 0)
@@ -2833,18 +2840,26 @@ namespace Ixnetra.News.Editor
 
 		private void udDecimalPositions_ValueChanged(object sender, System.EventArgs e)
 		{
-			GenerateNumberExamples(false);
+			GenerateNumberExamples(IsCurrencySelected());
 		}
 
 		private void chkThousandSeparator_CheckedChanged(object sender, System.EventArgs e)
 		{
-			GenerateNumberExamples(false);
+			GenerateNumberExamples(IsCurrencySelected());
+		}
+
+		private bool IsCurrencySelected()
+		{
+			return lstCategory.SelectedItem != null
+				&& lstCategory.SelectedItem.ToString() == Tx.Get("LBL_CURRENCY")
+				&& cmbSymbol.SelectedItem != null;
 		}
 
 		private void cmbSymbol_SelectedIndexChanged(object sender, System.EventArgs e)
 		{
 			txtPrefix.Text = cmbSymbol.SelectedItem.ToString();
 			txtPrefixNegative.Text = cmbSymbol.SelectedItem.ToString();
+			txtPrefixZero.Text = cmbSymbol.SelectedItem.ToString();
 			GenerateNumberExamples(true);
 		}
 
@@ -2997,22 +3012,24 @@ namespace Ixnetra.News.Editor
 			// IsNumeric parses with the invariant culture and NumberStyles.Any, while the later
 			// conversions use the current culture. The same text can pass here and still be read
 			// differently below.
-			if (!IsNumeric(txtScale.Text)) 
+			decimal scale;
+			if (!IsNumeric(txtScale.Text) || !decimal.TryParse(txtScale.Text, out scale)) 
 			{
 				ErrorBox.Show("ERR_SCALE_INVALID_FORMAT");
 				txtScale.Focus();
 				return false;
 			}
-			if (Convert.ToDecimal(txtScale.Text) <= 0)
+			if (scale <= 0)
 			{
 				ErrorBox.Show("ERR_SCALE_INVALID_RANGE");
 				txtScale.Focus();
 				return false;
 			}
 
+            long maxValue = 0;
             if (txtMaxValue.Text.Trim() != string.Empty)
             {
-                if (!IsNumeric(txtMaxValue.Text.Trim()))
+                if (!IsNumeric(txtMaxValue.Text.Trim()) || !long.TryParse(txtMaxValue.Text.Trim(), out maxValue))
                 {
                     ErrorBox.Show("ERR_MAXVALUE_INVALID_FORMAT");
                     txtMaxValue.Focus();
@@ -3021,9 +3038,9 @@ namespace Ixnetra.News.Editor
             }
             if (txtMaxValue.Text.Trim() != string.Empty)
             {
-                // Max value must be a whole positive number. Convert.ToInt64 throws on text with a
-                // fraction, even though IsNumeric accepted it.
-                if (Convert.ToInt64(txtMaxValue.Text.Trim()) <= 0)
+                // Max value must be a whole positive number. Text with a fraction was already
+                // rejected as an invalid format above.
+                if (maxValue <= 0)
                 {
                     ErrorBox.Show("ERR_MAXVALUE_INVALID_RANGE");
                     txtMaxValue.Focus();
