@@ -677,6 +677,7 @@ namespace Ixnetra.News.Editor
 		/// </summary>
 		private void InitData()
 		{
+			optVertical.Checked = true;
 			InitNumerics();
 			this.cboPaperSize.SelectedItem = Ixnetra.News.Resources.Tx.Get(_application.ActiveViewPort.Content.PaperSize.Tag.ToString());
 			ChangeWH(cboPaperSize.SelectedIndex);
@@ -886,11 +887,11 @@ namespace Ixnetra.News.Editor
 
 			// A preset is assigned only when it differs from the current paper. Custom paper is
 			// always rebuilt from the fields.
-			if((size.Tag != Ixnetra.News.Resources.Tx.Get("LBL_PAPER_CUSTOM")) && (_application.ActiveViewPort.Content.PaperSize.Tag != size.Tag))
+			if((size.Kind != PaperKind.Custom) && (_application.ActiveViewPort.Content.PaperSize.Tag != size.Tag))
 			{
 				_application.ActiveViewPort.Content.PaperSize = size;				
 			}
-			else if(size.Tag == Ixnetra.News.Resources.Tx.Get("LBL_PAPER_CUSTOM"))
+			else if(size.Kind == PaperKind.Custom)
 			{
 				_application.ActiveViewPort.Content.PaperSize = new Custom(ConvertToUX(eudWidth.Value),ConvertToUY(eudHeight.Value));
 			}
