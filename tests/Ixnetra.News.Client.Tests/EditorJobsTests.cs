@@ -280,6 +280,17 @@ namespace Ixnetra.News.Client.Tests
 
 		}
 
+		[Fact]
+		public void AnInchOfThePageIsAsManyPixelsAsTheDeviceHasPerInch()
+		{
+			using (Bitmap b = new Bitmap(1, 1))
+			{
+				b.SetResolution(96, 96);
+				Converter c = new Converter(Graphics.FromImage(b));
+				Assert.Equal(new[] { 96, 96, 10000, 10000 }, new int[] { c.UnitToPixelX(Converter.InchToUnitX(1)), c.UnitToPixelY(Converter.InchToUnitY(1)), c.PixelToUnitX(96), c.PixelToUnitY(96) });
+			}
+		}
+
 		/// <summary>Presses the text box button and clicks into the last page at (x, y) pixels of its printable area.</summary>
 		Textbox DrawTextbox(int x, int y)
 		{

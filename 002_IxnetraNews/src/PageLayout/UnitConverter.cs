@@ -263,9 +263,9 @@ namespace Ixnetra.News.PageLayout
 		/// <returns>Int with the converted pixel value.</returns>
 		public int UnitToPixelX(UnitX x)
 		{
-			// Value is divided by DPI, e.g. 960 units at 96 dpi gives 10; Round uses banker's
+			// Value is multiplied by DPI over 10000, e.g. 10000 units at 96 dpi gives 96; Round uses banker's
 			// rounding on decimals.
-			return (int)System.Math.Round((decimal)(int) x / PixelPerInchX());
+			return (int)System.Math.Round((decimal)(int) x * PixelPerInchX() / 10000);
 		}
 		/// <summary>
 		/// Converts a UnitY value into a Pixel value.
@@ -274,7 +274,7 @@ namespace Ixnetra.News.PageLayout
 		/// <returns>Int with the converted pixel value.</returns>
 		public int UnitToPixelY(UnitY y)
 		{
-			return (int)System.Math.Round((decimal)(int) y / PixelPerInchY());
+			return (int)System.Math.Round((decimal)(int) y * PixelPerInchY() / 10000);
 		}
 
 		/// <summary>
@@ -284,9 +284,9 @@ namespace Ixnetra.News.PageLayout
 		/// <returns>UnitX.</returns>
 		public UnitX PixelToUnitX(int PixelX)
 		{
-			// Multiplies by DPI, e.g. 10 pixels at 96 dpi gives 960 units, the inverse of
+			// Multiplies by 10000 over DPI, e.g. 96 pixels at 96 dpi gives 10000 units, the inverse of
 			// UnitToPixelX.
-			return new UnitX(PixelX * PixelPerInchX());
+			return new UnitX(PixelX * 10000 / PixelPerInchX());
 		}
 		/// <summary>
 		/// Converts a Pixel value into a UnitX value.
@@ -295,8 +295,8 @@ namespace Ixnetra.News.PageLayout
 		/// <returns>UnitX.</returns>
 		public UnitX PixelToUnitX(float PixelX)
 		{
-			// The float product is truncated by the UnitX constructor.
-			return new UnitX(PixelX * PixelPerInchX());
+			// The float result is truncated by the UnitX constructor.
+			return new UnitX(PixelX * 10000 / PixelPerInchX());
 		}
 
 		/// <summary>
@@ -306,7 +306,7 @@ namespace Ixnetra.News.PageLayout
 		/// <returns>UnitY.</returns>
 		public UnitY PixelToUnitY(int PixelY)
 		{
-			return new UnitY(PixelY * PixelPerInchY());
+			return new UnitY(PixelY * 10000 / PixelPerInchY());
 		}
 		/// <summary>
 		/// Converts a Pixel value into a UnitY value.
@@ -315,7 +315,7 @@ namespace Ixnetra.News.PageLayout
 		/// <returns>UnitY.</returns>
 		public UnitY PixelToUnitY(float PixelY)
 		{
-			return new UnitY(PixelY * PixelPerInchY());
+			return new UnitY(PixelY * 10000 / PixelPerInchY());
 		}
 
 		/// <summary>
