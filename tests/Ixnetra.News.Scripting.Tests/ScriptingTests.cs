@@ -139,6 +139,15 @@ namespace Ixnetra.News.Scripting.Tests
 		}
 
 		[Fact]
+		public void Do_closed_by_Repeat_runs_its_lines_again()
+		{
+			string[] run = editor.Run("Resume off\nDo 2\nEcho twice\nRepeat\n");
+
+			Assert.Equal("", run[1]);
+			Assert.Equal("twice\r\ntwice\r\n", run[0]);
+		}
+
+		[Fact]
 		public void With_Resume_on_each_bad_line_gives_its_error_and_the_run_goes_on()
 		{
 			string[] run = editor.Run("Quiet on\nResume on\nEcho one\nBogus\nEcho a b c d\nTop many {[Geography].[USA]}\nEnd Forever\nEcho two\n");

@@ -902,8 +902,8 @@ namespace Ixnetra.News.Scripting
 		/// </summary>
 		public void Do()
 		{
-			// Do and Repeat both raise BeginRepeat with the cycle count, and -1 means no count was
-			// given. Loop and "End Repeat" raise EndRepeat.
+			// Do and Repeat(cycles) both raise BeginRepeat with the cycle count, and -1 means no count was
+			// given. Repeat, Loop and "End Repeat" raise EndRepeat.
 			this.Do(-1);
 		}
 
@@ -925,7 +925,7 @@ namespace Ixnetra.News.Scripting
 		/// </summary>
 		public void Repeat()
 		{
-			this.Repeat(-1);
+			this.End("Repeat");
 		}
 
 		/// <summary>
