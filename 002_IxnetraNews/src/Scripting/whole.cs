@@ -474,11 +474,11 @@ namespace Ixnetra.News.Scripting {
                 else if (tipo == typeof(int))
                     return int.Parse((string)parameter);
                 else if (tipo == typeof(float))
-                    return float.Parse(parameter.ToString().Replace(",", "."));
+                    return float.Parse(parameter.ToString().Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture);
                 else if (tipo == typeof(double))
-                    return double.Parse(parameter.ToString().Replace(",", "."));
+                    return double.Parse(parameter.ToString().Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture);
                 else if (tipo == typeof(decimal))
-                    return decimal.Parse(parameter.ToString().Replace(",", "."));
+                    return decimal.Parse(parameter.ToString().Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture);
                 else if (tipo == typeof(byte))
                     return byte.Parse((string)parameter);
                 else if (tipo == typeof(long))
@@ -622,6 +622,7 @@ namespace Ixnetra.News.Scripting {
 						// again to keep the token balanced.
 						par += terminator;
 					}
+                if (terminator == ' ' && par.EndsWith(",")) par = par.Substring(0, par.Length - 1);
                 if (sWhat.StartsWith(",")) sWhat = sWhat.Substring(1);
                 list.Add(par);
             }
