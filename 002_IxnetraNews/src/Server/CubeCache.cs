@@ -39,7 +39,7 @@ namespace Ixnetra.News.Server
             string key = GetCubeKey(fCube.OlapCube,ConnectionString);
             if (IdleCubes.Contains(key))
                 IdleCubes.Remove(key);
-            IdleCubes.Add(key, fCube);
+            IdleCubes[key] = fCube;
         }
 
         private static string GetCubeKey(OlapCube cube, string ConnectionString)
