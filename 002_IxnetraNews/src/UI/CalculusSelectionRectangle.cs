@@ -45,6 +45,7 @@ namespace Ixnetra.News.UI
 			//Set the colors of the arrow
 			_arrow.TopBorderColor = _arrow.BottomBorderColor = _arrow.RightBorderColor = _arrow.LeftBorderColor = this.Color;
 
+			tChecker.SynchronizingObject = this;
 			tChecker.Elapsed+=new System.Timers.ElapsedEventHandler(tChecker_Elapsed);
 		}
 
@@ -226,7 +227,7 @@ namespace Ixnetra.News.UI
 			do
 			{
 				//Location of the selection on the screen
-				Point p = obj.PointToScreen(obj.Location);
+				Point p = obj.PointToScreen(new Point(0, 0));
 
 				// The bounds are strict, so a pointer exactly on an edge counts as outside.
 				if (Control.MousePosition.X > p.X)
