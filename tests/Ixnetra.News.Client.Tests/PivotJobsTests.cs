@@ -283,6 +283,30 @@ namespace Ixnetra.News.Client.Tests
 		}
 
 		[Fact]
+		public void TotalsOnTopHeadTheQuartersOfADrilledYear()
+		{
+			Features.Current[FeaturesEnum.ShowTotal] = null;
+			try
+			{
+				Explore();
+				// 2004 over its quarters: a header level per generation (not drilled to the bottom)
+				ed.OnDialog = f =>
+				{
+					Pick(f, "[Time].[2004]", "[Time].[2004].[Q1]", "[Time].[2004].[Q2]");
+					((DimensionPickerForm)f).chDrillBottom.Checked = false;
+					EditorOnService.Click(f, "btnOK");
+					return true;
+				};
+				ed.Ui(() => EditorOnService.Call(View, "PopUpDimensionSelection", Pivot.GetDimensionSelectionByName("Time"), true));
+
+				GridContent g = ed.Ui(() => Pivot.gridColumnHeaders);
+				Assert.Equal(new[] { "|All Time|All Time|All Time", "|2004|2004|2004", "|2004|Q1|Q2" },
+					ed.Ui(() => Enumerable.Range(0, g.Rows).Select(r => string.Join("|", Enumerable.Range(0, g.Cols).Select(c => g[r, c] == null ? "" : g[r, c].ValueText))).ToArray()));
+			}
+			finally { Features.Current.Remove(FeaturesEnum.ShowTotal); }
+		}
+
+		[Fact]
 		public void DroppingDimensionsOnTheOtherAxesSwapsThem()
 		{
 			Explore();

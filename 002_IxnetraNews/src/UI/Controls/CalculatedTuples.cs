@@ -25,7 +25,12 @@ namespace Ixnetra.News.UI.Controls
             int totalTuples = 1;
             int dimCount = Axe.DimensionSelections.Count;
             if (dimCount == 0)
+            {
+                Multiplicador = null;
+                _levels = 0;
+                _totalTuples = 0;
                 return;
+            }
 
             // Multiplicador[i] is the number of axis positions one member of dimension i covers.
             // For example, with 3 selected members in the last dimension and totals on,
@@ -219,11 +224,11 @@ namespace Ixnetra.News.UI.Controls
                             string[] tuple = GetTuple(originalPos);
 
                             //totals per nivell mira els anteriors a ver si algun es null
-                            if (level > 0 && tuple[level] == null)
+                            if (i > 0 && tuple[i] == null)
                             {
                                 // This is a nested total row. The span points back over the run of
                                 // null entries to the header cell that draws the total label.
-                                levelSpan = -(CountNullsFrom(tuple, level));
+                                levelSpan = -(CountNullsFrom(tuple, i));
                                 if (tuple[0] == null)
                                     levelSpan++;
                                 positionSpan = 0;
@@ -289,7 +294,7 @@ namespace Ixnetra.News.UI.Controls
                         if (CheckForTotalsPosition(positionDefactorizada, ds.SelectedMembersCount, out posAjust))
                             break;
 
-                        DimensionSelectionItem dsi = ds.GetMemberByPosition(positionDefactorizada-posAjust);
+                        DimensionSelectionItem dsi = ds.GetMemberByPosition(positionDefactorizada);
 
                         // looking for the start level in the member 
                         int startlevel = dsi.GetLevelsCount();
