@@ -118,8 +118,11 @@ namespace Ixnetra.News.UI.Controls
                 // tree unchanged.
                 if (_dimensionSelection != null)
                 {
+                    _initializing = true;
                     this.LastSelected = null;
                     this.tree.Items.Clear();
+                    _selectedNodesNoLeaves.Clear();
+                    _selectedMembers.Clear();
                     nodeCount++;
                     this.tree.Dimension = _dimensionSelection.Dimension;
                     this.tree.InitializaTree();
@@ -490,9 +493,10 @@ namespace Ixnetra.News.UI.Controls
 	            // The list is processed from the highest index to the lowest, so rows inserted by
 	            // expanding a lower node do not move the indexes still waiting to be processed.
 	            _selectedNodesNoLeaves = SortList(_selectedNodesNoLeaves);
-	            for (int i = 0; i < _selectedNodesNoLeaves.Count; i++)
+	            ArrayList nodes = (ArrayList)_selectedNodesNoLeaves.Clone();
+	            for (int i = 0; i < nodes.Count; i++)
 	            {
-		            int index = ((int) (_selectedNodesNoLeaves[i]));
+		            int index = ((int) (nodes[i]));
 		            this.LowestFromPrivate(index);
 	            }
             }
