@@ -918,9 +918,9 @@ namespace Ixnetra.News.UI.Controls
 			}
 		}
 		/// <summary>
-		/// Recreates oldItem and its whole subtree under parent. startingNewItem is the copy made
-		/// one level up; if oldItem's children include that copy, as when a member is pasted under
-		/// itself, recursion stops there instead of copying forever.
+		/// Recreates oldItem and its whole subtree under parent. startingNewItem is the top copy of
+		/// the paste; if any copied member's children include that copy, as when a member is pasted
+		/// under itself or a descendant, recursion stops there instead of copying forever.
 		/// </summary>
 		private Ixnetra.News.Olap.Helper.Member CreateRecursiveForParent(Ixnetra.News.Olap.Helper.Member oldItem, Ixnetra.News.Olap.Helper.Member parent, Ixnetra.News.Olap.Helper.Dimension oldItemDimension, Ixnetra.News.Olap.Helper.Member startingNewItem)
 		{
@@ -993,7 +993,7 @@ namespace Ixnetra.News.UI.Controls
 			{
 				foreach (Ixnetra.News.Olap.Helper.Member child in oldItem.Children)
 				{
-					CreateRecursiveForParent(child, newItem, oldItemDimension, newItem);
+					CreateRecursiveForParent(child, newItem, oldItemDimension, startingNewItem);
 				}
 			}
 			return newItem;
