@@ -52,7 +52,7 @@ namespace Ixnetra.News.UI.Controls
 		}
 
 		/// <summary>
-		/// Switching into write mode recreates the file and restarts the row counter. Header cells
+		/// Switching into write mode appends to the file when rows are kept, or recreates it, and restarts the row counter. Header cells
 		/// must come before any data cell in a row or this throws.
 		/// </summary>
 		public void AddRow(ArrayList cellArray)
@@ -134,9 +134,10 @@ namespace Ixnetra.News.UI.Controls
 			}
 			linea=cellReader.ReadLine().Split('\t');
 			//hasta aquí tengo la línea que está grabada en el archivo sin las celdas de encabezado.
-			cloneArray = (ArrayList) ((ArrayList) allRows[n]).Clone();
+			if(allRows[n] != null)
+				cloneArray = (ArrayList) ((ArrayList) allRows[n]).Clone();
 			CellToExport cell;
-			for(int i=0; i<=linea.Length-1; i++)
+			for(int i=0; i<linea.Length-1; i++)
 			{
 				cell = new CellToExport();
 				cell.IsNumeric=true;
@@ -175,7 +176,7 @@ namespace Ixnetra.News.UI.Controls
 			f = new FileInfo(tempFile);
 			// AutoFlush makes each write reach the file at once, so a later read pass sees every
 			// row.
-			cellWriter = f.CreateText();
+			cellWriter = allRows.Count > 0 ? f.AppendText() : f.CreateText();
 			//curRow se inicializada en cero para que el primer registro a agregar sea la fila 1
 			curRow = 0;
 			// auto flushing to prevent information lost on concurrent read/writes
