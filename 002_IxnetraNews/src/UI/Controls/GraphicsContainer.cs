@@ -81,14 +81,18 @@ namespace Ixnetra.News.UI.Controls
 	
 	   foreach (Control ctrl in Controls) 
 	   {
-	      // The clip rectangle uses each control's position in the container, so every control
+	      // The drawing origin is moved to each control's position in the container, so every control
 	      // paints at its place within the metafile.
-	      pe = new PaintEventArgs (g, new Rectangle (new Point (ctrl.Left, ctrl.Top), ctrl.Size));
+	      System.Drawing.Drawing2D.GraphicsState state = g.Save();
+	      g.TranslateTransform (ctrl.Left, ctrl.Top);
+	      pe = new PaintEventArgs (g, new Rectangle (Point.Empty, ctrl.Size));
 	      InvokePaint (ctrl, pe);
+	      g.Restore (state);
 	   }
 	
 	   //Release the graphics object:
 	   g.Dispose();
+	   tempMetafile.Dispose();
 	}
 		private void button1_Click(object sender, System.EventArgs e)
 		{
