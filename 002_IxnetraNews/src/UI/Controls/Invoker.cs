@@ -138,9 +138,9 @@ namespace Ixnetra.News.UI.Controls
 				if ((!Table.ColumnAxe.IsRanked) || (Positions[i] < Table.ColumnAxe.Ranking))
 				{
 					Table.gridContent.InsertCol(Positions[i], createData);
-					// The check reads the row headers' column info while dropping from the column
+					// The check reads the column headers' column info before dropping from the column
 					// headers.
-					if (Table.gridRowHeaders.m_ColsInfo.Count > Positions[i])
+					if (Table.gridColumnHeaders.m_ColsInfo.Count > Positions[i])
 					{
 						Table.gridColumnHeaders.m_Cells.DropCol(Positions[i]);
 					}
