@@ -103,7 +103,7 @@ namespace Ixnetra.News.UI.Controls
 					// _lastTupleFromLastTime keeps the same gap from being added twice.
 					for (i = _lastTupleFromLastTime; i < hasta; i++)
 					{
-						if (!_tuplesReceived.ContainsKey(i))
+						if (!_tuplesReceived.ContainsKey(i) && !_tuplesOrdered.Contains(i))
 						{
 							MissingPositions.Add(i);
 						}
@@ -157,7 +157,7 @@ namespace Ixnetra.News.UI.Controls
 
 		/// <summary>
 		/// Reorders the rows already placed by their stored values, in descending order. The
-		/// reverse map is not rebuilt here.
+		/// reverse map is rebuilt to match.
 		/// </summary>
 		public void Resort()
 		{
@@ -181,6 +181,7 @@ namespace Ixnetra.News.UI.Controls
 			{
 				_tuplesOrdered.Add(SortPositions[i]);
 				_tuplesValuesOrdered.Add(SortValues[i]);
+				_tuplesPositionByCalculatedPosition[SortPositions[i]] = i;
 			}
 		}
 
@@ -208,7 +209,7 @@ namespace Ixnetra.News.UI.Controls
 
 		/// <summary>
 		/// Places one tuple at the index that GetIndexToInsert finds for its value. The rows
-		/// between the new index and the tuple's old index have their calculated index raised by
+		/// between the new index and the tuple's old index have their calculated index moved by
 		/// one. When the index does not change, only the stored value is updated.
 		/// </summary>
 		private void InsertTupleInfo(int FormalPos, decimal value)
@@ -220,8 +221,6 @@ namespace Ixnetra.News.UI.Controls
 				|| index != (int)_tuplesPositionByCalculatedPosition[FormalPos]
 				)
 			{
-				if (!_newTuplesPositions.Contains(index))
-					_newTuplesPositions.Add(index);
 				int oldPosition = -1;
 				// A new tuple behaves as if its old position were the end of the list, so every
 				// row from index onward is shifted.
@@ -238,6 +237,16 @@ namespace Ixnetra.News.UI.Controls
 				{
 					_tuplesPositionByCalculatedPosition[_tuplesOrdered[i]] = (int)_tuplesPositionByCalculatedPosition[_tuplesOrdered[i]] + 1;
 				}
+				if (index > oldPosition)
+				{
+					index--;
+					for (int i = oldPosition; i < index; i++)
+					{
+						_tuplesPositionByCalculatedPosition[_tuplesOrdered[i]] = (int)_tuplesPositionByCalculatedPosition[_tuplesOrdered[i]] - 1;
+					}
+				}
+				if (!_newTuplesPositions.Contains(index))
+					_newTuplesPositions.Add(index);
 
 
 				if (index >= _tuplesOrdered.Count)
@@ -260,8 +269,8 @@ namespace Ixnetra.News.UI.Controls
 
 		/// <summary>
 		/// Blank rows are stored at the head with value -1 when nullOnTop is false, or at the tail
-		/// with decimal.MaxValue otherwise. The positions recorded for them do not shift the rows
-		/// that follow.
+		/// with decimal.MaxValue otherwise. The rows that follow have their recorded positions
+		/// shifted.
 		/// </summary>
 		public void CompleteMissingPositions(ArrayList MissingPositions)
 		{
@@ -271,7 +280,8 @@ namespace Ixnetra.News.UI.Controls
 				{
 					_tuplesOrdered.Insert(0, MissingPositions[i]);
 					_tuplesValuesOrdered.Insert(0, (decimal)(-1));
-					_tuplesPositionByCalculatedPosition[MissingPositions[i]] = 0;
+					for (int j = 0; j < _tuplesOrdered.Count; j++)
+						_tuplesPositionByCalculatedPosition[_tuplesOrdered[j]] = j;
 				}
 				else
 				{
@@ -280,8 +290,9 @@ namespace Ixnetra.News.UI.Controls
 					_tuplesPositionByCalculatedPosition[MissingPositions[i]] = _tuplesOrdered.Count - 1;
 				}
 
-				if (!_newTuplesPositions.Contains(MissingPositions[i]))
-					_newTuplesPositions.Add(MissingPositions[i]);
+				int calculatedPos = (!nullOnTop ? i : _tuplesOrdered.Count - 1);
+				if (!_newTuplesPositions.Contains(calculatedPos))
+					_newTuplesPositions.Add(calculatedPos);
 			}
 			OnTuplesReceived(_tuplesReceived, (int[])_newTuplesPositions.ToArray(typeof(int)));
 			_newTuplesPositions.Clear();
@@ -302,7 +313,7 @@ namespace Ixnetra.News.UI.Controls
 			{
 				for (int i = end; i >= 0; i--)
 				{
-					if ((decimal)_tuplesValuesOrdered[i] < Value)
+					if (((decimal)_tuplesValuesOrdered[i] < Value && ascending) || ((decimal)_tuplesValuesOrdered[i] > Value && !ascending))
 						return i + 1;
 				}
 			}
@@ -655,7 +666,7 @@ namespace Ixnetra.News.UI.Controls
 					{
 						levelSpan = ds.Root.GenerationCount - dcOffset + 1;
 					}
-					else levelSpan = -(level - dcOffsetOne);
+					else levelSpan = -(level - th - dcOffsetOne);
 				}
 				else levelSpan = 1;
 			}
