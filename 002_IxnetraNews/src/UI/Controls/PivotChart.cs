@@ -304,9 +304,9 @@ namespace Ixnetra.News.UI.Controls
                     column = new DataColumn(k.ToString());
                     string[] tupleMemberIDS = columns.GetTuple(k);
                     column.Caption = GetTuplesNames(tupleMemberIDS, columnDimensionSelections);
-                    // Keyed by tuple index; the duplicate checks look names up by position, so the
-                    // two agree only while no earlier tuple is hidden.
-                    TupleNames.Add(k, tupleMemberIDS);
+                    // Keyed by position among the value columns, as the duplicate checks look
+                    // names up by position.
+                    TupleNames.Add(countColumns, tupleMemberIDS);
                     column.DataType = typeof(float);
                     InputDataTable.Columns.Add(column);
                     countColumns++;
@@ -332,7 +332,7 @@ namespace Ixnetra.News.UI.Controls
                     row = InputDataTable.NewRow();
                     string[] idMemberRows = rows.GetTuple(i);
                     row["LabelY"] = GetTuplesNames(idMemberRows, rowDimensionSelections);
-                    TupleNames.Add(i, idMemberRows);
+                    TupleNames.Add(validLineCount, idMemberRows);
                     for (int j = 0; j < columncount; j++) {
                         if ((TestColumns && columnsAxe.gridHeader.GetColVisibility(j)) || (!TestColumns && columnsAxe.gridHeader.GetRowVisibility(j))) {
                             // gridContent is indexed [row, column] of the table; when series run
@@ -468,12 +468,12 @@ namespace Ixnetra.News.UI.Controls
             {
                 row = InputDataTable.NewRow();
                 string[] idMemberRow = PivotAxes[(int)Axe.Y].TuplesManager.GetTuple(i);
-                TupleNames.Add(i, idMemberRow);
+                TupleNames[InputDataTable.Rows.Count] = idMemberRow;
                 row[0] = GetTuplesNames(idMemberRow, RowDimensionSelections);
                 // Missing cells count as 0, so with hiding on they are dropped too.
                 row[1] = gridContent[i, 0] != null ? gridContent[i, 0].ValueNumeric : 0;
-                // A row left out here still has its tuple in TupleNames at index i, so after an
-                // omitted row the duplicate check pairs names with the wrong tuples.
+                // TupleNames is keyed by the row's position in the table, so the tuple of a row
+                // left out here is overwritten by the next one.
                 if (!testZero || Convert.ToSingle(row[1]) != 0) // row with 0 not added to the table
                     InputDataTable.Rows.Add(row);
             }
@@ -577,6 +577,7 @@ namespace Ixnetra.News.UI.Controls
                         ftt.ChartType = f.ChartType;
                         formats.Add(ftt);
                         chartContent.Format = Format.MergeFormats(formats);
+                        formats.Clear();
                     }
 
                     // The branches are exclusive: ValueInBars wins over Scale, and Scale over
