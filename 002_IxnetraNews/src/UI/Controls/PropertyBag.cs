@@ -42,7 +42,7 @@ namespace Ixnetra.News.UI.Controls
         {
             get
             {
-                return (short)base.BaseGet(0);
+                return Convert.ToInt16(base.BaseGet(0));
             }
             set
             {
@@ -334,6 +334,7 @@ namespace Ixnetra.News.UI.Controls
             {
                 if (fieldInfo.GetCustomAttributes(typeof(DoNotSaveAttribute), true).Length == 0)
                 {
+                    if (typeToReturn.GetField(fieldInfo.Name) == null) continue;
                     try
                     {
                         typeToReturn.GetField(fieldInfo.Name).SetValue(toReturn, fieldInfo.GetValue(o));
