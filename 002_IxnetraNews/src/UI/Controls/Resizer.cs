@@ -19,7 +19,7 @@ namespace Ixnetra.News.UI.Controls
 		/// </summary>
 		[DoNotSave] private PivotAxe _axe;
 		public Hashtable DimensionLevelSizes = new Hashtable();
-		public ListDictionary PositionSizes;
+		public ListDictionary PositionSizes = new ListDictionary();
 
 		public ArrayList ModifiedLevels = new ArrayList();
 		public ArrayList ModifiedPositions = new ArrayList();
@@ -234,6 +234,7 @@ namespace Ixnetra.News.UI.Controls
 		private void AdjustNewMemberPositions()
 		{
 			ListDictionary newPositionSizes = new ListDictionary();
+			ListDictionary newTuplePosition = new ListDictionary();
 			foreach(DictionaryEntry de in PositionSizes)
 			{
 				string[] oldPosition = (string[])_oldTuplePosition[de.Key];
@@ -243,29 +244,35 @@ namespace Ixnetra.News.UI.Controls
 					if(!newPositionSizes.Contains(newPosition))
 						newPositionSizes.Add(newPosition, de.Value);
 					_oldTuplePosition.Remove(de.Key);
-					string[] tmpTuple = (string[])_oldTuplePosition[newPosition];
+					string[] tmpTuple = (string[])newTuplePosition[newPosition];
 					if(tmpTuple == null)
-						_oldTuplePosition.Add(newPosition, _axe.TuplesManager.GetTuple(newPosition));
+						newTuplePosition.Add(newPosition, _axe.TuplesManager.GetTuple(newPosition));
 					else
-						_oldTuplePosition[newPosition] = _axe.TuplesManager.GetTuple(newPosition);
+						newTuplePosition[newPosition] = _axe.TuplesManager.GetTuple(newPosition);
 				}
 				else
 					_oldTuplePosition.Remove(de.Key);
 			}
 			PositionSizes = newPositionSizes;
+			_oldTuplePosition = newTuplePosition;
 		}
 
 		private void FindAndAdjustNewPositions()
 		{
 			ListDictionary newPositionSizes = new ListDictionary();
+			ListDictionary newTuplePosition = new ListDictionary();
 			foreach(DictionaryEntry de in PositionSizes)
 			{
 				string[] oldPosition = (string[])_oldTuplePosition[(int)de.Key];
 				int newPosition = _axe.TuplesManager.GetTuplePosition(oldPosition);
-				if(newPosition != -1)
+				if(newPosition != -1 && !newPositionSizes.Contains(newPosition))
+				{
 					newPositionSizes.Add(newPosition, de.Value);
+					newTuplePosition.Add(newPosition, _axe.TuplesManager.GetTuple(newPosition));
+				}
 			}
 			PositionSizes = newPositionSizes;
+			_oldTuplePosition = newTuplePosition;
 		}
 
 		#endregion
