@@ -971,7 +971,7 @@ namespace Ixnetra.News.UI.Controls {
                 case ViewStyleEnum.PageLayout:
                     foreach (PageView view in this.PageViews)
                         view.Top += this.scrolledY - e.NewValue;
-                    this.rulerLeft.Scroll = this.scrolledY - e.NewValue;
+                    this.rulerLeft.Scroll = -e.NewValue;
                     break;
                 case ViewStyleEnum.ControlLayout:
                     break;

@@ -206,9 +206,8 @@ namespace Ixnetra.News.UI.Controls
 			set
 			{
 				_scroll = value;
-				// Adds the value to the current Top, so offsets accumulate. Setting 10 twice moves
-				// the rulers down 20 pixels.
-				rlsContainer.Top = rlsContainer.Top + _scroll;
+				// Offsets the rulers from the page start by the scroll value.
+				rlsContainer.Top = _startpagepos + _scroll;
 			}
 			get
 			{
