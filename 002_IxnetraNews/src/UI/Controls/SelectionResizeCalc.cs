@@ -37,7 +37,7 @@ namespace Ixnetra.News.UI.Controls
             offsetHeight = (int)((float)ratioVer * TargetRect.Height);
 
 			// horizontal
-		    if (Action.Corner == MouseActionCornerEnum.Undefined || Action.Corner == MouseActionCornerEnum.TopLeft )
+		    if (Action.Corner == MouseActionCornerEnum.Undefined || Action.Corner == MouseActionCornerEnum.TopLeft || Action.Corner == MouseActionCornerEnum.BottomLeft )
 			{
 				// left
 				if (-TargetRect.Width + offsetWidth > 0)
