@@ -230,8 +230,10 @@ namespace Ixnetra.News.UI.Controls
 			}
 
 			// Pinto el item de color de fondo
-			g.FillRectangle(new SolidBrush(SystemColors.Window),totalRect);
-			g.FillRectangle(new SolidBrush(backColor),textRectangle);
+			g.FillRectangle(SystemBrushes.Window,totalRect);
+			SolidBrush backBrush = new SolidBrush(backColor);
+			g.FillRectangle(backBrush,textRectangle);
+			backBrush.Dispose();
 
 			// Parte posterior: Imagen del +/-
 			if ( (item.Member.Children!=null) && (item.Member.Children.Count>0))
@@ -268,15 +270,21 @@ namespace Ixnetra.News.UI.Controls
 				font = Font;
 			}
 
+			SolidBrush foreBrush = new SolidBrush(foreColor);
 			g.DrawString(text,
 				font,
-				new SolidBrush(foreColor),
+				foreBrush,
 				new Rectangle(textRectangle.X,textRectangle.Y +adjustmentYPixels,
 				textRectangle.Width,textRectangle.Height - adjustmentYPixels));	
 
 			// focus rectangle
 			if (index == prevSelectionIndex)
 				ControlPaint.DrawFocusRectangle(g,textRectangle,foreColor,backColor);
+
+			foreBrush.Dispose();
+			if (item.Bold)
+				font.Dispose();
+			g.Dispose();
 				
 		}
 
@@ -526,6 +534,7 @@ namespace Ixnetra.News.UI.Controls
 		{
 			int index = -1;		// Indice siguiente al elemento
 			int level = -1;		// Nivel
+			int nIdxChild = -1;
 			if (next != null)
 			{
 				index = GetIndexByMember(next);
@@ -539,9 +548,11 @@ namespace Ixnetra.News.UI.Controls
 			// Buscar el padre de child
 			if (child.Parent != null)
 			{
-				int nIdxChild = GetIndexByMember(child.Parent);
+				nIdxChild = GetIndexByMember(child.Parent);
 				level = this[nIdxChild].Level;
 			}
+			if (index == -1 && nIdxChild != -1)
+				index = GetLastDescendantIndex(nIdxChild) + 1;
 			if (index == -1)
 				index = this.Items.Count;
 
