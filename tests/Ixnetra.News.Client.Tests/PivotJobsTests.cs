@@ -55,6 +55,25 @@ namespace Ixnetra.News.Client.Tests
 		}
 
 		[Fact]
+		public void EnterOnACubeReachedWithTheArrowKeysExploresIt()
+		{
+			ed.Ui(() => ed.App.cmdFile.New());
+			ed.Ui(() =>
+			{
+				CubeTree tree = EditorOnService.Field<CubeTree>(EditorOnService.Field<panExploring>(ed.App, "panExploring"), "cubeTreeView");
+				TreeView nodes = EditorOnService.Field<TreeView>(tree, "treeView1");
+				TreeNode sales = nodes.Nodes[0].Nodes.Cast<TreeNode>().Single(n => n.Text == EditorOnService.ServerName).Nodes[0].Nodes[0];
+				EditorOnService.Call(nodes, "OnKeyDown", new KeyEventArgs(Keys.Home));
+				for (int i = 0; i < 100 && nodes.SelectedNode != sales; i++)
+					EditorOnService.Call(nodes, "OnKeyDown", new KeyEventArgs(Keys.Down));
+				EditorOnService.Call(tree, "treeView1_KeyPress", nodes, new KeyPressEventArgs('\r'));
+			});
+
+			Assert.Equal("Sales", ed.Ui(() => Pivot.GetOlapCube(0).CubeName));
+			Assert.Empty(ed.Unexpected);
+		}
+
+		[Fact]
 		public void MergingTheBudgetCubeAddsItsMeasure()
 		{
 			Explore();

@@ -34,6 +34,8 @@ namespace Ixnetra.News.UI
 		/// for deliberate picks and not for arrow-key moves.
 		/// </summary>
 		private bool _clickFired = false;
+		/// <summary>What made the selection, from BeforeSelect: Mono raises AfterSelect with Unknown whatever made it.</summary>
+		private TreeViewAction _selectAction = TreeViewAction.Unknown;
 		#endregion
 		
 		public CubeTree()
@@ -157,6 +159,7 @@ namespace Ixnetra.News.UI
 			this.treeView1.TabIndex = 0;
 			this.treeView1.KeyPress += new System.Windows.Forms.KeyPressEventHandler(this.treeView1_KeyPress);
 			this.treeView1.MouseUp += new System.Windows.Forms.MouseEventHandler(this.treeView1_MouseUp);
+			this.treeView1.BeforeSelect += new System.Windows.Forms.TreeViewCancelEventHandler(this.treeView1_BeforeSelect);
 			this.treeView1.AfterSelect += new System.Windows.Forms.TreeViewEventHandler(this.treeView1_AfterSelect);
 			this.treeView1.Click += new System.EventHandler(this.treeView1_Click);
 			// 
@@ -395,8 +398,14 @@ namespace Ixnetra.News.UI
 			
 		}
 
+		private void treeView1_BeforeSelect(object sender, TreeViewCancelEventArgs e)
+		{
+			_selectAction = e.Action;
+		}
+
 		/// <summary>
-		/// A selection without a pending click or key is dropped. The finally block always clears
+		/// A selection without a pending click or key opens nothing; it is dropped unless it was made
+		/// with the arrow keys, so Enter or Space can still open it. The finally block always clears
 		/// both the flag and the selection, so picking the same cube again still changes the
 		/// selection.
 		/// </summary>
@@ -406,7 +415,10 @@ namespace Ixnetra.News.UI
 
 			if(!_clickFired) 
 			{
-				treeView1.SelectedNode = null;
+				if(_selectAction != TreeViewAction.ByKeyboard) 
+				{
+					treeView1.SelectedNode = null;
+				}
 				return;
 			}
 
