@@ -37,9 +37,10 @@ namespace Ixnetra.News.UI
 		public static DialogResult Show(Exception c, bool PromptCredentials)
 		{
 			// The caller's position in the count decides whether it is the one that shows UI.
-			_threadCount ++;
-			int local = _threadCount;
+			int local = System.Threading.Interlocked.Increment(ref _threadCount);
 			DialogResult returnResult = DialogResult.None;
+			try
+			{
 			lock(typeof(ErrorBox))
 			{
 				if(local ==1)
@@ -121,14 +122,18 @@ namespace Ixnetra.News.UI
 				
 				}
 			}
+			}
+			finally
+			{
 			// The first caller publishes its result for the others, and the last one out resets it
 			// to None.
-			_threadCount--;
+			int remaining = System.Threading.Interlocked.Decrement(ref _threadCount);
 			if(local ==1)
 				currentResult = returnResult;
 			else returnResult = currentResult;
-			if(_threadCount ==0)
+			if(remaining ==0)
 				currentResult = DialogResult.None;
+			}
 
 			return returnResult;
 	
