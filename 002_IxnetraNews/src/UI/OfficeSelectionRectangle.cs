@@ -16,7 +16,8 @@ namespace Ixnetra.News.UI
 
 		public OfficeSelectionRectangle()
 		{
-			// The Timers.Timer keeps its default interval; Elapsed may fire off the UI thread.
+			// The Timers.Timer keeps its default interval; Elapsed is marshalled to the UI thread.
+			tChecker.SynchronizingObject = this;
 			tChecker.Elapsed += new ElapsedEventHandler (tChecker_Elapsed);
 		}
 
@@ -61,11 +62,12 @@ namespace Ixnetra.News.UI
 
 		private void tChecker_Elapsed(object sender, System.Timers.ElapsedEventArgs e)
 		{
-			// Hides only when the pointer is outside on both axes; Location is parent-relative
-			// while MousePosition is in screen coordinates.
-			if(Control.MousePosition.X < this.Location.X || Control.MousePosition.X > this.Location.X + this.Width)
+			// Hides only when the pointer is outside on both axes; Location is converted to
+			// screen coordinates to match MousePosition.
+			Point loc = this.Parent == null ? this.Location : this.Parent.PointToScreen(this.Location);
+			if(Control.MousePosition.X < loc.X || Control.MousePosition.X > loc.X + this.Width)
 			{
-				if(Control.MousePosition.Y < this.Location.Y || Control.MousePosition.Y > this.Location.Y + this.Height)
+				if(Control.MousePosition.Y < loc.Y || Control.MousePosition.Y > loc.Y + this.Height)
 				{
 					this.Visible = false;
 					tChecker.Enabled = false;
