@@ -89,6 +89,8 @@ namespace Ixnetra.News.UI
 			this.label1.TabIndex = 1;
 			this.label1.Text = "Page1";
 			this.label1.TextAlign = System.Drawing.ContentAlignment.BottomCenter;
+			this.Controls.Add(this.label1);
+			this.label1.BringToFront();
 			this.BackColor = System.Drawing.Color.White;  
 			this.ForeColor = System.Drawing.SystemColors.Window;
 			
