@@ -35,7 +35,7 @@ namespace Ixnetra.News.ExceptionsManager
 		{
 			try
 			{
-				string msg = string.Empty;
+				string msg = ex.Message;
 				if(ex.Message.IndexOf("404") != -1) 
 					msg = GetLabel("ERR_HTTP_NOT_FOUND");
 				else if(ex.Message.IndexOf("405") != -1) 

@@ -28,5 +28,11 @@ namespace Ixnetra.News.Tests
 			Assert.Equal("File not found: a.dll", Parser.ParseException(
 				new System.Reflection.TargetInvocationException(new FileNotFoundException("m", "a.dll"))));
 		}
+
+		[Fact]
+		public void ParserKeepsTheTextOfAnyOtherWebError()
+		{
+			Assert.Equal("The operation has timed out", Parser.ParseException(new System.Net.WebException("The operation has timed out")));
+		}
 	}
 }
