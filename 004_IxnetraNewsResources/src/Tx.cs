@@ -245,9 +245,12 @@ namespace Ixnetra.News.Resources{
 					// translation.
 					if (ret == null)
 						ret = TAG;
-					// Add throws if another thread cached the same key between the check and here,
-					// since the table is shared without locking.
-					_cache.Add(TAG + '\t' + LANGUAGE, ret);
+					// Another thread may have cached the same key between the check and here,
+					// so the shared table is written under a lock and the entry overwritten.
+					lock (_cache.SyncRoot)
+					{
+						_cache[TAG + '\t' + LANGUAGE] = ret;
+					}
 
 					return ret;
 				}
