@@ -291,7 +291,7 @@ namespace Ixnetra.News.RemoteServer
 		{
 			if (ConfigurationSettings.AppSettings[prefijo + key] == null)
 				prefijo = "";
-			return "YES" == ConfigurationSettings.AppSettings[prefijo + key].ToString();
+			return "YES" == ConfigurationSettings.AppSettings[prefijo + key];
 		}
 
 		/// <summary>
@@ -303,6 +303,8 @@ namespace Ixnetra.News.RemoteServer
 			string prefijo = "";
 			string buildIndex = HttpContext.Current.Request.ServerVariables["APPL_MD_PATH"];
 			int foundAt = buildIndex.ToLower().IndexOf("root/") + 4;
+			if (buildIndex.ToLower().IndexOf("root/") == -1)
+				return string.Empty;
 			int foundAt2 = buildIndex.LastIndexOf("/", buildIndex.Length-1);
 		
 			if (foundAt == foundAt2)
@@ -322,6 +324,8 @@ namespace Ixnetra.News.RemoteServer
 			string sufijo = "";
 			string buildIndex = HttpContext.Current.Request.ServerVariables["APPL_MD_PATH"];
 			int foundAt = buildIndex.ToLower().IndexOf("root/") + 4;
+			if (buildIndex.ToLower().IndexOf("root/") == -1)
+				return sufijo;
 			int foundAt2 = buildIndex.LastIndexOf("/");
 			int foundAtCandidate = 0; //lastindex of
 

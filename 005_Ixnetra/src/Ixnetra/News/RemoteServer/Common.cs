@@ -37,7 +37,7 @@ namespace Ixnetra.News.RemoteServer
          // accepted on later requests.
          string user = "{" + Guid.NewGuid().ToString() + "}";
          cookie = new HttpCookie("user",user);
-         cookie.Expires = new DateTime(2015, 1, 25);
+         cookie.Expires = DateTime.MaxValue;
          context.Response.Cookies.Add(cookie);
          return user;
         }
@@ -305,7 +305,7 @@ namespace Ixnetra.News.RemoteServer
 		// text "YES" counts as true.
 		if ( ConfigurationSettings.AppSettings[ prefijo + key ]==null)
 			prefijo = "";
-		return "YES" == ConfigurationSettings.AppSettings[prefijo + key].ToString();
+		return "YES" == ConfigurationSettings.AppSettings[prefijo + key];
 	 }
 
      public static string GetPrefijo()
@@ -318,6 +318,8 @@ namespace Ixnetra.News.RemoteServer
       // "/LM/W3SVC/1/ROOT/a/b/app" this gives 16.
       int scaIni = pathCompleto.ToLower().IndexOf("root/") + 4;//inicio del path a la aplicación sin "LM/W3SVC/1/ROOT"
 
+      if (pathCompleto.ToLower().IndexOf("root/") == -1)
+       return string.Empty;
       int scaFin = pathCompleto.LastIndexOf(@"/", pathCompleto.Length - 1);//el ultimo "/" del path (el de mas a la drcha)
       if (scaFin == scaIni)
        return string.Empty;
@@ -340,6 +342,8 @@ namespace Ixnetra.News.RemoteServer
 
       int scaIni = pathCompleto.ToLower().IndexOf("root/") + 4;//inicio del path a la aplicación sin "LM/W3SVC/1/ROOT"
 
+      if (pathCompleto.ToLower().IndexOf("root/") == -1)
+       return prefijo;
       int scaFin = pathCompleto.LastIndexOf(@"/");//el ultimo "/" del path (el de mas a la drcha)
       int scaFin2 = 0;
       // Walks back over at most two '/' characters and keeps only the segment found on the second
