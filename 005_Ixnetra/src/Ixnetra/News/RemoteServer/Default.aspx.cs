@@ -11,7 +11,7 @@ namespace Ixnetra.News.RemoteServer
 		
 		private void Page_Load(object sender, System.EventArgs e)
 		{
-			Response.Write("News server is running, for configuration go to "+this.Page.Request.Url.ToString().ToLower().Replace("service","admin")); 
+			Response.Write("News server is running, for configuration go to "+HttpUtility.HtmlEncode(this.Page.Request.Url.ToString().ToLower().Replace("service","admin"))); 
 		}
 
 		#region Web Form Designer generated code
