@@ -44,8 +44,8 @@ namespace Ixnetra.News.Server {
         internal Folder baseGetFolder(string path, bool createOnFail) {
             ITable folderTable = GlobalTable.Table(typeof(Folder));
             // The type is appended as the last hex digits, so 3 gives ...0003; a type of 10 or
-            // more gives a longer last group.
-            Guid storageGuid = new Guid(String.Format("00000000-0000-0000-0000-00000000000{0}", _storageType.ToString()));
+            // more fills more digits of the same 12-digit last group.
+            Guid storageGuid = new Guid(String.Format("00000000-0000-0000-0000-{0}", _storageType.ToString().PadLeft(12, '0')));
             path = path.Replace("\\", "/");
             if (path.EndsWith("/")) {
                 path = path.Substring(0, path.Length - 1);
