@@ -49,7 +49,13 @@ namespace Ixnetra.News.Server
 
             // An idle entry is taken only when it is still open; a closed one is dropped and the
             // caller's own connection is opened.
-            IDbConnection PooledConn = (IDbConnection)IdleConnections[GetKey(Conn, Conn.ConnectionString)];
+            IDbConnection PooledConn;
+            lock (IdleConnections.SyncRoot)
+            {
+                PooledConn = (IDbConnection)IdleConnections[GetKey(Conn, Conn.ConnectionString)];
+                if (PooledConn != null)
+                    IdleConnections.Remove(GetKey(Conn, Conn.ConnectionString));
+            }
 
             //If the object is not connected, then destroy
 
@@ -97,8 +103,6 @@ namespace Ixnetra.News.Server
                    
 
             }
-            else
-                IdleConnections.Remove(GetKey(Conn, PooledConn.ConnectionString));
                 
 
 
