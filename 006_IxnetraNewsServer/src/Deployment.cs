@@ -116,7 +116,13 @@ namespace Ixnetra.News.Server
 		public int GetClientFileCount()
 		{
 			object[] files = internalGetClient();
-			return (int)( files.Length / 2 );
+			int iCount = 0;
+
+			for (int x = 0; x < files.Length; x += 2)
+				if ( files[x] != null )
+					iCount++;
+
+			return iCount;
 		}
 
 		public int GetClientSize()
