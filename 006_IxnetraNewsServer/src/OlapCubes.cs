@@ -544,9 +544,8 @@ namespace Ixnetra.News.Server
             Hashtable colTuplasOrder = new Hashtable();
             Hashtable rowTuplasOrder = new Hashtable();
 
-            // The sort tuple is joined without separators, while result tuples are tab-joined. A
-            // match therefore needs a single-member tuple. For example, {"[A]"} becomes "[A]", but
-            // {"[A]","[B]"} becomes "[A][B]" and cannot equal "[A]\t[B]".
+            // The sort tuple is tab-joined in the same way as the result tuples. For example,
+            // {"[A]"} becomes "[A]" and {"[A]","[B]"} becomes "[A]\t[B]".
             string sortColTuple = TupleToString(SortTupleCol);
             string sortRowTuple = TupleToString(SortTupleRow);
 
@@ -639,7 +638,11 @@ namespace Ixnetra.News.Server
                 return null;
             string Result = "";
             for (int i = 0; i < Tuple.Length; i++)
+            {
                 Result += Tuple[i];
+                if (i != Tuple.Length - 1)
+                    Result += "\t";
+            }
             return Result;
         }
 
@@ -1020,7 +1023,7 @@ namespace Ixnetra.News.Server
                                         if (!IsNumeric(data.ToString()))
                                             DC.AddResult(cs % dataCellSetsCount, 0);
                                         else if (IsNumeric(data.ToString()))
-                                            DC.AddResult(cs % dataCellSetsCount, decimal.Parse(data.ToString(), System.Globalization.NumberStyles.Any));
+                                            DC.AddResult(cs % dataCellSetsCount, decimal.Parse(data.ToString(), System.Globalization.NumberStyles.Any, System.Globalization.NumberFormatInfo.InvariantInfo));
                                     }
                                     else if (!(data is string))
                                         DC.AddResult(cs % dataCellSetsCount, (decimal)data);
@@ -1262,7 +1265,8 @@ namespace Ixnetra.News.Server
         }
 
         /// <summary>
-        /// Rebuilds the result in plain form with every all-zero row and column removed. Cell
+        /// Rebuilds the result in plain form with all-zero rows and columns removed, as the flags
+        /// request. Cell
         /// indexes are renumbered from 0 in the order they are kept.
         /// </summary>
         private QueryResults TrimZero(QueryResults result, bool ExcludeZeroRows, bool ExcludeZeroColumns)
@@ -1274,6 +1278,10 @@ namespace Ixnetra.News.Server
             bool[] ZeroColsInfo = null;
 
             GetZeroInfo(cs, out ZeroRowsInfo, out ZeroColsInfo);
+            if (!ExcludeZeroRows)
+                ZeroRowsInfo = new bool[ZeroRowsInfo.Length];
+            if (!ExcludeZeroColumns)
+                ZeroColsInfo = new bool[ZeroColsInfo.Length];
 
             string[] newPlain = BuildNewPlain(cs, ZeroRowsInfo, ZeroColsInfo);
             Result = new QueryResults(newPlain);
