@@ -95,8 +95,8 @@ namespace Ixnetra.News.Server
 			{
 				ConnString = template;
 				ConnString = ConnString.Replace("{$SERVER}", server);
-				ConnString = ConnString.Replace("{$CATALOG}", catalog);
-				ConnString = ConnString.Replace("{$CUBE}", cube);
+				ConnString = ConnString.Replace("{$CATALOG}", oc.Catalog);
+				ConnString = ConnString.Replace("{$CUBE}", oc.CubeName);
 				Credential = null;
 				// Checks the raw template, so the User Id/Password suffix is added only when the
 				// template has no user placeholder.
@@ -112,8 +112,8 @@ namespace Ixnetra.News.Server
 					OlapCube ods = new OlapCube(catalog, cube);
 					ods.Server = oc.Server;
 					credential = UserCredentials.GetCredential(ods);
-					// Each continue rebuilds the whole string, so a wider-scope credential also
-					// yields a string without that cube or catalog.
+					// Each continue widens only the credential lookup scope; the string keeps the
+					// requested cube and catalog.
 					if (credential == null && cube != "")
 					{
 						cube = "";
