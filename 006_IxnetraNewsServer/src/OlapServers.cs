@@ -26,7 +26,7 @@ namespace Ixnetra.News.Server
 
 		public DataTable GetAllCubes(OlapServer ds, Credential c, bool extendedInfo)
 		{
-			return GetAllCubes(ds, null, extendedInfo, true);
+			return GetAllCubes(ds, c, extendedInfo, true);
 		}
 
         /// <summary>
