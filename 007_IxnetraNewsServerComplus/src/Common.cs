@@ -152,8 +152,9 @@ namespace Ixnetra.News.Server.Complus
 			}
 			catch(Exception ex)
 			{
-				Manager.LogException(ex.InnerException);
-				ret=ex.InnerException;
+				Exception inner=ex.InnerException!=null?ex.InnerException:ex;
+				Manager.LogException(inner);
+				ret=inner;
 			}
 			return ret;
 		}

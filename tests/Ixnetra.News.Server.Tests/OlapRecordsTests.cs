@@ -77,5 +77,11 @@ namespace Ixnetra.News.Server.Tests
 			service.Go("OlapServers.RemoveServer", updated);
 			Assert.Null(service.Go("OlapServers.GetServer", server.Name));
 		}
+
+		[Fact]
+		public void ACallWithArgumentsOfTheWrongTypeReturnsTheError()
+		{
+			Assert.Throws<ArgumentException>(() => service.Go("OlapServers.GetAllCubes", "Local", null));
+		}
 	}
 }
