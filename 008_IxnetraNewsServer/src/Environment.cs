@@ -124,9 +124,10 @@ namespace Ixnetra.News.Server
 		/// </summary>
 		public static void ClearUser()
 		{
-			// Frees the named slot itself rather than storing null, so later reads see no user
-			// until SetCurrentUser runs again.
-			Thread.FreeNamedDataSlot("NwUserId");
+			// Stores null in this thread's slot rather than freeing the named slot, so later reads
+			// on this thread see no user until SetCurrentUser runs again.
+			LocalDataStoreSlot slot = Thread.GetNamedDataSlot("NwUserId");
+			Thread.SetData(slot, null);
 		}
 
 		private static string GetCurrentUserFromThread()
