@@ -31,7 +31,7 @@ namespace Ixnetra.News.Server.EssBase
 
 			// The two setup strings differ only in {SUPMISSINGROWS}, which suppresses rows with no
 			// data.
-			if (this.includeEmpty)
+			if (this._includeEmptyRows)
 				queryString.Append(extraSetupEmpty);
 			else
 				queryString.Append(extraSetupNonEmpty);
