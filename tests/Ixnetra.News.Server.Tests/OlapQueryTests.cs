@@ -259,6 +259,20 @@ namespace Ixnetra.News.Server.Tests
 			Assert.Equal("33", cells["[Time].[2005]/[Geography].[Canada]/[Product].[Drinks]|[Measures].[Units]"]);
 		}
 
+		[Theory]
+		[InlineData(MDX)]
+		[InlineData("Ixnetra.News.Server.MDXCompression.MDX, Ixnetra.News.Server.MDXCompression")]
+		[InlineData("Ixnetra.News.Server.oldMDXCompression.MDX, Ixnetra.News.Server.oldMDXCompression")]
+		public void MdxGeneratorsWriteAQueryWithoutARowsAxis(string queryGenType)
+		{
+			ReportNodeRoot q = Query();
+			Add(q.ColumnsAxis, "Measures", M("[Measures].[Units]"));
+			q.Children.Remove(q.RowsAxis);
+			string text = ((IQueryGen)Activator.CreateInstance(Type.GetType(queryGenType, true))).GetQueryString(q);
+			Assert.Contains("[Measures].[Units]", text);
+			Assert.DoesNotContain("On 1", text);
+		}
+
 		[Fact]
 		public void EssbaseGeneratorWritesAReportScript()
 		{

@@ -59,10 +59,13 @@ namespace Ixnetra.News.Server.MDX
 			if(!IncludeEmptyColumns)textContent.Append("NON EMPTY ");
 			textContent.Append(RecurseNodesAndGetMDXString(queryDef.ColumnsAxis));
 			textContent.Append("\nOn 0 ");
-			textContent.Append(", ");
-			if(!IncludeEmptyRows)textContent.Append("\nNON EMPTY ");
-			textContent.Append(RecurseNodesAndGetMDXString(queryDef.RowsAxis));
-			textContent.Append("\nOn 1 ");
+			if(queryDef.RowsAxis!=null)
+			{
+				textContent.Append(", ");
+				if(!IncludeEmptyRows)textContent.Append("\nNON EMPTY ");
+				textContent.Append(RecurseNodesAndGetMDXString(queryDef.RowsAxis));
+				textContent.Append("\nOn 1 ");
+			}
 			textContent.Append("\nFROM ");
 			// A cube name already starting with a bracket is used as is; any other name gets
 			// wrapped, e.g. Sales becomes [Sales].
