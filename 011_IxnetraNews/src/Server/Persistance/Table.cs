@@ -90,7 +90,7 @@ namespace Ixnetra.News.Server.Persistance
 			try
 			{
 				SqlConnection sc = new SqlConnection(_connectionString);
-				string sqlCommand = "select * from " + _tableName + " where parent = '{" + parentid.ToString() + "}' AND name=@name";
+				string sqlCommand = "select * from " + _tableName + " where " + (parentid == Guid.Empty ? "parent is null" : "parent = '{" + parentid.ToString() + "}'") + " AND name=@name";
 				SqlDataAdapter sda = new SqlDataAdapter(sqlCommand, sc);
 				sda.SelectCommand.Parameters.AddWithValue("@name", name);
 				DataSet ds = new DataSet();
@@ -160,7 +160,7 @@ namespace Ixnetra.News.Server.Persistance
 		public object[] List(Guid parentId, Type arrayType)
 		{
 			SqlConnection sc = new SqlConnection(_connectionString);
-			string sqlCommand = "select * from " + _tableName + " where parent = '{" + parentId.ToString() + "}' order by Name";
+			string sqlCommand = "select * from " + _tableName + " where " + (parentId == Guid.Empty ? "parent is null" : "parent = '{" + parentId.ToString() + "}'") + " order by Name";
 			SqlDataAdapter sda = new SqlDataAdapter(sqlCommand, sc);
 			DataSet ds = new DataSet();
 			sda.Fill(ds);
@@ -271,7 +271,7 @@ namespace Ixnetra.News.Server.Persistance
 				OdbcConnection sc = new OdbcConnection(_connectionString);
 				// ODBC binds "?" placeholders by position, not by name; the "@name" label is
 				// ignored.
-				string sqlCommand = "select * from " + _tableName + " where parent = '{" + parentid.ToString() + "}' AND name=?";
+				string sqlCommand = "select * from " + _tableName + " where " + (parentid == Guid.Empty ? "parent is null" : "parent = '{" + parentid.ToString() + "}'") + " AND name=?";
 				OdbcDataAdapter sda = new OdbcDataAdapter(sqlCommand, sc);
 				sda.SelectCommand.Parameters.AddWithValue("@name", name);
 				DataSet ds = new DataSet();
@@ -337,7 +337,7 @@ namespace Ixnetra.News.Server.Persistance
 		public object[] List(Guid parentId, Type arrayType)
 		{
 			OdbcConnection sc = new OdbcConnection(_connectionString);
-			string sqlCommand = "select * from " + _tableName + " where parent = '{" + parentId.ToString() + "}' order by Name";
+			string sqlCommand = "select * from " + _tableName + " where " + (parentId == Guid.Empty ? "parent is null" : "parent = '{" + parentId.ToString() + "}'") + " order by Name";
 			OdbcDataAdapter sda = new OdbcDataAdapter(sqlCommand, sc);
 			DataSet ds = new DataSet();
 			sda.Fill(ds);
@@ -615,7 +615,7 @@ namespace Ixnetra.News.Server.Persistance
 				//Busqueda segun parte de la clave primaria
 				DataView dv = new DataView(dt);
 				// Single quotes in the name are doubled so the RowFilter expression stays valid.
-				string filter = "[Parent] = '" + id.ToString() + "' AND name='" + name.Replace("'", "''") + "'";
+				string filter = (id == Guid.Empty ? "[Parent] IS NULL" : "[Parent] = '" + id.ToString() + "'") + " AND name='" + name.Replace("'", "''") + "'";
 				dv.RowFilter = filter;
 				
 				//Make return object
@@ -690,7 +690,7 @@ namespace Ixnetra.News.Server.Persistance
 			DataTable dt = GetDataTable(false);
 			
 			DataView dv = new DataView(dt);
-			string filter = "[Parent] = '" + parent.ToString() + "'";
+			string filter = parent == Guid.Empty ? "[Parent] IS NULL" : "[Parent] = '" + parent.ToString() + "'";
 			dv.RowFilter = filter;
 			// The sort by name matches the database backends' order by Name.
 			dv.Sort = "Name";
@@ -738,12 +738,12 @@ namespace Ixnetra.News.Server.Persistance
 			{
 				DataTable dt = GetDataTable(true, parentId);
 				DataView view = new DataView(dt);
-				// Find on this view returns a single matching row, so only one child row per call
-				// is removed.
+				// FindRows on this view returns every matching row, so all child rows are
+				// removed.
 				view.Sort = "[Parent]";
-				int pos = view.Find(parentId);
-				if (pos > -1)
-					dt.Rows.Remove(view[pos].Row);
+				DataRowView[] found = view.FindRows(parentId);
+				foreach (DataRowView rv in found)
+					dt.Rows.Remove(rv.Row);
 				SaveDataTable(dt, parentId);
 				view.Dispose();
 			}
