@@ -165,17 +165,17 @@ namespace Ixnetra.News.Server.Persistance
 			int n = fis.Length - typeof(BaseStorageElement).GetFields().Length;
             Object[] o = new object[n * 2];
 			
-			int j;
+			int j, k = 0;
 			FieldInfo fi;
 			for (j = 0; j < fis.Length; j++ )
 			{
 				fi = fis[j];
 				if (typeof(BaseStorageElement).GetField(fi.Name) == null)
 				{
-					// Entries are indexed by the field's position in fis, which includes base
-					// fields as well.
-					o[j * 2] = fi.Name;
-					o[j * 2 + 1] = fi.GetValue(value);
+					// Entries are indexed by a separate counter of subclass-only fields.
+					o[k * 2] = fi.Name;
+					o[k * 2 + 1] = fi.GetValue(value);
+					k++;
 				}
 			}
 			
