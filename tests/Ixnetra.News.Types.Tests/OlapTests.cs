@@ -77,6 +77,21 @@ namespace Ixnetra.News.Types.Tests
 		}
 
 		[Fact]
+		public void ACredentialErrorTravelsWithoutTheServersPassword()
+		{
+			OlapCube cube = new OlapCube("Sales", "Q1");
+			cube.Server = new OlapServer();
+			cube.Server.Username = "alice";
+			cube.Server.Password = "secret";
+			MemoryStream m = new MemoryStream();
+			new Serializator().Serialize(m, new CredentialException(new Exception("login failed"), cube));
+			m.Position = 0;
+
+			Assert.Equal("", ((CredentialException)new Serializator().Deserialize(m)).Cube.Server.Password);
+			Assert.Equal("secret", cube.Server.Password);
+		}
+
+		[Fact]
 		public void FullCubeSurvivesThePackedTransfer()
 		{
 			FullCube cube = new FullCube();

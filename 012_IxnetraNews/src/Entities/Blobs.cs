@@ -1,4 +1,6 @@
 using System;
+using System.IO;
+using System.Runtime.Serialization.Formatters.Binary;
 using Ixnetra.News.Resources;
 using Ixnetra.News.Server.Persistance;
 
@@ -69,15 +71,16 @@ namespace Ixnetra.News.Entities
         public override void GetObjectData(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context)
         {
             base.GetObjectData(info, context);
-            // This changes the same server object the cube points to, so the live instance also
-            // loses its credentials.
-            if(this.Cube != null && this.Cube.Server != null) {
-                Cube.Server.Username = "";
-                Cube.Server.Password = "";
+            // The credentials are cleared on a copy of the cube, so the live instance keeps them.
+            OlapCube cube = this.Cube;
+            if(cube != null && cube.Server != null) {
+                cube = CopyCube(cube);
+                cube.Server.Username = "";
+                cube.Server.Password = "";
             }
             // The cube is stored under "Cube"; the serialization constructor below reads it back
             // by that name.
-            info.AddValue("Cube", Cube);
+            info.AddValue("Cube", cube);
         }
         /// <summary>
         /// Restores Cube from the "Cube" entry written by GetObjectData.
@@ -86,6 +89,17 @@ namespace Ixnetra.News.Entities
             : base(info, context)
         {
             Cube = (OlapCube)info.GetValue("Cube", typeof(OlapCube));
+        }
+
+        private static OlapCube CopyCube(OlapCube cube)
+        {
+            BinaryFormatter formatter = new BinaryFormatter();
+            using (MemoryStream stream = new MemoryStream())
+            {
+                formatter.Serialize(stream, cube);
+                stream.Position = 0;
+                return (OlapCube)formatter.Deserialize(stream);
+            }
         }
 	}
     #endregion
