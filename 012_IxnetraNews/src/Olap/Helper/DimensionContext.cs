@@ -172,6 +172,7 @@ namespace Ixnetra.News.Olap.Helper
             // The results cache is shared, not copied, so results added through a clone are
             // visible in the original.
             r.queryResults = queryResults;
+            r.CubeToFilter = CubeToFilter;
             for (int i = 0; i < base.Count; ++i)
                 r.Add(BaseGetKey(i), (Element)BaseGet(i));
             return r;
