@@ -94,7 +94,7 @@ namespace Ixnetra.News.Olap.Helper
             if (_sortedList == null) _sortedList = new ArrayList();
             _sortedList.Clear();
             i = 0;
-            RebuildPositionsRecursive(this._root, ref i);
+            if (this._root != null) RebuildPositionsRecursive(this._root, ref i);
         }
 
         private void RebuildPositionsRecursive(DimensionSelectionItem dsiParent, ref int CurrentPos)
@@ -300,7 +300,7 @@ namespace Ixnetra.News.Olap.Helper
                         _shadowPlain[shadow.ShadowedMemberId] = holdingArrayList;
                     }
 
-                    holdingArrayList.Add(shadow);
+                    if (!holdingArrayList.Contains(shadow)) holdingArrayList.Add(shadow);
                 }
                 else if (holdingArrayList != null)
                 {
@@ -397,9 +397,9 @@ namespace Ixnetra.News.Olap.Helper
                 // The replacement takes the old item's slot among its siblings so the sibling
                 // order stays the same.
                 Position = dsiParent.Children.IndexOf(OldDsi);
-                RemoveItem(OldDsi);
                 dsiParent.InsertChild(dsi, Position);
                 dsi.Parent = dsiParent;
+                RemoveItem(OldDsi);
             }
 
             // Indexes the new subtree by member id, overwriting any entries for the same ids.
@@ -420,6 +420,7 @@ namespace Ixnetra.News.Olap.Helper
             if (root.Member.MemberType == MemberType.Calculated &&
                 root.Selected && !_calculatedPlain.Contains(root.Member))
                 _calculatedPlain.Add(root.Member);
+            if (root.Selected) UpdateShadowPlainList(root, true);
         }
 
         public Member GetMemberByID(string memberID)
