@@ -152,7 +152,7 @@ namespace Ixnetra.News.Olap.Helper {
 					TextEncoding.Encode(this._memberId)!=this.Dimension.Dimension.Root.ID)
 				{
 					//A memory root accepts the normal root it contains, otherwise the dimension is cleared because its not the actual root
-					if(!(this.Dimension.Dimension.Root.MemberType==MemberType.MemoryRoot && IsMemberContained(Dimension.Dimension.Root.Children,this._member)))
+					if(!(this.Dimension.Dimension.Root.MemberType==MemberType.MemoryRoot && IsMemberContained(Dimension.Dimension.Root.Children,this._memberId)))
 					{
 						this.Dimension.Clear();                            
 						return;
@@ -213,10 +213,10 @@ namespace Ixnetra.News.Olap.Helper {
 			return null;
 		}
 
-		private bool IsMemberContained(ArrayList Container,Member m)
+		private bool IsMemberContained(ArrayList Container,string id)
 		{
 			foreach(Member c in Container)
-				if(c.ID==m.ID)
+				if(c.ID==id)
 					return true;
 			return false;
 		}
@@ -286,7 +286,7 @@ namespace Ixnetra.News.Olap.Helper {
 
 		public DimensionSelectionItem GetFirstDescendantSelected()
 		{
-			for(int i=0;i<this.Children.Count;i++)
+			for(int i=0;i<this.ChildCount;i++)
 			{
 				if(this.Children[i].Selected)
 					return this.Children[i];
