@@ -121,7 +121,7 @@ namespace Ixnetra.News.Olap.Helper
 						baseCubeDim.TotalMembers+=MoveMember(memoryRoot,addedCubeDim.Root,newCubeMask);
 					}
 					else
-						ApplyMemberOnExistent(baseCubeDim.Root,addedCubeDim.Root,newCubeMask);
+						baseCubeDim.TotalMembers+=ApplyMemberOnExistent(baseCubeDim.Root,addedCubeDim.Root,newCubeMask);
 				}
 				else
 					//Dimensions can be merged "directly"
