@@ -459,7 +459,7 @@ namespace Ixnetra.News.Olap.Helper
         /// <summary>
         /// Lines are joined by '\n', so a name or ID containing '\n' shifts the fields Load reads.
         /// With no default member, fields 3 onward are absent. The shadowed ID that Load expects in
-        /// field 7 is never written.
+        /// field 7 is written only for a shadow default member.
         /// </summary>
         private byte[] CreateDimensionHeader(Dimension d, bool useUnicode)
         {
@@ -476,6 +476,8 @@ namespace Ixnetra.News.Olap.Helper
                 save.Append(d.DefaultMember.ID.ToString() + "\n");
                 save.Append(d.DefaultMember.Name.ToString() + "\n");
                 save.Append(((int)d.DefaultMember.MemberType).ToString() + "\n");
+                if (d.DefaultMember is ShadowMember)
+                    save.Append(((ShadowMember)d.DefaultMember).ShadowedMemberId + "\n");
             }
             return StringToBytes(save.ToString(), useUnicode);
         }
@@ -523,7 +525,7 @@ namespace Ixnetra.News.Olap.Helper
             string memId = m.ID;
             string memName = m.Name;
             if (!Features.Current.Contains(FeaturesEnum.SupportNewLineChars))
-                if (memName.IndexOf("\r\n") != -1 || memName.IndexOf("\t") != -1)
+                if (memName.IndexOf("\n") != -1 || memName.IndexOf("\t") != -1)
                     throw new Exception("NEWS: The member name of the member with id '" + memId.Replace("\r\n", "").Replace("\t", "") + "' has enters or tabs in it. \n\nThis must be fixed this in order to view this cube.");
             // With label-derived IDs no ID is stored at all; otherwise the parent prefix and then
             // the brackets are stripped, the reverse of the load order.
