@@ -196,7 +196,7 @@ namespace Ixnetra.News.Olap.Helper.Functions
 				else
 				{
 					DimensionContext context;
-					DimensionContext bounds = ((Element)argumentsToSolve[i]).Bounds;
+					DimensionContext bounds = ((Element)argumentsToSolve[i]).Bounds.Clone();
 
 					// A member reference carries itself into its bounds so the merged context
 					// points at that member.
