@@ -190,6 +190,14 @@ namespace Ixnetra.News.Types.Tests
 		}
 
 		[Fact]
+		public void IntTakesTheIntegerPart()
+		{
+			Int i = new Int();
+			i.AddArgument(new Scalar(2.7m));
+			Assert.Equal(2m, i.Solve(new DimensionContext(0)).Value);
+		}
+
+		[Fact]
 		public void MdxGeneratorWritesTheQuery()
 		{
 			ReportNodeRoot root = new ReportNodeRoot();

@@ -33,8 +33,8 @@ namespace Ixnetra.News.Olap.Helper.Functions
 				return null;
 			
 			try {
-				// Math.Round on a decimal rounds half to even, so 2.5 gives 2 and 3.5 gives 4.
-				return new Scalar(System.Math.Round(Arguments[0].Value));
+				// Math.Floor on a decimal rounds down, so 2.7 gives 2 and -2.3 gives -3.
+				return new Scalar(System.Math.Floor(Arguments[0].Value));
 			} catch {
 				return new Scalar(true);
 			}
