@@ -198,6 +198,14 @@ namespace Ixnetra.News.Types.Tests
 		}
 
 		[Fact]
+		public void EncodedNamesDecodeAsTheyWere()
+		{
+			Features.Current[FeaturesEnum.SupportNewLineChars] = null;
+			try { Assert.Equal("100%total\n", TextEncoding.Decode(TextEncoding.Encode("100%total\n"))); }
+			finally { Features.Current.Remove(FeaturesEnum.SupportNewLineChars); }
+		}
+
+		[Fact]
 		public void MdxGeneratorWritesTheQuery()
 		{
 			ReportNodeRoot root = new ReportNodeRoot();

@@ -46,13 +46,28 @@ namespace Ixnetra.News.Olap.Helper
             else
                 decoded = s;
 
-            decoded = decoded.Replace("%t", "\t");
-            decoded = decoded.Replace("%n", "\n");
-            decoded = decoded.Replace("%r", "\r");
-            decoded = decoded.Replace("%0", "\0");
-            // "%%" is undone last, but a sequence like "%%t" is still read as "%" plus a tab,
-            // because "%t" is replaced first.
-            decoded = decoded.Replace("%%", "%");
+            // Escapes are read left to right, so "%%t" is read as "%" followed by "t".
+            var sb = new System.Text.StringBuilder(decoded.Length);
+            for (int i = 0; i < decoded.Length; i++)
+            {
+                char c = decoded[i];
+                if (c != '%' || i + 1 >= decoded.Length)
+                {
+                    sb.Append(c);
+                    continue;
+                }
+                char next = decoded[++i];
+                switch (next)
+                {
+                    case 't': sb.Append('\t'); break;
+                    case 'n': sb.Append('\n'); break;
+                    case 'r': sb.Append('\r'); break;
+                    case '0': sb.Append('\0'); break;
+                    case '%': sb.Append('%'); break;
+                    default: sb.Append('%').Append(next); break;
+                }
+            }
+            decoded = sb.ToString();
 
             return decoded;
         }
