@@ -43,7 +43,10 @@ namespace Ixnetra.News.Olap
 						DataRow dr = dt.NewRow();
 						Cell c = queryResult[x];
 						dr[0] = ((Member)queryResult.Axes[0].Positions[x].Members[0]).Caption;
-						dr[1] = c.FormattedValue.ToString(CultureInfo.InvariantCulture);
+						if(c.FormattedValue == null)
+							dr[1] = "";
+						else
+							dr[1] = c.FormattedValue.ToString(CultureInfo.InvariantCulture);
 						dt.Rows.Add(dr);
 					}
 				}
