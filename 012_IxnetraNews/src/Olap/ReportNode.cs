@@ -223,6 +223,13 @@ namespace Ixnetra.News.Olap
 			id = Guid.NewGuid();
 		}
 
+		///<Summary>Restore the owner of the children collection after deserialization</Summary>
+		[OnDeserialized]
+		private void RestoreChildrenParent(StreamingContext context)
+		{
+			Children.Parent = this;
+		}
+
 		#endregion
 
 		#region Public methods
