@@ -177,9 +177,9 @@ namespace CymeTia
 				    edSvc.DropDownControl(listpanel);
 				    cnt=0;
 				    foreach (CheckItem ok in checklist.CheckedItems){
-					    // Adding assumes each flag is a distinct single bit; overlapping members
-					    // would add a shared bit twice and give a wrong value.
-					    cnt+=ok.value;
+					    // Or-ing combines the flags, so a bit shared by overlapping members
+					    // is counted only once.
+					    cnt|=ok.value;
 				        }
 				    return Enum.ToObject(context.PropertyDescriptor.PropertyType,cnt);
 			        }
