@@ -6,6 +6,7 @@ namespace wPDF
 	using System.Drawing;
 	using System.Drawing.Imaging;
 	using System.IO;
+	using System.Runtime.InteropServices;
 	using System.Text;
 
 	[Serializable]
@@ -67,6 +68,12 @@ namespace wPDF
 		private float curr_h;
 
 		private static object SyncRoot = new object();
+
+		[DllImport("gdi32.dll")]
+		private static extern bool DeleteEnhMetaFile(IntPtr hemf);
+
+		[DllImport("gdi32.dll")]
+		private static extern bool DeleteObject(IntPtr hObject);
 
 		[Category("No active page")]
 		[Description("Triggered before a pdf document is opened")]
@@ -686,6 +693,17 @@ namespace wPDF
 					pdf_env = 0;
 				}
 			}
+
+			if (disposing && RefCanvas != null)
+			{
+				CallBackHandler.RemovePDFControl(this);
+				RefCanvas.ReleaseHdc(RefCanvasHDC);
+				RefCanvas.Dispose();
+				RefCanvas = null;
+				RefBitmap.Dispose();
+			}
+
+			base.Dispose(disposing);
 		}
 
 		private void CheckIfClosed()
@@ -1239,6 +1257,7 @@ namespace wPDF
 				aCanvas = null;
 				IntPtr handle = aMetafile.GetHenhmetafile();
 				wPDFWrap.DrawMetafile(pdf_env, handle, 0, 0, PageRect.Width, PageRect.Height, xres, yres);
+				DeleteEnhMetaFile(handle);
 				aCanvasUsed = false;
 			}
 		}
@@ -1335,7 +1354,11 @@ namespace wPDF
 					StartPage(metafile, 100);
 				}
 
-				wPDFWrap.DrawMetafile(pdf_env, metafile.GetHenhmetafile(), 0, 0, PageRect.Width, PageRect.Height, xres, yres);
+				Metafile copy = metafile.Clone() as Metafile;
+				IntPtr hemf = copy.GetHenhmetafile();
+				wPDFWrap.DrawMetafile(pdf_env, hemf, 0, 0, PageRect.Width, PageRect.Height, xres, yres);
+				DeleteEnhMetaFile(hemf);
+				copy.Dispose();
 
 				if (ownPage)
 				{
@@ -1377,7 +1400,9 @@ namespace wPDF
 								StartPage(copy, ZoomValue);
 							}
 
-							wPDFWrap.DrawMetafile(pdf_env, (copy as Metafile).GetHenhmetafile(), 0, 0, PageRect.Width, PageRect.Height, 0, 0);
+							IntPtr hemf = (copy as Metafile).GetHenhmetafile();
+							wPDFWrap.DrawMetafile(pdf_env, hemf, 0, 0, PageRect.Width, PageRect.Height, 0, 0);
+							DeleteEnhMetaFile(hemf);
 
 							if (ownPage)
 							{
@@ -1386,7 +1411,9 @@ namespace wPDF
 						}
 						else
 						{
-							wPDFWrap.DrawMetafile(pdf_env, (copy as Metafile).GetHenhmetafile(), 0, 0, PageRect.Width, PageRect.Height, 0, 0);
+							IntPtr hemf = (copy as Metafile).GetHenhmetafile();
+							wPDFWrap.DrawMetafile(pdf_env, hemf, 0, 0, PageRect.Width, PageRect.Height, 0, 0);
+							DeleteEnhMetaFile(hemf);
 						}
 					}
 					finally
@@ -1453,11 +1480,15 @@ namespace wPDF
 					{
 						// This branch assumes a non-JPEG, non-metafile Image is a Bitmap; any
 						// other Image type makes the cast null.
-						wPDFWrap.DrawBMP(pdf_env, 0, 0, PageRect.Width, PageRect.Height, (AnyImage as Bitmap).GetHbitmap());
+						IntPtr hbmp = (AnyImage as Bitmap).GetHbitmap();
+						wPDFWrap.DrawBMP(pdf_env, 0, 0, PageRect.Width, PageRect.Height, hbmp);
+						DeleteObject(hbmp);
 					}
 					else
 					{
-						wPDFWrap.DrawBMP(pdf_env, x, y, w, h, (AnyImage as Bitmap).GetHbitmap());
+						IntPtr hbmp = (AnyImage as Bitmap).GetHbitmap();
+						wPDFWrap.DrawBMP(pdf_env, x, y, w, h, hbmp);
+						DeleteObject(hbmp);
 					}
 
 					if (ownPage)
