@@ -891,33 +891,33 @@ namespace Ixnetra.News.UI.Controls
             this.Navigation = new Navigation(this);
 
             // COLUMNAS
-            this.Axes[(int)A_COLUMNS].Direction = FillDirection.COLUMNS;
-            this.Axes[(int)A_COLUMNS].gridHeader = new Ixnetra.UI.Controls.Grid.GridContent();
-            this.Axes[(int)A_COLUMNS].DimensionSelections = this.ColumnDimensionSelections;
-            this.Axes[(int)A_COLUMNS].Resizer = new Resizer(this.Axes[0]);
-            this.Axes[(int)A_COLUMNS].Resizer.PositionSizes = new ListDictionary();
-            this.Axes[(int)A_COLUMNS].Resizer.SizesChanged += 
+            this.Axes[A_COLUMNS].Direction = FillDirection.COLUMNS;
+            this.Axes[A_COLUMNS].gridHeader = new Ixnetra.UI.Controls.Grid.GridContent();
+            this.Axes[A_COLUMNS].DimensionSelections = this.ColumnDimensionSelections;
+            this.Axes[A_COLUMNS].Resizer = new Resizer(this.Axes[0]);
+            this.Axes[A_COLUMNS].Resizer.PositionSizes = new ListDictionary();
+            this.Axes[A_COLUMNS].Resizer.SizesChanged += 
                 new EventHandler(this.Resizer_SizesChanged);
-            if (this.DefaultHeaderFormats[(int)A_COLUMNS] == null ||
-                !this.DefaultHeaderFormats[(int)A_COLUMNS].Format.IsInitialized)
-                this.DefaultHeaderFormats[(int)A_COLUMNS] = this.Axes[(int)A_COLUMNS].DefaultHeaderFormat;
+            if (this.DefaultHeaderFormats[A_COLUMNS] == null ||
+                !this.DefaultHeaderFormats[A_COLUMNS].Format.IsInitialized)
+                this.DefaultHeaderFormats[A_COLUMNS] = this.Axes[A_COLUMNS].DefaultHeaderFormat;
             else
-                this.Axes[(int)A_COLUMNS].DefaultHeaderFormat = this.DefaultHeaderFormats[(int)A_COLUMNS];
+                this.Axes[A_COLUMNS].DefaultHeaderFormat = this.DefaultHeaderFormats[A_COLUMNS];
 
 
             // FILAS
-            this.Axes[(int)A_ROWS].Direction = FillDirection.ROWS;
-            this.Axes[(int)A_ROWS].gridHeader = new Ixnetra.UI.Controls.Grid.GridContent();
-            this.Axes[(int)A_ROWS].DimensionSelections = this.RowDimensionSelections;
-            this.Axes[(int)A_ROWS].Resizer = new Resizer(this.Axes[1]);
-            this.Axes[(int)A_ROWS].Resizer.PositionSizes = new ListDictionary();
-            this.Axes[(int)A_ROWS].Resizer.SizesChanged +=
+            this.Axes[A_ROWS].Direction = FillDirection.ROWS;
+            this.Axes[A_ROWS].gridHeader = new Ixnetra.UI.Controls.Grid.GridContent();
+            this.Axes[A_ROWS].DimensionSelections = this.RowDimensionSelections;
+            this.Axes[A_ROWS].Resizer = new Resizer(this.Axes[1]);
+            this.Axes[A_ROWS].Resizer.PositionSizes = new ListDictionary();
+            this.Axes[A_ROWS].Resizer.SizesChanged +=
                 new EventHandler(this.Resizer_SizesChanged);
-            if (this.DefaultHeaderFormats[(int)A_ROWS] == null ||
-                !this.DefaultHeaderFormats[(int)A_ROWS].Format.IsInitialized)
-                this.DefaultHeaderFormats[(int)A_ROWS] = this.Axes[(int)A_ROWS].DefaultHeaderFormat;
+            if (this.DefaultHeaderFormats[A_ROWS] == null ||
+                !this.DefaultHeaderFormats[A_ROWS].Format.IsInitialized)
+                this.DefaultHeaderFormats[A_ROWS] = this.Axes[A_ROWS].DefaultHeaderFormat;
             else
-                this.Axes[(int)A_ROWS].DefaultHeaderFormat = this.DefaultHeaderFormats[(int)A_ROWS];
+                this.Axes[A_ROWS].DefaultHeaderFormat = this.DefaultHeaderFormats[A_ROWS];
 
             if (this.DefaultCellFormat == null ||
                 !this.DefaultCellFormat.Format.IsInitialized)
@@ -1464,7 +1464,7 @@ namespace Ixnetra.News.UI.Controls
             bool isFilter = this.FilterDimensionSelections.Contains(Dimension);
             RemoveFromCollections(Dimension);
             this.RowDimensionSelections.Add(Dimension);
-            this.Axes[(int)A_COLUMNS].SortTuple = null;
+            this.Axes[A_COLUMNS].SortTuple = null;
 
             if(isFilter) SelectFirstDimensionLevel(Dimension);
 
@@ -1492,7 +1492,7 @@ namespace Ixnetra.News.UI.Controls
             bool isFilter = this.FilterDimensionSelections.Contains(Dimension);
             RemoveFromCollections(Dimension);
             this.ColumnDimensionSelections.Add(Dimension);
-            this.Axes[(int)A_ROWS].SortTuple = null;
+            this.Axes[A_ROWS].SortTuple = null;
 
             if (isFilter) SelectFirstDimensionLevel(Dimension);
 
@@ -1513,7 +1513,7 @@ namespace Ixnetra.News.UI.Controls
         public void ResizeLevelPosition(Ixnetra.UI.Controls.Axe Direction, int LevelPosition, int OffSet, bool IsLevel)
         {
             // Si la medida se refiere al primer eje, el resizing se hace auto sobre el segundo eje
-            int nResize = (Direction == Ixnetra.UI.Controls.Axe.COLUMNS) ? (int)A_ROWS : (int)A_COLUMNS;
+            int nResize = (Direction == Ixnetra.UI.Controls.Axe.COLUMNS) ? A_ROWS : A_COLUMNS;
             PivotAxes[nResize].Resizer.RegisterResizeLevelPosition(LevelPosition, OffSet, IsLevel);
 
             // No permitimos hacer más chica una posición que el mínimo
@@ -1951,9 +1951,9 @@ namespace Ixnetra.News.UI.Controls
                     {
                         string[] tupleAxeX;
                         if (axis == AxisType.COLUMNS)
-                            tupleAxeX = Axes[(int)A_COLUMNS].TuplesManager.GetTuple(col);
+                            tupleAxeX = Axes[A_COLUMNS].TuplesManager.GetTuple(col);
                         else
-                            tupleAxeX = Axes[(int)A_ROWS].TuplesManager.GetTuple(row);
+                            tupleAxeX = Axes[A_ROWS].TuplesManager.GetTuple(row);
 
                         // Slot n of the tuple is taken as dimension n of this collection. This
                         // relies on tuple slots being in the same order as the axis dimension
@@ -2857,15 +2857,15 @@ namespace Ixnetra.News.UI.Controls
                 }
             }
             else if ((fie & Ixnetra.UI.Controls.FormattableItemsEnum.Columns) > 0)
-                this.PivotAxes[(int)A_COLUMNS].DefaultHeaderFormat.Format.Traffic.Clear();
+                this.PivotAxes[A_COLUMNS].DefaultHeaderFormat.Format.Traffic.Clear();
             else if ((fie & Ixnetra.UI.Controls.FormattableItemsEnum.Rows) > 0)
-                this.PivotAxes[(int)A_ROWS].DefaultHeaderFormat.Format.Traffic.Clear();
+                this.PivotAxes[A_ROWS].DefaultHeaderFormat.Format.Traffic.Clear();
             else if ((fie & Ixnetra.UI.Controls.FormattableItemsEnum.Values) > 0)
                 this.DefaultCellFormat.Format.Traffic.Clear();
             else if ((fie & Ixnetra.UI.Controls.FormattableItemsEnum.Whole) > 0)
             {
-                this.PivotAxes[(int)A_COLUMNS].DefaultHeaderFormat.Format.Traffic.Clear();
-                this.PivotAxes[(int)A_ROWS].DefaultHeaderFormat.Format.Traffic.Clear();
+                this.PivotAxes[A_COLUMNS].DefaultHeaderFormat.Format.Traffic.Clear();
+                this.PivotAxes[A_ROWS].DefaultHeaderFormat.Format.Traffic.Clear();
                 this.DefaultCellFormat.Format.Traffic.Clear();
             }
             RegenerateFormatting();
@@ -2896,15 +2896,15 @@ namespace Ixnetra.News.UI.Controls
             }
             else if ((fie & Ixnetra.UI.Controls.FormattableItemsEnum.Columns) > 0)
             {
-                al.Add(this.PivotAxes[(int)A_COLUMNS].DefaultHeaderFormat.Format);
+                al.Add(this.PivotAxes[A_COLUMNS].DefaultHeaderFormat.Format);
                 al.Add(f);
-                this.PivotAxes[(int)A_COLUMNS].DefaultHeaderFormat.Format = Ixnetra.UI.Controls.Format.MergeFormats(al);
+                this.PivotAxes[A_COLUMNS].DefaultHeaderFormat.Format = Ixnetra.UI.Controls.Format.MergeFormats(al);
             }
             else if ((fie & Ixnetra.UI.Controls.FormattableItemsEnum.Rows) > 0)
             {
-                al.Add(this.PivotAxes[(int)A_ROWS].DefaultHeaderFormat.Format);
+                al.Add(this.PivotAxes[A_ROWS].DefaultHeaderFormat.Format);
                 al.Add(f);
-                this.PivotAxes[(int)A_ROWS].DefaultHeaderFormat.Format = Ixnetra.UI.Controls.Format.MergeFormats(al);
+                this.PivotAxes[A_ROWS].DefaultHeaderFormat.Format = Ixnetra.UI.Controls.Format.MergeFormats(al);
             }
             else if ((fie & Ixnetra.UI.Controls.FormattableItemsEnum.Values) > 0)
             {
@@ -2914,13 +2914,13 @@ namespace Ixnetra.News.UI.Controls
             }
             else if ((fie & Ixnetra.UI.Controls.FormattableItemsEnum.Whole) > 0)
             {
-                al.Add(this.PivotAxes[(int)A_COLUMNS].DefaultHeaderFormat.Format);
+                al.Add(this.PivotAxes[A_COLUMNS].DefaultHeaderFormat.Format);
                 al.Add(f);
-                this.PivotAxes[(int)A_COLUMNS].DefaultHeaderFormat.Format = Ixnetra.UI.Controls.Format.MergeFormats(al);
+                this.PivotAxes[A_COLUMNS].DefaultHeaderFormat.Format = Ixnetra.UI.Controls.Format.MergeFormats(al);
                 al.Clear();
-                al.Add(this.PivotAxes[(int)A_ROWS].DefaultHeaderFormat.Format);
+                al.Add(this.PivotAxes[A_ROWS].DefaultHeaderFormat.Format);
                 al.Add(f);
-                this.PivotAxes[(int)A_ROWS].DefaultHeaderFormat.Format = Ixnetra.UI.Controls.Format.MergeFormats(al);
+                this.PivotAxes[A_ROWS].DefaultHeaderFormat.Format = Ixnetra.UI.Controls.Format.MergeFormats(al);
                 al.Clear();
                 al.Add(DefaultCellFormat.Format);
                 al.Add(f);
@@ -3660,8 +3660,8 @@ namespace Ixnetra.News.UI.Controls
                     }
             if (IsDoingDrillThrough && CellForDrillThroughTupleX != null && CellForDrillThroughTupleY != null)
             {
-                int x = PivotAxes[(int)A_COLUMNS].TuplesManager.GetTuplePosition(CellForDrillThroughTupleX);
-                int y = PivotAxes[(int)A_ROWS].TuplesManager.GetTuplePosition(CellForDrillThroughTupleY);
+                int x = PivotAxes[A_COLUMNS].TuplesManager.GetTuplePosition(CellForDrillThroughTupleX);
+                int y = PivotAxes[A_ROWS].TuplesManager.GetTuplePosition(CellForDrillThroughTupleY);
                 if (x != -1 && y != -1)
                 {
 				    // The flag tells internalDrillThrough that this selection comes from code, so
@@ -4223,7 +4223,7 @@ namespace Ixnetra.News.UI.Controls
             //X
             if (cs.Axes[0].PositionsCount > 0)
             {
-                System.Collections.IList singleTupleVar = cs.Axes[(int)A_COLUMNS].Positions(0);
+                System.Collections.IList singleTupleVar = cs.Axes[A_COLUMNS].Positions(0);
                 string[] temp = GetTupleFromPosition(singleTupleVar);
                 int CubesDimensionPosition = Axes[A_COLUMNS].GetCubesDimensionPosition();
                 Axecs0_DimensionsOrder = Axes[A_COLUMNS].GetDimensionsOrderAsInTuple(temp, CubesDimensionPosition);               
@@ -4232,9 +4232,9 @@ namespace Ixnetra.News.UI.Controls
                 Axecs0_DimensionsOrder = new int[] { };
 
             //Y
-            if (cs.Axes[(int)A_ROWS].PositionsCount > 0)
+            if (cs.Axes[A_ROWS].PositionsCount > 0)
             {
-                System.Collections.IList singleTupleVar = cs.Axes[(int)A_ROWS].Positions(0);
+                System.Collections.IList singleTupleVar = cs.Axes[A_ROWS].Positions(0);
                 string[] temp = GetTupleFromPosition(singleTupleVar);
                 int CubesDimensionPosition = Axes[A_ROWS].GetCubesDimensionPosition();
                 Axecs1_DimensionsOrder = Axes[A_ROWS].GetDimensionsOrderAsInTuple(temp,CubesDimensionPosition);
@@ -4627,8 +4627,8 @@ namespace Ixnetra.News.UI.Controls
 
         private void internalDrillThrough(int row, int col)
         {
-            CellForDrillThroughTupleX = PivotAxes[(int)A_COLUMNS].TuplesManager.GetTuple(col);
-            CellForDrillThroughTupleY = PivotAxes[(int)A_ROWS].TuplesManager.GetTuple(row);
+            CellForDrillThroughTupleX = PivotAxes[A_COLUMNS].TuplesManager.GetTuple(col);
+            CellForDrillThroughTupleY = PivotAxes[A_ROWS].TuplesManager.GetTuple(row);
             if (DrillThroughEnabled)
                 FillDrillThroughTableContent(row, col);
 
@@ -4965,13 +4965,13 @@ namespace Ixnetra.News.UI.Controls
 		{
 			if (this._activeCell.Grid.Equals(this.gridRowHeaders))
 			{
-				Axe = this.PivotAxes[(int)A_COLUMNS];
+				Axe = this.PivotAxes[A_COLUMNS];
 				Pos = this._activeCell.Row;
 				Level = this._activeCell.Col;
 			}
 			else
 			{
-				Axe = this.PivotAxes[(int)A_ROWS];
+				Axe = this.PivotAxes[A_ROWS];
 				Pos = this._activeCell.Col;
 				Level = this._activeCell.Row;
 			}
@@ -5001,7 +5001,7 @@ namespace Ixnetra.News.UI.Controls
 				int Level = 0;
 				this.GetActiveCellLocation(out ActiveAxe, out ActiveGridPosition, out Level);
 				OtherAxe = (ActiveAxe.Direction == FillDirection.COLUMNS) ?
-					this.PivotAxes[(int)A_ROWS] : this.PivotAxes[(int)A_COLUMNS];
+					this.PivotAxes[A_ROWS] : this.PivotAxes[A_COLUMNS];
 			}
 
             dsi.Dimension.SetSelected(dsi.Member, false, !dsi.Dimension.DrillToBottom);
