@@ -4214,14 +4214,14 @@ namespace Ixnetra.News.UI.Controls
         private void LoadCS(Ixnetra.News.Olap.LightCellSet cs, int consultaId, OlapCube loadedCube)
         {
 			// Cache de tuplas para no hacer comparaciones
-			string[][] TuplesHeadersXCells = new string[cs.Axes[0].PositionsCount][];
-			string[][] TuplesHeadersYCells = new string[cs.Axes[1].PositionsCount][];
+			string[][] TuplesHeadersXCells = new string[cs.Axes[A_COLUMNS].PositionsCount][];
+			string[][] TuplesHeadersYCells = new string[cs.Axes[A_ROWS].PositionsCount][];
 
             int[] Axecs0_DimensionsOrder;
             int[] Axecs1_DimensionsOrder;
 
             //X
-            if (cs.Axes[0].PositionsCount > 0)
+            if (cs.Axes[A_COLUMNS].PositionsCount > 0)
             {
                 System.Collections.IList singleTupleVar = cs.Axes[A_COLUMNS].Positions(0);
                 string[] temp = GetTupleFromPosition(singleTupleVar);
@@ -4244,9 +4244,9 @@ namespace Ixnetra.News.UI.Controls
 
 
             // Columnas
-			for (int posX = 0; posX < cs.Axes[0].PositionsCount; posX++)
+			for (int posX = 0; posX < cs.Axes[A_COLUMNS].PositionsCount; posX++)
 			{
-				System.Collections.IList xxx = cs.Axes[0].Positions(posX);
+				System.Collections.IList xxx = cs.Axes[A_COLUMNS].Positions(posX);
 				
 				TuplesHeadersXCells[posX] = new string[Axecs0_DimensionsOrder.Length];
 				
@@ -4259,9 +4259,9 @@ namespace Ixnetra.News.UI.Controls
             }
 
             // Filas
-			for (int posY = 0; posY < cs.Axes[1].PositionsCount; posY++)
+			for (int posY = 0; posY < cs.Axes[A_ROWS].PositionsCount; posY++)
             {
-				System.Collections.IList xxx = cs.Axes[1].Positions(posY);
+				System.Collections.IList xxx = cs.Axes[A_ROWS].Positions(posY);
 				
 				TuplesHeadersYCells[posY] =new string[Axecs1_DimensionsOrder.Length];
 				
@@ -4272,15 +4272,15 @@ namespace Ixnetra.News.UI.Controls
                         TuplesHeadersYCells[posY][j] = FullCubeMerger.GetCubeId(loadedCube);
 
             }
-			for (int posX = 0; posX < cs.Axes[0].PositionsCount; posX++)
+			for (int posX = 0; posX < cs.Axes[A_COLUMNS].PositionsCount; posX++)
             {
-                int[] TuplaDimPosX = this.Axes[0].TuplesManager.GetTuplePositions(TuplesHeadersXCells[posX]);
+                int[] TuplaDimPosX = this.Axes[A_COLUMNS].TuplesManager.GetTuplePositions(TuplesHeadersXCells[posX]);
 
                 foreach (int posX2 in TuplaDimPosX)
                 {
-					for (int posY = 0; posY < cs.Axes[1].PositionsCount; posY++)
+					for (int posY = 0; posY < cs.Axes[A_ROWS].PositionsCount; posY++)
                     {
-                        int[] TuplaDimPosY = this.Axes[1].TuplesManager.GetTuplePositions(TuplesHeadersYCells[posY]);
+                        int[] TuplaDimPosY = this.Axes[A_ROWS].TuplesManager.GetTuplePositions(TuplesHeadersYCells[posY]);
                         foreach (int currentPosY in TuplaDimPosY)
                         {
                             if (currentPosY != -1 && posX2 != -1)
@@ -4288,7 +4288,7 @@ namespace Ixnetra.News.UI.Controls
                                 this.InsertaCelda(posX2, currentPosY, cs[posX, posY], consultaId);
                             }
                             else
-                                if (!(Axes[0].TuplesManager is PartialTuples) && !(Axes[1].TuplesManager is PartialTuples))
+                                if (!(Axes[A_COLUMNS].TuplesManager is PartialTuples) && !(Axes[A_ROWS].TuplesManager is PartialTuples))
                                     throw new Exception("Value not found in headers");
                         }
                     }
