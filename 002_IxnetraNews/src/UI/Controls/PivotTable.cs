@@ -4246,14 +4246,14 @@ namespace Ixnetra.News.UI.Controls
             // Columnas
 			for (int posX = 0; posX < cs.Axes[A_COLUMNS].PositionsCount; posX++)
 			{
-				System.Collections.IList xxx = cs.Axes[A_COLUMNS].Positions(posX);
+				System.Collections.IList positionMembers = cs.Axes[A_COLUMNS].Positions(posX);
 				
 				TuplesHeadersXCells[posX] = new string[Axecs0_DimensionsOrder.Length];
 				
                 // preparo los ordenes de acuerdo a mi query q viene 
                 for (int j = 0; j < Axecs0_DimensionsOrder.Length; j++)
 					if (Axecs0_DimensionsOrder[j] != -1)
-						TuplesHeadersXCells[posX][j] = xxx[Axecs0_DimensionsOrder[j]].ToString();
+						TuplesHeadersXCells[posX][j] = positionMembers[Axecs0_DimensionsOrder[j]].ToString();
                     else
                         TuplesHeadersXCells[posX][j] = FullCubeMerger.GetCubeId(loadedCube);
             }
@@ -4261,13 +4261,13 @@ namespace Ixnetra.News.UI.Controls
             // Filas
 			for (int posY = 0; posY < cs.Axes[A_ROWS].PositionsCount; posY++)
             {
-				System.Collections.IList xxx = cs.Axes[A_ROWS].Positions(posY);
+				System.Collections.IList positionMembers = cs.Axes[A_ROWS].Positions(posY);
 				
 				TuplesHeadersYCells[posY] =new string[Axecs1_DimensionsOrder.Length];
 				
 				for (int j = 0; j < Axecs1_DimensionsOrder.Length; j++)
 					if (Axecs1_DimensionsOrder[j] != -1)
-						TuplesHeadersYCells[posY][j] = xxx[Axecs1_DimensionsOrder[j]].ToString();
+						TuplesHeadersYCells[posY][j] = positionMembers[Axecs1_DimensionsOrder[j]].ToString();
                     else
                         TuplesHeadersYCells[posY][j] = FullCubeMerger.GetCubeId(loadedCube);
 
