@@ -278,7 +278,7 @@ namespace Ixnetra.News.Editor {
 		[DllImport("user32", SetLastError = true)]
 		private static extern short GetAsyncKeyState(int vKey);
 
-		const long VK_ESCAPE = 0x1B;
+		const int VK_ESCAPE = 0x1B;
 
 		#endregion
 
@@ -2856,7 +2856,7 @@ namespace Ixnetra.News.Editor {
             this.lblStatus.Refresh();
 
 			//Check if user wants to cancel the operation
-            short keyState = GetAsyncKeyState((int)VK_ESCAPE);
+            short keyState = GetAsyncKeyState(VK_ESCAPE);
             // The low bit of GetAsyncKeyState is set when Escape was pressed since the previous
             // query. Returning false asks the transfer to stop; returning true lets it continue.
             if ((keyState & 1) != 0)
