@@ -100,7 +100,7 @@ namespace Ixnetra.News.Editor {
 		private MenuItem menuItem10;
 		private MenuItem mnuProperties;
 		private MenuItem cmdView2;
-		private MenuItem mnuPageLayouyView;
+		private MenuItem mnuPageLayoutView;
 		private Ixnetra.News.UI.Controls.ReportView reportViewCenter;
 		private Ixnetra.News.UI.Controls.ReportView reportViewTop;
 		private Ixnetra.News.UI.Controls.ReportView reportViewPageLayout;
@@ -492,7 +492,7 @@ namespace Ixnetra.News.Editor {
 			this.menuItem10 = new System.Windows.Forms.MenuItem();
 			this.mnuProperties = new System.Windows.Forms.MenuItem();
 			this.cmdView2 = new System.Windows.Forms.MenuItem();
-			this.mnuPageLayouyView = new System.Windows.Forms.MenuItem();
+			this.mnuPageLayoutView = new System.Windows.Forms.MenuItem();
 			this.mnuPrintLayoutView = new System.Windows.Forms.MenuItem();
 			this.menuItem11 = new System.Windows.Forms.MenuItem();
 			this.mnuToolBar = new System.Windows.Forms.MenuItem();
@@ -1042,7 +1042,7 @@ namespace Ixnetra.News.Editor {
 			// 
 			this.cmdView2.Index = 2;
 			this.cmdView2.MenuItems.AddRange(new MenuItem[] {
-																this.mnuPageLayouyView,
+																this.mnuPageLayoutView,
 																this.mnuPrintLayoutView,
 																this.menuItem11,
 																this.mnuToolBar,
@@ -1059,10 +1059,10 @@ namespace Ixnetra.News.Editor {
 																this.mnuOptions});
 			this.cmdView2.Text = "&Ver";
 			// 
-			// mnuPageLayouyView
+			// mnuPageLayoutView
 			// 
-			this.mnuPageLayouyView.Index = 0;
-			this.mnuPageLayouyView.Text = "&Diseño de pantalla";
+			this.mnuPageLayoutView.Index = 0;
+			this.mnuPageLayoutView.Text = "&Diseño de pantalla";
 			// 
 			// mnuPrintLayoutView
 			// 
