@@ -243,7 +243,7 @@ namespace Ixnetra.News.Editor
 			{
 				for (int j = 0; j < Catalog.Operators.Length; j++) 
 				{
-					string aux = tempFormula.Clone().ToString();
+					string aux = tempFormula;
 					aux = KillContent(aux, 0, Direction.LeftToRight, "[", "]");
 					i = aux.IndexOf(Catalog.Operators[j]);
 					// Operators of equal precedence are taken left to right: the leftmost of them first.
