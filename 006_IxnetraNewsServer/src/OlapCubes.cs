@@ -1430,8 +1430,7 @@ namespace Ixnetra.News.Server
                 // dimension. A null entry leaves that column unrestricted.
                 object[] restrictions = new Object[] { cube.Catalog, null, cube.CubeName, dimension };
 
-                System.Data.DataTable data = (System.Data.DataTable)Connection.GetOleDbSchemaTable(Ixnetra.News.Server.SchemaGuid.Dimensions, restrictions);
-                return data;
+                return Connection.GetOleDbSchemaTable(Ixnetra.News.Server.SchemaGuid.Dimensions, restrictions);
             }
             catch (System.Reflection.TargetInvocationException targetex)
             {
@@ -1472,7 +1471,7 @@ namespace Ixnetra.News.Server
 
                 object[] restrictions = new Object[] { cube.Catalog, null, cube.CubeName, dimension };
 
-                System.Data.DataTable Data = (System.Data.DataTable)Connection.GetOleDbSchemaTable(Ixnetra.News.Server.SchemaGuid.Hierarchies, restrictions);
+                System.Data.DataTable Data = Connection.GetOleDbSchemaTable(Ixnetra.News.Server.SchemaGuid.Hierarchies, restrictions);
                 return Data;
             }
             finally
@@ -1503,7 +1502,7 @@ namespace Ixnetra.News.Server
                     hierarchy = null;
                 object[] restrictions = new Object[] { cube.Catalog, null, cube.CubeName, dimension, hierarchy };
 
-                System.Data.DataTable Data = (System.Data.DataTable)Connection.GetOleDbSchemaTable(Ixnetra.News.Server.SchemaGuid.Levels, restrictions);
+                System.Data.DataTable Data = Connection.GetOleDbSchemaTable(Ixnetra.News.Server.SchemaGuid.Levels, restrictions);
                 return Data;
             }
             finally
@@ -1615,7 +1614,7 @@ namespace Ixnetra.News.Server
 
                 object[] restrictions = new Object[] { cube.Catalog, null, cube.CubeName };
 
-                System.Data.DataTable Data = (System.Data.DataTable)Connection.GetOleDbSchemaTable(Ixnetra.News.Server.SchemaGuid.Measures, restrictions);
+                System.Data.DataTable Data = Connection.GetOleDbSchemaTable(Ixnetra.News.Server.SchemaGuid.Measures, restrictions);
 
                 return Data;
             }
@@ -1956,8 +1955,7 @@ namespace Ixnetra.News.Server
                 // tree operator.
                 object[] restrictions = new Object[] { cube.Catalog, null, cube.CubeName, dimension, hierarchy, level, null, member, uniquename, null, null, treeOp };
 
-                System.Data.DataTable data = (System.Data.DataTable)Connection.GetOleDbSchemaTable(Ixnetra.News.Server.SchemaGuid.Members, restrictions);
-                return data;
+                return Connection.GetOleDbSchemaTable(Ixnetra.News.Server.SchemaGuid.Members, restrictions);
             }
             finally
             {
@@ -1999,8 +1997,7 @@ namespace Ixnetra.News.Server
 
                 object[] restrictions = new Object[] { cube.Catalog, null, cube.CubeName };
 
-                System.Data.DataTable data = (System.Data.DataTable)Connection.GetOleDbSchemaTable(Ixnetra.News.Server.SchemaGuid.MemberProperties, restrictions);
-                return data;
+                return Connection.GetOleDbSchemaTable(Ixnetra.News.Server.SchemaGuid.MemberProperties, restrictions);
             }
             finally
             {
