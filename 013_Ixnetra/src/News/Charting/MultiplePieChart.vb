@@ -37,7 +37,9 @@ Public Class MultiplePieChart
         Dim updatedBounds As Rectangle = New Rectangle(bound.X, bound.Y, bound.Width - LegendWidth, bound.Height)
 
         'Vamos a pintar un rectangulo en blanco
-        g.FillRectangle(New SolidBrush(Color.White), updatedBounds)
+        Using whiteBrush As New SolidBrush(Color.White)
+            g.FillRectangle(whiteBrush, updatedBounds)
+        End Using
         Dim rc() As Rectangle = CalculateAllRectangles(SeriesCount, updatedBounds)
 
         If rc Is Nothing Then
