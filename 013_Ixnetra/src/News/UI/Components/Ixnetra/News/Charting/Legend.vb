@@ -62,7 +62,9 @@ Namespace News.UI.Components.Ixnetra.News.Charting
 			Dim seriesCount As Integer = m_datasource.SeriesCollection.Count
 
 			Dim bolde As New Pen(Color.Black)
-			g.FillRectangle(New SolidBrush(Color.FromArgb(246, 246, 246)), bound)
+			Using backBrush As New SolidBrush(Color.FromArgb(246, 246, 246))
+				g.FillRectangle(backBrush, bound)
+			End Using
 
 			' Header band 22 px tall, starting 2 px below the top of the bound.
 			Dim boundRef As New Rectangle(bound.X, bound.Y + 2, bound.Width, 22)
@@ -72,11 +74,15 @@ Namespace News.UI.Components.Ixnetra.News.Charting
 			formatTipo.LineAlignment = StringAlignment.Center
 			' An empty data source name falls back to the fixed caption "Referencias".
 			Dim labelTipo As String = If(Not String.Equals(m_datasource.Name, String.Empty), m_datasource.Name, "Referencias")
-			g.DrawString(labelTipo, New Font("Tahoma", 9), New SolidBrush(Color.Black), boundRef, formatTipo)
+			Using tipoFont As New Font("Tahoma", 9), tipoBrush As New SolidBrush(Color.Black)
+				g.DrawString(labelTipo, tipoFont, tipoBrush, boundRef, formatTipo)
+			End Using
 			' A grey line with a white line one pixel below it, inset 2 px on each side, separates
 			' the header from the entries.
-			g.DrawLine(New Pen(Color.FromArgb(197, 197, 197)), bound.X + 2, boundRef.Y + boundRef.Height, bound.X + bound.Width - 2, boundRef.Y + boundRef.Height)
-			g.DrawLine(New Pen(Color.White), bound.X + 2, boundRef.Y + boundRef.Height + 1, bound.X + bound.Width - 2, boundRef.Y + boundRef.Height + 1)
+			Using greyPen As New Pen(Color.FromArgb(197, 197, 197)), whitePen As New Pen(Color.White)
+				g.DrawLine(greyPen, bound.X + 2, boundRef.Y + boundRef.Height, bound.X + bound.Width - 2, boundRef.Y + boundRef.Height)
+				g.DrawLine(whitePen, bound.X + 2, boundRef.Y + boundRef.Height + 1, bound.X + bound.Width - 2, boundRef.Y + boundRef.Height + 1)
+			End Using
 			' The first entry starts 5 px in and 11 px below the separator; with bound.Y = 0 that
 			' is y = 2 + 22 + 11 = 35.
 			Dim position As New Point(bound.X + 5, boundRef.Y + boundRef.Height + 11)
@@ -139,6 +145,7 @@ Namespace News.UI.Components.Ixnetra.News.Charting
 			' Restablecer el tamaño original para escribir las labels de las series
 			ReferenceFormat.FontSize = originalSize
 			_modifiedSize = False
+			bolde.Dispose()
 		End Sub
 
 		''' <summary>
@@ -151,9 +158,13 @@ Namespace News.UI.Components.Ixnetra.News.Charting
 			Dim spaceToRect As Integer = 13
 			Dim spaceToNextLabel As Integer = 8
 
-			g.DrawRectangle(New Pen(Color.Black), position.X, position.Y, colorSize.Width, colorSize.Height)
+			Using outlinePen As New Pen(Color.Black)
+				g.DrawRectangle(outlinePen, position.X, position.Y, colorSize.Width, colorSize.Height)
+			End Using
 			' Fill is inset by 1 px so the black outline stays visible.
-			g.FillRectangle(New SolidBrush(fillColor), position.X + 1, position.Y + 1, colorSize.Width - 1, colorSize.Height - 1)
+			Using fillBrush As New SolidBrush(fillColor)
+				g.FillRectangle(fillBrush, position.X + 1, position.Y + 1, colorSize.Width - 1, colorSize.Height - 1)
+			End Using
 
 			legendLabel = CreateLabel(text, ReferenceFormat, sizeSuggested)
 			legendLabel.Position = New PointF(CSng(position.X + spaceToRect + colorSize.Width), CSng(position.Y))
@@ -178,6 +189,7 @@ Namespace News.UI.Components.Ixnetra.News.Charting
 		Private Sub PaintLegendBorder(ByVal g As Graphics, ByVal borderFormat As Global.Ixnetra.UI.Controls.BorderData)
 			Dim borderPen As Pen
 			Dim borderColor As Color
+			Dim borderRect As New Rectangle(0, 0, Me.ClientSize.Width - 1, Me.ClientSize.Height - 1)
 
 			If borderFormat.ColorIsNull Then
 				borderColor = Color.Black
@@ -203,7 +215,8 @@ Namespace News.UI.Components.Ixnetra.News.Charting
 					borderPen.DashStyle = borderFormat.BottomStyle
 				End If
 
-				g.DrawRectangle(borderPen, Me.Bounds)
+				g.DrawRectangle(borderPen, borderRect)
+				borderPen.Dispose()
 			Else
 				' Dibujamos lineas independientes alrededor del rectangulo
 
@@ -213,7 +226,8 @@ Namespace News.UI.Components.Ixnetra.News.Charting
 						borderPen.DashStyle = borderFormat.TopStyle
 					End If
 
-					g.DrawLine(borderPen, Me.Bounds.Left, Me.Bounds.Top, Me.Bounds.Right, Me.Bounds.Top)
+					g.DrawLine(borderPen, borderRect.Left, borderRect.Top, borderRect.Right, borderRect.Top)
+					borderPen.Dispose()
 				End If
 
 				If borderFormat.Left <> 0 Then
@@ -222,7 +236,8 @@ Namespace News.UI.Components.Ixnetra.News.Charting
 						borderPen.DashStyle = borderFormat.LeftStyle
 					End If
 
-					g.DrawLine(borderPen, Me.Bounds.Left, Me.Bounds.Top, Me.Bounds.Left, Me.Bounds.Bottom)
+					g.DrawLine(borderPen, borderRect.Left, borderRect.Top, borderRect.Left, borderRect.Bottom)
+					borderPen.Dispose()
 				End If
 
 				If borderFormat.Right <> 0 Then
@@ -231,7 +246,8 @@ Namespace News.UI.Components.Ixnetra.News.Charting
 						borderPen.DashStyle = borderFormat.RightStyle
 					End If
 
-					g.DrawLine(borderPen, Me.Bounds.Right, Me.Bounds.Top, Me.Bounds.Right, Me.Bounds.Bottom)
+					g.DrawLine(borderPen, borderRect.Right, borderRect.Top, borderRect.Right, borderRect.Bottom)
+					borderPen.Dispose()
 				End If
 
 				If borderFormat.Bottom <> 0 Then
@@ -240,7 +256,8 @@ Namespace News.UI.Components.Ixnetra.News.Charting
 						borderPen.DashStyle = borderFormat.BottomStyle
 					End If
 
-					g.DrawLine(borderPen, Me.Bounds.Left, Me.Bounds.Bottom, Me.Bounds.Right, Me.Bounds.Bottom)
+					g.DrawLine(borderPen, borderRect.Left, borderRect.Bottom, borderRect.Right, borderRect.Bottom)
+					borderPen.Dispose()
 				End If
 			End If
 		End Sub
