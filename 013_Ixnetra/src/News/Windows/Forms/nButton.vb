@@ -229,6 +229,7 @@ Public Class nButton
         ' Inset 4 pixels to sit inside the frame; for 70 by 22 it spans x 4 to 65, clear of the
         ' right pieces at 66.
         e.Graphics.DrawRectangle(borderPen, rect)
+        borderPen.Dispose()
 
         ' Control - Draw Image
         If _image IsNot Nothing Then DrawImage(e.Graphics) Else DrawText(e.Graphics)
@@ -264,7 +265,10 @@ Public Class nButton
         ' Control - Draw Text, Gray Text If Disabled
         Dim textColor As Color = If(Enabled, ForeColor, Color.Gray)
         If _pushed Then textPos.Offset(1, 1)
-        g.DrawString(Text, Font, New SolidBrush(textColor), textPos, format)
+        Dim textBrush As New SolidBrush(textColor)
+        g.DrawString(Text, Font, textBrush, textPos, format)
+        textBrush.Dispose()
+        format.Dispose()
     End Sub
 
     Protected Overridable Sub Picture_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
