@@ -67,7 +67,9 @@ Public Class nCheckBox
             _checkState = Value
             ' Draws at once and raises Click on every assignment, even of the same value.
             ' ChangeValue writes the field directly, so toggles by the user do not raise it.
-            Refresh(CreateGraphics())
+            Using g As Graphics = CreateGraphics()
+                Refresh(g)
+            End Using
             RaiseEvent Click(Me, New EventArgs())
         End Set
     End Property
@@ -97,9 +99,10 @@ Public Class nCheckBox
         ' The height of "A" stands for one text line. With 13 for both line and image, Top is
         ' Fix(6.5 - 6) = 0.
         Dim textSize As SizeF = g.MeasureString("A", Font)
+        g.Dispose()
 
         _picture.Top = CInt(Fix(textSize.Height / 2.0F - _picture.Height \ 2))
-        If _selectedFrame.Top < 0 Then _selectedFrame.Top = 0
+        If _picture.Top < 0 Then _picture.Top = 0
 
         Controls.Add(_picture)
 
@@ -123,12 +126,16 @@ Public Class nCheckBox
 
     Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
         MyBase.OnGotFocus(e)
-        Refresh(CreateGraphics())
+        Using g As Graphics = CreateGraphics()
+            Refresh(g)
+        End Using
     End Sub
 
     Protected Overrides Sub OnLostFocus(ByVal e As EventArgs)
         MyBase.OnLostFocus(e)
-        Refresh(CreateGraphics())
+        Using g As Graphics = CreateGraphics()
+            Refresh(g)
+        End Using
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
@@ -156,7 +163,9 @@ Public Class nCheckBox
         format.Alignment = StringAlignment.Near
         format.LineAlignment = StringAlignment.Near
 
-        g.DrawString(Text, Font, New SolidBrush(ForeColor), textPos, format)
+        Using textBrush As New SolidBrush(ForeColor)
+            g.DrawString(Text, Font, textBrush, textPos, format)
+        End Using
 
         Dim textSize As SizeF = g.MeasureString(Text, Font, New Point(0, 0), format)
         ' Fits the measured text: 40.7 by 15.2 gives 38 by 17, one pixel above the text.
@@ -166,6 +175,7 @@ Public Class nCheckBox
         Dim borderPen As New Pen(If(Focused, ForeColor, BackColor))
         If Focused Then borderPen.DashStyle = DashStyle.Dot
         g.DrawRectangle(borderPen, rect)
+        borderPen.Dispose()
     End Sub
 
     ''' <summary>
@@ -187,7 +197,9 @@ Public Class nCheckBox
                 _checkState = CheckState.Unchecked
         End Select
 
-        Refresh(CreateGraphics())
+        Using g As Graphics = CreateGraphics()
+            Refresh(g)
+        End Using
     End Sub
 
     '<!-- Active Border Colors -->
