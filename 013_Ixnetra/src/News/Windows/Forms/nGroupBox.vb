@@ -64,7 +64,9 @@ Public Class nGroupBox
         format.Alignment = StringAlignment.Near
         format.LineAlignment = StringAlignment.Near
         format.FormatFlags = format.FormatFlags Or StringFormatFlags.NoWrap
-        g.DrawString(Me.Text, Me.Font, New SolidBrush(Me.ForeColor), New Point(0, 0), format)
+        Using textBrush As New SolidBrush(Me.ForeColor)
+            g.DrawString(Me.Text, Me.Font, textBrush, New Point(0, 0), format)
+        End Using
 
         Dim textSize As SizeF = g.MeasureString(Me.Text, Me.Font, New Point(0, 0), format)
         Dim linePen As New Pen(Me.LineColor)
@@ -78,6 +80,7 @@ Public Class nGroupBox
         ' Starts 3 pixels before the measured caption end, at 80 percent of its height; a 15-pixel
         ' caption puts the line at y 12.
         g.DrawLine(linePen, textSize.Width - 3, CInt(Math.Truncate(CDbl(textSize.Height) * 0.8)), Me.ClientRectangle.Width, CInt(Math.Truncate(CDbl(textSize.Height) * 0.8)))
+        linePen.Dispose()
     End Sub
 End Class
 End Namespace
