@@ -88,7 +88,10 @@ Namespace News.Windows.Forms
 			Else
 				msg.ShowDialog()
 			End if
-			Return msg.Result
+			Dim res As DialogResult = msg.Result
+			If Not msg.pctIcon.Image Is Nothing Then msg.pctIcon.Image.Dispose()
+			msg.Dispose()
+			Return res
 		End Function
 
 		private shared function StripHTMLTags(ByVal html As String) As String
@@ -362,9 +365,12 @@ Namespace News.Windows.Forms
 			Dim characterStartingLineN As Integer
 			Dim lName As Integer
 			' Measuring against the label width gives the wrapped height of the text.
+			Dim sf As New StringFormat()
 			textSize = g.MeasureString(lblMessage.Text, lblMessage.Font, New SizeF( _
-			 lblMessage.Width, Single.MaxValue), New StringFormat(), _
+			 lblMessage.Width, Single.MaxValue), sf, _
 				 characterStartingLineN, lName)
+			sf.Dispose()
+			g.Dispose()
 
 			' The autosized width is read before AutoSize is turned off so the label keeps it.
 			Dim width2 As Integer = lblMessage.Width
