@@ -78,7 +78,7 @@ Public Class nPanelBar
     ''' </summary>
     Private Function GetIndex(ByVal Tag As String) As Integer
         Dim actual As Integer
-        actual = Botonera.ButtonTags.IndexOf(Tag)
+        actual = ("," & Botonera.ButtonTags & ",").IndexOf("," & Tag & ",")
         Dim topTags As String = Botonera.ButtonTags.Substring(0, actual)
         Return topTags.Split(","c).Length - 1
     End Function
