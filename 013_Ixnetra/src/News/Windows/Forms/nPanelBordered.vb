@@ -114,16 +114,24 @@ Public Class nPanelBordered
         If Me.RightBorder Then
             ' The right and bottom lines sit at Width-1 and Height-1, the last visible pixel;
             ' drawing at Width or Height would be clipped out of view.
-            e.Graphics.DrawLine(New Pen(Me.RightBorderColor), Me.Width - 1, 0, Me.Width - 1, Me.Height)
+            Using p As New Pen(Me.RightBorderColor)
+                e.Graphics.DrawLine(p, Me.Width - 1, 0, Me.Width - 1, Me.Height)
+            End Using
         End If
         If Me.LeftBorder Then
-            e.Graphics.DrawLine(New Pen(Me.LeftBorderColor), 0, 0, 0, Me.Height)
+            Using p As New Pen(Me.LeftBorderColor)
+                e.Graphics.DrawLine(p, 0, 0, 0, Me.Height)
+            End Using
         End If
         If Me.TopBorder Then
-            e.Graphics.DrawLine(New Pen(Me.TopBorderColor), 0, 0, Me.Width, 0)
+            Using p As New Pen(Me.TopBorderColor)
+                e.Graphics.DrawLine(p, 0, 0, Me.Width, 0)
+            End Using
         End If
         If Me.BottomBorder Then
-            e.Graphics.DrawLine(New Pen(Me.BottomBorderColor), 0, Me.Height - 1, Me.Width, Me.Height - 1)
+            Using p As New Pen(Me.BottomBorderColor)
+                e.Graphics.DrawLine(p, 0, Me.Height - 1, Me.Width, Me.Height - 1)
+            End Using
         End If
     End Sub
 
