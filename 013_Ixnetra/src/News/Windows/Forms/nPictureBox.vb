@@ -42,13 +42,17 @@ Namespace News.Windows.Forms
         Private Sub DrawBorder(ByVal g As Graphics)
             ' Width - 1 and Height - 1 keep the right and bottom edges of the 1-pixel frame inside
             ' the control.
-            g.DrawRectangle(New Pen(_activeBorderColor, 1), 0, 0, Me.Width - 1, Me.Height - 1)
+            Using p As New Pen(_activeBorderColor, 1)
+                g.DrawRectangle(p, 0, 0, Me.Width - 1, Me.Height - 1)
+            End Using
         End Sub
 
         Private Sub DrawSelectionBorder(ByVal g As Graphics)
             ' The 2-pixel selection frame is inset at 2, 2; on a 50 × 40 box it spans 2 to 48
             ' across and 2 to 38 down.
-            g.DrawRectangle(New Pen(_activeBorderColorLight, 2), 2, 2, Me.Width - 4, Me.Height - 4)
+            Using p As New Pen(_activeBorderColorLight, 2)
+                g.DrawRectangle(p, 2, 2, Me.Width - 4, Me.Height - 4)
+            End Using
         End Sub
 
 #Region "IActiveBorder Interface"
