@@ -11,8 +11,9 @@ Namespace News.Windows.Forms
         End Sub
 
         Private Sub Refresh(ByVal g As System.Drawing.Graphics)
-            Dim theBrush As New System.Drawing.SolidBrush(Me.ForeColor)
-            g.DrawString(Me.Text, Me.Font, theBrush, New Point(0, 0))
+            Using theBrush As New System.Drawing.SolidBrush(Me.ForeColor)
+                g.DrawString(Me.Text, Me.Font, theBrush, New Point(0, 0))
+            End Using
         End Sub
 
 
