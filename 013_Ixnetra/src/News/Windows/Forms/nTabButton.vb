@@ -98,6 +98,7 @@ Namespace News.Windows.Forms
                     pen = New System.Drawing.Pen(System.Drawing.Color.Red)
                 End If
                 e.Graphics.DrawRectangle(pen, rect)
+                pen.Dispose()
             End If
         End Sub
 
