@@ -50,6 +50,7 @@ Public Class nTabControl
     'Saca el foco de todos los controles, para mostrana el
     'seleccionado.
     Protected Overrides Sub OnGotFocus(ByVal e As System.EventArgs)
+        MyBase.OnGotFocus(e)
         h.GotFocus()
     End Sub
 
