@@ -37,6 +37,7 @@ Partial Public Class nTabHeader
         ' ShowAlways lets tooltips show even when the form is not active.
         toolTip.ShowAlways = True
         Me.TabStop = False
+        AddHandler Me.Disposed, AddressOf nTabHeader_Disposed
 
         InitializeComponent()
 
@@ -49,6 +50,9 @@ Partial Public Class nTabHeader
     Protected Overrides Sub OnResize(ByVal e As System.EventArgs)
         ApplySizes()
         MyBase.OnResize(e)
+    End Sub
+    Private Sub nTabHeader_Disposed(ByVal sender As Object, ByVal e As System.EventArgs)
+        toolTip.Dispose()
     End Sub
 
 #End Region
@@ -148,9 +152,15 @@ Partial Public Class nTabHeader
         Next
     End Sub
     Private Sub RemoveButtonElement(ByVal n As Integer)
+        Dim be As tabButonElement = CType(_botones(n), tabButonElement)
         panContainer.Controls.Remove(CType(_botones(n), tabButonElement).button)
         panContainer.Controls.Remove(CType(_botones(n), tabButonElement).separator)
         _botones.RemoveAt(n)
+        RemoveHandler be.button.Click, AddressOf but_Click
+        RemoveHandler be.button.RightClick, AddressOf but_RightClick
+        toolTip.SetToolTip(be.button, Nothing)
+        be.button.Dispose()
+        be.separator.Dispose()
     End Sub
     Private Sub RegenerarBotones()
         Try
@@ -176,7 +186,9 @@ Partial Public Class nTabHeader
             'Genero o reubico los botones
             For i As Integer = 0 To array.Length - 1
                 Dim tag As String = array(i)
-                If tag = "" Then
+                ' An empty tag keeps the button in its place; where there is none, an empty one is made,
+                ' so later buttons stay at their pages' positions.
+                If tag = "" AndAlso i < _botones.Count Then
                     Continue For
                 End If
                 Dim enSuLugar As Boolean = False
@@ -283,7 +295,7 @@ Partial Public Class nTabHeader
 
                 'Obtengo el buton antes y despues del visible, mas alla de lo posible
                 'Antes
-                If be.button.Left + _currentOffset < Me.Left Then
+                If be.button.Left + _currentOffset < 0 Then
                     _nextTabToShow(0) = be
                 End If
                 'Despues
