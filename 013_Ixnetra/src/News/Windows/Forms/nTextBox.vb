@@ -34,6 +34,7 @@ Namespace News.Windows.Forms
 		Protected Overrides Sub OnResize(ByVal e As EventArgs)
 			' The height always follows the inner text box, so an assigned Height does not stay.
 			Resizing()
+			MyBase.OnResize(e)
 		End Sub
 
 		Private Sub Resizing()
