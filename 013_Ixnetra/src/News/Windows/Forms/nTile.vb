@@ -35,10 +35,10 @@ Namespace News.Windows.Forms
 			End If
 			If _vertical = False Then
 				i = 0
-				' Only whole tiles that end before the right edge are drawn. Example: width 100
+				' Only whole tiles that end at or before the right edge are drawn. Example: width 100
 				' with 30-pixel tiles gives tiles at 0, 30 and 60, leaving 10 pixels blank. When
 				' Vertical is True, nothing is drawn.
-				Do While (i + _Image.Width) < Me.Width
+				Do While (i + _Image.Width) <= Me.Width
 					e.Graphics.DrawImage(_Image, i, 0)
 					i = i + _Image.Width
 				Loop
