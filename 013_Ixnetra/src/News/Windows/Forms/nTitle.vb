@@ -89,7 +89,10 @@ Namespace News.Windows.Forms
 			SuspendLayout()
 			' Height comes from one line of the current font plus 7. Example: a measured height of
 			' 15 gives 22.
-			Dim stringSize As SizeF = CreateGraphics.MeasureString("A", Font)
+			Dim stringSize As SizeF
+			Using g As System.Drawing.Graphics = CreateGraphics()
+				stringSize = g.MeasureString("A", Font)
+			End Using
 			MyBase.Height = CInt(stringSize.Height) + 7
 			' The bottom and right pieces are moved by hand because the height has just been set
 			' here.
@@ -115,7 +118,9 @@ Namespace News.Windows.Forms
 			Dim rect As New System.Drawing.Point(7, Me.Height \ 2 - CInt(Fix(strsize.Height / 2)))
 
 			' The title text is painted in ActiveBorderColor, which defaults to WindowText.
-			e.Graphics.DrawString(Me.Text, Me.Font, New SolidBrush(Me.ActiveBorderColor), rect, sfChars)
+			Using textBrush As New SolidBrush(Me.ActiveBorderColor)
+				e.Graphics.DrawString(Me.Text, Me.Font, textBrush, rect, sfChars)
+			End Using
 		End Sub
 
 		Private _activeBorderColor As System.Drawing.Color = SystemColors.WindowText
