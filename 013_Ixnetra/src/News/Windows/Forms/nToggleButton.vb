@@ -76,6 +76,7 @@ Namespace News.Windows.Forms
 
 		Protected Overrides Sub OnGotFocus(ByVal e As System.EventArgs)
 			' Repaints so the look follows focus.
+			MyBase.OnGotFocus(e)
 			Invalidate()
 		End Sub
 
