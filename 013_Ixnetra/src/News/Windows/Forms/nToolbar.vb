@@ -27,6 +27,7 @@ Namespace News.Windows.Forms
 		End Property
 
 		Protected Overrides Sub OnResize(ByVal e As EventArgs)
+			MyBase.OnResize(e)
 
 			If _vertical Then
 				' Only the thickness is forced. The horizontal layout also keeps imgRight at the
@@ -39,7 +40,11 @@ Namespace News.Windows.Forms
 			MyBase.Invalidate()
 		End Sub
 		Protected Overrides Sub OnMouseLeave(ByVal e As System.EventArgs)
+			If _hover IsNot Nothing Then
+				System.Array.Clear(_hover, 0, _hover.Length)
+			End If
 			MyBase.Invalidate()
+			MyBase.OnMouseLeave(e)
 
 		End Sub
 		''' <summary>
@@ -122,12 +127,14 @@ Namespace News.Windows.Forms
 		Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
 			Dim n As Integer
 			For n = 0 To _iconos.Count - 1
-				If _enable(n) = True Then
+				If _enable(n) = True AndAlso _visible(n) = True Then
 					' The click box is 17 by 17 from (x-1, 3), one pixel wider than the hover box.
 					Dim r As System.Drawing.Rectangle = New System.Drawing.Rectangle(GetX(n) - 1, 3, 17, 17)
 					If (r.Contains(e.X, e.Y)) Then
 						' Painted at once, without waiting for a paint message.
-						DrawN(n, MyBase.CreateGraphics, True)
+						Using g As System.Drawing.Graphics = MyBase.CreateGraphics
+							DrawN(n, g, True)
+						End Using
 						down = n
 					End If
 				End If
@@ -139,7 +146,9 @@ Namespace News.Windows.Forms
 			For n = 0 To _iconos.Count - 1
 				Dim r As System.Drawing.Rectangle = New System.Drawing.Rectangle(Me.GetX(n) - 1, 3, 17, 17)
 				If (r.Contains(e.X, e.Y)) Then
-					DrawN(n, MyBase.CreateGraphics, False)
+					Using g As System.Drawing.Graphics = MyBase.CreateGraphics
+						DrawN(n, g, False)
+					End Using
 					' A click needs press and release over the same icon, and that icon must still
 					' be enabled and visible.
 					If down = n AndAlso _enable(n) = True AndAlso _visible(n) = True Then
@@ -195,9 +204,11 @@ Namespace News.Windows.Forms
 					' Repaints only when the hover state changes, to avoid flicker on every move.
 					If _hover(n) <> flag Then
 						_hover(n) = flag
-						Dim pa As New System.Windows.Forms.PaintEventArgs(MyBase.CreateGraphics, New System.Drawing.Rectangle(Me.GetX(n), 4, 17, 17))
-						MyBase.InvokePaintBackground(Me, pa)
-						DrawN(n, MyBase.CreateGraphics, False)
+						Using g As System.Drawing.Graphics = MyBase.CreateGraphics
+							Dim pa As New System.Windows.Forms.PaintEventArgs(g, New System.Drawing.Rectangle(Me.GetX(n), 4, 17, 17))
+							MyBase.InvokePaintBackground(Me, pa)
+							DrawN(n, g, False)
+						End Using
 					End If
 				End If
 			Next
