@@ -196,6 +196,7 @@ Partial Public Class nToolbarButton
         End If
 
         e.Graphics.DrawRectangle(p, rect)
+        p.Dispose()
 
         Dim sf As StringFormat = StringFormat.GenericDefault
         sf.Alignment = StringAlignment.Center
@@ -214,7 +215,9 @@ Partial Public Class nToolbarButton
             position.Offset(1, 1)
         End If
 
-        e.Graphics.DrawString(Text, Font, New SolidBrush(ForeColor), position, sf)
+        Using textBrush As New SolidBrush(ForeColor)
+            e.Graphics.DrawString(Text, Font, textBrush, position, sf)
+        End Using
     End Sub
 
     Private Sub Picture_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
