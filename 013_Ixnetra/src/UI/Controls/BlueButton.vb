@@ -50,6 +50,7 @@ Namespace UI.Controls
                 ' Alpha 64 out of 255 gives a light tint of the active caption colour.
                 Dim brush As Brush = New SolidBrush(Color.FromArgb(64, c.R, c.G, c.B))
                 e.Graphics.FillRectangle(brush, ClientRectangle)
+                brush.Dispose()
             End If
 
             Dim stringSize As Integer = CInt(Fix(e.Graphics.MeasureString(_text, Font, Width).Width))
@@ -58,6 +59,7 @@ Namespace UI.Controls
             ' 32-pixel icon placed at y 4.
             e.Graphics.DrawString(_text, Font, brush2, _
                 New Rectangle(Width \ 2 - stringSize \ 2, 36, Width, Height))
+            brush2.Dispose()
 
             MyBase.OnPaint(e)
         End Sub
@@ -74,6 +76,7 @@ Namespace UI.Controls
             Dim z As Graphics = Me.CreateGraphics()
             Me.Width = 85
             Me.Height = 51 + z.MeasureString(_text, Font, Width).Height
+            z.Dispose()
 
             MyBase.OnResize(e)
         End Sub
