@@ -54,18 +54,19 @@ Namespace UI.Controls
 			If e.Index > -1 AndAlso TypeOf Items(e.Index) Is DashStyle Then
 				Dim color As Color
 				If (e.State And DrawItemState.Focus) = 0 Then
-					e.Graphics.FillRectangle(New SolidBrush(SystemColors.Window), e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height)
+					e.Graphics.FillRectangle(SystemBrushes.Window, e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height)
 					color = Color.Black
 				Else
-					e.Graphics.FillRectangle(New SolidBrush(SystemColors.Highlight), e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height)
+					e.Graphics.FillRectangle(SystemBrushes.Highlight, e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height)
 					e.DrawFocusRectangle()
 					color = SystemColors.HighlightText
 				End If
-				Dim pen As Pen = New Pen(color, 2)
+				Using pen As Pen = New Pen(color, 2)
 				pen.DashStyle = CType(Items(e.Index), DashStyle)
 				' The sample line is 2 pixels thick and runs 10 pixels in from each side, through
 				' the vertical middle of the item.
 				e.Graphics.DrawLine(pen, e.Bounds.Left + 10, (e.Bounds.Top + e.Bounds.Bottom) \ 2, e.Bounds.Right - 10, (e.Bounds.Top + e.Bounds.Bottom) \ 2)
+				End Using
 			End If
 			MyBase.OnDrawItem(e)
 		End Sub
