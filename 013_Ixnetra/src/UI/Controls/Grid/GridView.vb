@@ -409,7 +409,7 @@ Namespace UI.Controls.Grid
                 h = r.Height
             Else
                 Dim RowInfo As RowInfo = _content.m_RowsInfo(_content.m_FixedRows)
-                t = r.X + RowInfo.Top
+                t = r.Y + RowInfo.Top
                 h = r.Height - RowInfo.Top
             End If
             If _content.m_FixedCols = 0 OrElse p_Cell.Col < _content.m_FixedCols Then
@@ -417,7 +417,7 @@ Namespace UI.Controls.Grid
                 w = r.Width
             Else
                 Dim ColInfo As ColInfo = _content.m_ColsInfo(_content.m_FixedCols)
-                l = r.Y + ColInfo.Left
+                l = r.X + ColInfo.Left
                 w = r.Width - ColInfo.Left
             End If
             Dim r2 As Rectangle = New Rectangle(l + 1, t + 1, w - 1, h - 1)
@@ -1159,7 +1159,9 @@ Namespace UI.Controls.Grid
                 End If
 
                 g.ScaleTransform(_zoom, _zoom)
-                g.DrawLine(New Pen(c, 4), x1, y1, x2, y2)
+                Using linePen As New Pen(c, 4)
+                    g.DrawLine(linePen, x1, y1, x2, y2)
+                End Using
                 g.ResetTransform()
 
             End If
