@@ -72,7 +72,12 @@ Public Class MultiColorPicker
     Dim i As Integer = 0
     ' This also removes the template lblName1 and pck1. After this they only supply positions and
     ' widths.
+    Dim old(panel1.Controls.Count - 1) As System.Windows.Forms.Control
+    panel1.Controls.CopyTo(old, 0)
     panel1.Controls.Clear()
+    For Each c As System.Windows.Forms.Control In old
+      If c IsNot lblName1 AndAlso c IsNot pck1 Then c.Dispose()
+    Next
     For Each k As System.Collections.DictionaryEntry In _List
       Dim lbl As New Label
       lbl.Top = lblName1.Top + 20 * i
@@ -85,12 +90,14 @@ Public Class MultiColorPicker
 
       Dim g As Graphics = Me.CreateGraphics
       Dim s As SizeF = g.MeasureString(lbl.Text, lbl.Font)
+      g.Dispose()
 
       ' r is the number of lines the key needs at the label width. The label grows to r × 15 px
       ' and the next row moves down r × 20 px. Example: text measuring 250 px in a 100 px label
-      ' gives r = 3, a height of 45 and an offset of 60. An empty key gives r = 0, so the next row
-      ' starts at the same top.
-      Dim r As Integer = System.Math.Ceiling(s.Width / lbl.Width)
+      ' gives r = 3, a height of 45 and an offset of 60. An empty key or a zero-width label still
+      ' takes one row.
+      Dim r As Integer = 1
+      If lbl.Width > 0 Then r = System.Math.Max(1, CInt(System.Math.Ceiling(s.Width / lbl.Width)))
       If r > 1 Then
         lbl.Height = lbl.Height * r
       End If
