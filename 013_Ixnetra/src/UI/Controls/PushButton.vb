@@ -42,7 +42,7 @@ Public Class PushButton
         End Get
         Set(ByVal Value As BorderStyle)
             _borderStyle = Value
-            Me.RePaint()
+            Me.Invalidate(True)
         End Set
     End Property
 
@@ -54,7 +54,7 @@ Public Class PushButton
         End Get
         Set(ByVal Value As Font)
             _fontTexto2 = Value
-            Me.RePaint()
+            Me.Invalidate(True)
         End Set
     End Property
 
@@ -187,9 +187,14 @@ Public Class PushButton
         Dim rect2 As New RectangleF(point, New SizeF(maxWidth - point.X, Fix(measure.Height)))
         g.DrawString(Texto2, Me.FontTexto2, textBrush, rect2)
         g.ResetTransform()
+        light.Dispose()
+        dark.Dispose()
+        black.Dispose()
+        textBrush.Dispose()
     End Sub
 
     Protected Overrides Sub OnResize(ByVal e As EventArgs)
+        MyBase.OnResize(e)
         Me.Invalidate()
     End Sub
 
