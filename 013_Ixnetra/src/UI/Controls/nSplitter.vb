@@ -46,9 +46,15 @@ Public Class nSplitter
             Return _controlToResize
         End Get
         Set(ByVal Value As Control)
+            If _controlToResize IsNot Nothing Then
+                RemoveHandler _controlToResize.Resize, AddressOf Me._controlToResize_Resize
+                RemoveHandler _controlToResize.Move, AddressOf Me._controlToResize_Move
+            End If
             _controlToResize = Value
-            AddHandler _controlToResize.Resize, AddressOf Me._controlToResize_Resize
-            AddHandler _controlToResize.Move, AddressOf Me._controlToResize_Move
+            If _controlToResize IsNot Nothing Then
+                AddHandler _controlToResize.Resize, AddressOf Me._controlToResize_Resize
+                AddHandler _controlToResize.Move, AddressOf Me._controlToResize_Move
+            End If
         End Set
     End Property
 
@@ -132,13 +138,13 @@ Public Class nSplitter
     Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
         Select Case _position
             Case SplitterPosition.Top
-                _splitterOriginalPosition = Me.Top
+                _splitterOriginalPosition = e.Y
             Case SplitterPosition.Bottom
-                _splitterOriginalPosition = Me.Top
+                _splitterOriginalPosition = e.Y
             Case SplitterPosition.Left
-                _splitterOriginalPosition = Me.Left
+                _splitterOriginalPosition = e.X
             Case SplitterPosition.Right
-                _splitterOriginalPosition = Me.Left
+                _splitterOriginalPosition = e.X
         End Select
         _isMoving = True
         MyBase.OnMouseDown(e)
