@@ -122,7 +122,7 @@ Friend Class ApiHelper
     End Function
 
     <DllImport("advapi32.dll", EntryPoint:="GetLengthSid", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-    Friend Shared Function GetLengthSid(ByRef pSid As IntPtr) As Integer
+    Friend Shared Function GetLengthSid(ByVal pSid As IntPtr) As Integer
 
     End Function
 
@@ -162,11 +162,11 @@ Friend Class ApiHelper
     End Function
 
     <DllImport("advapi32.dll", EntryPoint:="FreeSid", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-    Friend Shared Sub FreeSid(ByRef pSid As IntPtr)
+    Friend Shared Sub FreeSid(ByVal pSid As IntPtr)
 
     End Sub
     <DllImport("advapi32.dll", EntryPoint:="GetSidIdentifierAuthority", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-    Friend Shared Function GetSidIdentifierAuthority(ByRef pSid As IntPtr) As IntPtr
+    Friend Shared Function GetSidIdentifierAuthority(ByVal pSid As IntPtr) As IntPtr
 
     End Function
 
