@@ -43,7 +43,7 @@ Friend NotInheritable Class Mutex : Implements IDisposable
 
     Public Sub Wait()
         Dim dwResult As Integer
-        Create()
+        If mMutex = 0 Then Create()
         dwResult = ApiHelper.WaitForSingleObject(mMutex, ApiHelper.INFINITE)
         Select Case dwResult
             Case ApiHelper.WAIT_OBJECT_0
@@ -61,6 +61,7 @@ Friend NotInheritable Class Mutex : Implements IDisposable
         If ApiHelper.ReleaseMutex(mMutex) = 0 Then
             Throw New Exception("ReleaseMutex failed: " & Marshal.GetLastWin32Error.ToString)
         End If
+        ApiHelper.CloseHandle(mMutex)
         mMutex = 0
     End Sub
 
