@@ -15,7 +15,7 @@ Public Class BinaryWriterChecker
 	''' </summary>
 	Private Sub loadArray()
 		Dim f As New IO.FileStream(_filename, IO.FileMode.Open)
-		ReDim arr(CInt(f.Length))
+		ReDim arr(CInt(f.Length) - 1)
 		f.Read(arr, 0, CInt(f.Length))
 		f.Close()
 	End Sub
