@@ -264,7 +264,7 @@ Imports Excel8Interface
             cellDate = Me.m_value
             ' The serial's text form decides the record. A whole-day serial such as 36526 has
             ' no "." and goes to RK. 36526.5 (noon) goes to Number.
-            cellString = cellDate.ToOADate
+            cellString = cellDate.ToOADate.ToString(System.Globalization.CultureInfo.InvariantCulture)
             If InStr(cellString, ".") > 0 Then
                 If Me.m_float Is Nothing Then Me.m_float = New Number()
                 With Me.m_float
@@ -310,7 +310,17 @@ Imports Excel8Interface
                     ThisB = .Serialize
                 End With
             Else
-
+                If VarType(Me.m_value) = vbBoolean Then
+                    Err.Raise(vbObjectError + 1001, "{Excel8}.{Cell}.{WriteCell}", "Unknown value type")
+                End If
+                If Me.m_float Is Nothing Then Me.m_float = New Number()
+                With Me.m_float
+                    .CellStyle = Me.m_styleIndex
+                    .Row = Me.m_row
+                    .Column = Me.m_col
+                    .Value = CDbl(Me.m_value)
+                    ThisB = .Serialize
+                End With
             End If
         Else
             ' Types outside the branches above, such as Boolean, raise error 1001.
