@@ -288,9 +288,9 @@ Public Class ExcelCellStyle
             Me.m_L_LineStyle = Value
             Me.m_xf.LeftLineStyle = Me.m_L_LineStyle
             Me.m_styleUpdated = True
-            ' When a visible line is set and no colour has been chosen (0), the field colour
+            ' When a visible line is set and no colour has been chosen (0), the colour
             ' defaults to cSystemBorder. An explicit non-zero colour is kept.
-            If Me.m_L_LineStyle <> Enums.enumLineStyle.xfbtNone Then If Me.m_L_Colour = 0 Then Me.m_L_Colour = Enums.enumColours.cSystemBorder
+            If Me.m_L_LineStyle <> Enums.enumLineStyle.xfbtNone Then If Me.m_L_Colour = 0 Then Me.LeftLineColour = Enums.enumColours.cSystemBorder
         End Set
     End Property
     Public Property LeftLineColour() As Excel8.Enums.enumColours
@@ -312,7 +312,7 @@ Public Class ExcelCellStyle
             Me.m_xf.RightLineStyle = Me.m_R_LineStyle
             Me.m_styleUpdated = True
             ' Same colour default as the left line.
-            If Me.m_R_LineStyle <> Enums.enumLineStyle.xfbtNone Then If Me.m_R_Colour = 0 Then Me.m_R_Colour = Enums.enumColours.cSystemBorder
+            If Me.m_R_LineStyle <> Enums.enumLineStyle.xfbtNone Then If Me.m_R_Colour = 0 Then Me.RightLineColour = Enums.enumColours.cSystemBorder
         End Set
     End Property
     Public Property RightLineColour() As Excel8.Enums.enumColours
@@ -334,7 +334,7 @@ Public Class ExcelCellStyle
             Me.m_xf.TopLineStyle = Me.m_T_LineStyle
             Me.m_styleUpdated = True
             ' Same colour default as the left line.
-            If Me.m_T_LineStyle <> Enums.enumLineStyle.xfbtNone Then If Me.m_T_Colour = 0 Then Me.m_T_Colour = Enums.enumColours.cSystemBorder
+            If Me.m_T_LineStyle <> Enums.enumLineStyle.xfbtNone Then If Me.m_T_Colour = 0 Then Me.TopLineColour = Enums.enumColours.cSystemBorder
         End Set
     End Property
     Public Property TopLineColour() As Excel8.Enums.enumColours
@@ -356,7 +356,7 @@ Public Class ExcelCellStyle
             Me.m_xf.BottomLineStyle = Me.m_B_LineStyle
             Me.m_styleUpdated = True
             ' Same colour default as the left line.
-            If Me.m_B_LineStyle <> Enums.enumLineStyle.xfbtNone Then If Me.m_B_Colour = 0 Then Me.m_B_Colour = Enums.enumColours.cSystemBorder
+            If Me.m_B_LineStyle <> Enums.enumLineStyle.xfbtNone Then If Me.m_B_Colour = 0 Then Me.BottomLineColour = Enums.enumColours.cSystemBorder
         End Set
     End Property
     Public Property BottomLineColour() As Excel8.Enums.enumColours
@@ -430,7 +430,7 @@ Public Class ExcelCellStyle
             Me.m_styleUpdated = True
             ' Same colour default as the side lines. The diagonal is not touched by
             ' BorderLineStyle or BorderColour.
-            If Me.m_D_LineStyle <> Enums.enumLineStyle.xfbtNone Then If Me.m_D_Colour = 0 Then Me.m_D_Colour = Enums.enumColours.cSystemBorder
+            If Me.m_D_LineStyle <> Enums.enumLineStyle.xfbtNone Then If Me.m_D_Colour = 0 Then Me.DiagLineColour = Enums.enumColours.cSystemBorder
         End Set
     End Property
     Public Property DiagLineColour() As Excel8.Enums.enumColours
