@@ -167,7 +167,7 @@
 			m_lastCol = CShort(iColumn)
 		Else
             If iColumn > m_lastCol Then
-                m_lastCol = CShort(iColumn + 1)
+                m_lastCol = CShort(iColumn)
             End If
         End If
     End Sub
