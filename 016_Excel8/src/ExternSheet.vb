@@ -92,7 +92,7 @@ Friend Class ExternSheet
         End If
 
         ' The array grows before the search so that slot numRefs is ready for a new pair. When a
-        ' match is found, that slot stays spare and is reused next time.
+        ' match is found, the array is trimmed back so no spare slot is left.
         If Me.numRefs = 0 Then
             ReDim Me.marrRefs(0)
         Else
@@ -103,6 +103,7 @@ Friend Class ExternSheet
         ' index.
         For idx = 0 To Me.numRefs - 1
             If Me.marrRefs(idx).tFirstSheet = firstSheetIdx And Me.marrRefs(idx).tLastSheet = lastSheetIdx Then
+                ReDim Preserve Me.marrRefs(Me.numRefs - 1)
                 Excel8Interface_IExternSheet_AddEntry = CShort(idx)
                 Exit Function
             End If
