@@ -141,7 +141,7 @@ Module Globals_Renamed
             ' 64 = 65.04, which gives "A".
             Dim f As Single = ((iColumn / 26) + 64)
 
-            sColumn = VB6.Format(f, "0.000000")
+            sColumn = f.ToString("0.000000", System.Globalization.CultureInfo.InvariantCulture)
 
             ' Cutting at the point truncates rather than rounds, so 65.04 keeps 65.
             CellReferenceFromRowColumn = Chr(CByte(Left(sColumn, InStr(sColumn, ".") - 1)))
@@ -176,7 +176,7 @@ Module Globals_Renamed
 
             Dim f As String = ((col / 26) + 64)
 
-            sColumn = VB6.Format(f, "0.000000")
+            sColumn = CDbl(f).ToString("0.000000", System.Globalization.CultureInfo.InvariantCulture)
 
             ConvertColNumToString = Chr(CByte(Left(sColumn, InStr(sColumn, ".") - 1)))
 
