@@ -49,7 +49,7 @@ Module mdlSafeArray
             ' With VT_BYREF set, the pointer points to the real pointer, so it is followed
             ' once more.
             If uType And VT_BYREF Then
-                VarPtr.CopyMemory(pVArray, pVArray, 4)
+                VarPtr.CopyMemory(pVArray, New IntPtr(pVArray), 4)
             End If
 
             'Get the current number of dimensions
