@@ -63,7 +63,9 @@ Public Module VarPtr
 
     Public Sub CopyMemoryArr(ByVal Destination() As Byte, ByVal offset As Integer, ByRef Source As Byte, ByVal length As Integer)
         Dim tmpDest(length - 1) As Byte
-        Runtime.InteropServices.Marshal.Copy(ptr(Source), tmpDest, 0, length)
+        If length > 0 Then
+            CopyMemory(tmpDest(0), Source, length)
+        End If
 
         tmpDest.CopyTo(Destination, offset)
 
