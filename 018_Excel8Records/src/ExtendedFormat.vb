@@ -353,7 +353,7 @@ Imports MemoryManagement
 
     WriteOnly Property DiagLineTopRightToBottonLeft() As Byte
         Set(ByVal Value As Byte)
-            mDiagTRBL = Value * &H80000000L
+            mDiagTRBL = Value * &H80000000
 
             field_6_used_Attribute = field_6_used_Attribute Or &H20
             field_7_border_options1 = 0
