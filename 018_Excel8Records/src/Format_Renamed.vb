@@ -10,23 +10,23 @@ Public Class Format_Renamed
     Private recLen As Short
 
     ''' <summary>
-    ''' The record is 9 bytes plus one per character of the format string. For example, "0.00" gives
-    ''' 13 bytes and a length byte of 9.
+    ''' The record is 9 bytes plus two per character of the format string, written as UTF-16 (flag
+    ''' 1). For example, "0.00" gives 17 bytes and a length byte of 13.
     ''' </summary>
     Public Function Serialize() As Byte()
 
-        recLen = 9 + Len(field_2_string)
+        recLen = 9 + 2 * Len(field_2_string)
         Dim rec(recLen - 1) As Byte
         Dim rgchars() As Byte
         ReDim rgchars(Len(field_2_string) - 1)         'chars in format string
-        rgchars = System.Text.Encoding.UTF8.GetBytes(field_2_string)
+        rgchars = System.Text.Encoding.Unicode.GetBytes(field_2_string)
         CopyMemoryArr(rec, 0, ID, 2)
         ' The length occupies a single byte, so recLen - 4 must stay under 256 or the assignment
         ' overflows.
         rec(2) = recLen - 4
         CopyMemoryArr(rec, 4, field_1_index, 2)
         CopyMemoryArr(rec, 6, mFormatLen, 2)
-        rec(8) = &H0
+        rec(8) = &H1
         CopyMemoryArr(rec, 9, rgchars)
         Serialize = rec
     End Function
@@ -51,7 +51,7 @@ Public Class Format_Renamed
     ''' </summary>
     Public ReadOnly Property RecordSize() As Short
         Get
-            RecordSize = 9 + Len(field_2_string)
+            RecordSize = 9 + 2 * Len(field_2_string)
         End Get
     End Property
 
