@@ -33,7 +33,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     Public Function Serialize() As Byte()
         Dim b(19) As Byte
 
-        field_7_option_flags = field_7_option_flags Or mRowHidden
+        field_7_option_flags = mRowHidden
         field_7_option_flags = field_7_option_flags Or mRowFontNoMatch
         field_7_option_flags = field_7_option_flags Or mRowExplicitFormat
 
@@ -106,12 +106,12 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     End Property
 	Public Property HeightInPoints() As Short
 		Get
-			HeightInPoints = CShort(field_4_height / VB6.TwipsPerPixelY)
+			HeightInPoints = CShort((field_4_height And &H7FFFs) / 20)
 		End Get
 		Set(ByVal Value As Short)
-			' Converted with the display's twips per pixel: at 15, a value of 20 stores 300.
+			' Converted at 20 twips per point: a value of 20 stores 400.
 			' Results above 32767 overflow. Also sets the &H40 bit in mRowFontNoMatch.
-			field_4_height = CShort(Value * VB6.TwipsPerPixelY)
+			field_4_height = CShort(Value * 20)
 			mRowFontNoMatch = &H40s
 		End Set
 	End Property
