@@ -42,8 +42,8 @@ End Class
     Private field_3_active_col As Short
 	
 	''' <summary>
-	''' 19-byte record with length 15: pane 3, then active row and column, then index 0, then a
-	''' 6-byte range at offset 12. Byte 18 is never written and stays zero.
+	''' 19-byte record with length 15: pane 3 in one byte, then active row and column, then index 0,
+	''' then a range count of 1, then a 6-byte range at offset 13.
 	''' </summary>
 	Public Function Serialize() As Byte()
         Dim record(18) As Byte
@@ -52,10 +52,11 @@ End Class
 		CopyMemoryArr(record, 0, ID, 2)
 		record(2) = 15
 		
-		CopyMemoryArr(record, 4, paneID, 2)
-        CopyMemoryArr(record, 6, field_2_active_row, 2)
-        CopyMemoryArr(record, 8, field_3_active_col, 2)
-		CopyMemoryArr(record, 10, index, 2)
+		CopyMemoryArr(record, 4, paneID, 1)
+        CopyMemoryArr(record, 5, field_2_active_row, 2)
+        CopyMemoryArr(record, 7, field_3_active_col, 2)
+		CopyMemoryArr(record, 9, index, 2)
+		record(11) = 1
 
         ' The range covers only the active cell. Row bounds take two bytes each, but each column
         ' bound takes only one byte of the column.
@@ -64,7 +65,7 @@ End Class
         CopyMemoryArr(rgref, 2, field_2_active_row, 2)
         CopyMemoryArr(rgref, 4, field_3_active_col, 1)
         CopyMemoryArr(rgref, 5, field_3_active_col, 1)
-		CopyMemoryArr(record, 12, rgref)
+		CopyMemoryArr(record, 13, rgref)
 		
 		Serialize = record
 	End Function
