@@ -117,6 +117,36 @@ Public Class WorkbookTests
         Assert.Equal(expected, BitConverter.ToInt32(rk.Serialize(), 10))
     End Sub
 
+    ' The editor's export passes Doubles and ASCII formats; the workbook takes any number and any
+    ' format text.
+    <Fact>
+    Public Sub LongNumbersAndEuroFormatsAreWritten()
+        Dim wb As New ExcelWorkbook()
+        Dim euro As New ExcelCellStyle()
+        Dim fmt As New ExcelFormat()
+        fmt.FormatString = "#,##0.00 €"
+        euro.Format_Renamed = fmt
+        wb.CreateSheet("Data").AddCell(1, 1, 42L, euro)
+        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "Excel8.Tests.values.xls")
+        wb.Save(path)
+
+        Dim recs = ReadRecords(path)
+        Assert.Equal(42.0, BitConverter.ToDouble(Find(recs, &H203)(0), 6))
+        Dim formats = Find(recs, &H41E).FindAll(Function(d) d(4) = 1).ConvertAll(Function(d) Encoding.Unicode.GetString(d, 5, BitConverter.ToUInt16(d, 2) * 2))
+        Assert.Contains("#,##0.00 €", formats)
+    End Sub
+
+    <Fact>
+    Public Sub CellReferencesDoNotDependOnTheDecimalSeparator()
+        Dim before As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Try
+            Assert.Equal("AA10", New ExcelHelper().ConvertColRowToRef(27, 10))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = before
+        End Try
+    End Sub
+
     ' Expected hashes from the password verifier algorithm of the BIFF8 specification.
     <Theory>
     <InlineData("A", &HCEC8)>
