@@ -153,8 +153,8 @@ Partial Public Class nTabHeader
     End Sub
     Private Sub RemoveButtonElement(ByVal n As Integer)
         Dim be As tabButonElement = CType(_botones(n), tabButonElement)
-        panContainer.Controls.Remove(CType(_botones(n), tabButonElement).button)
-        panContainer.Controls.Remove(CType(_botones(n), tabButonElement).separator)
+        panContainer.Controls.Remove(be.button)
+        panContainer.Controls.Remove(be.separator)
         _botones.RemoveAt(n)
         RemoveHandler be.button.Click, AddressOf but_Click
         RemoveHandler be.button.RightClick, AddressOf but_RightClick
