@@ -231,7 +231,7 @@ Partial Public Class nTabHeader
                         'Agrego un separador, sin signo
                         Dim sp As New nPanelBordered
                         sp.BottomBorder = True
-                        sp.BottomBorderColor = Color.FromArgb(CType(CType(119, Byte), Integer), CType(CType(119, Byte), Integer), CType(CType(119, Byte), Integer))
+                        sp.BottomBorderColor = Color.FromArgb(119, 119, 119)
                         ' The separator's bottom border continues the baseline under the gap
                         ' between buttons.
                         sp.Height = Me.Height
