@@ -61,7 +61,6 @@ Namespace News.UI.Components.Ixnetra.News.Charting
 			End If
 			Dim seriesCount As Integer = m_datasource.SeriesCollection.Count
 
-			Dim bolde As New Pen(Color.Black)
 			Using backBrush As New SolidBrush(Color.FromArgb(246, 246, 246))
 				g.FillRectangle(backBrush, bound)
 			End Using
@@ -145,7 +144,6 @@ Namespace News.UI.Components.Ixnetra.News.Charting
 			' Restablecer el tamaño original para escribir las labels de las series
 			ReferenceFormat.FontSize = originalSize
 			_modifiedSize = False
-			bolde.Dispose()
 		End Sub
 
 		''' <summary>
