@@ -288,9 +288,10 @@ Imports Excel8Interface
                 End With
             End If
         ElseIf IsNumeric(Me.m_value) Then
-            ' Single and Double always take the Number record, even when they hold a whole
-            ' value such as 3.0.
-            If VarType(Me.m_value) = vbDouble Or VarType(Me.m_value) = vbSingle Then
+            ' Single and Double, like Long, Decimal and Byte, always take the Number record, even
+            ' when they hold a whole value such as 3.0.
+            If VarType(Me.m_value) = vbDouble Or VarType(Me.m_value) = vbSingle Or VarType(Me.m_value) = vbLong _
+               Or VarType(Me.m_value) = vbDecimal Or VarType(Me.m_value) = vbByte Then
                 If Me.m_float Is Nothing Then Me.m_float = New Number()
                 With Me.m_float
                     .CellStyle = Me.m_styleIndex
@@ -310,17 +311,8 @@ Imports Excel8Interface
                     ThisB = .Serialize
                 End With
             Else
-                If VarType(Me.m_value) = vbBoolean Then
-                    Err.Raise(vbObjectError + 1001, "{Excel8}.{Cell}.{WriteCell}", "Unknown value type")
-                End If
-                If Me.m_float Is Nothing Then Me.m_float = New Number()
-                With Me.m_float
-                    .CellStyle = Me.m_styleIndex
-                    .Row = Me.m_row
-                    .Column = Me.m_col
-                    .Value = CDbl(Me.m_value)
-                    ThisB = .Serialize
-                End With
+                ' Boolean counts as numeric but has no record here: error 1001, as below.
+                Err.Raise(vbObjectError + 1001, "{Excel8}.{Cell}.{WriteCell}", "Unknown value type")
             End If
         Else
             ' Types outside the branches above, such as Boolean, raise error 1001.
