@@ -68,13 +68,13 @@ Public NotInheritable Class Cache : Implements IDisposable
                 Throw New Exception("SetSecurityDescriptorDacl failed: " & ApiHelper.GetWin32ErrorMessage(Marshal.GetLastWin32Error))
             End If
 
-            'security attributes
+            'security attributes: no descriptor, so the mapping takes the default access of the creator's account
             Dim lcSecurityAttributes As ApiHelper.SECURITY_ATTRIBUTES
             lcSecurityAttributes = New ApiHelper.SECURITY_ATTRIBUTES
             With lcSecurityAttributes
                 .nLength = Marshal.SizeOf(lcSecurityAttributes)
                 .bInheritHandle = 0
-                .lpSecurityDescriptor = ApiHelper.VarPtr(lcSecurityDescriptor)
+                .lpSecurityDescriptor = IntPtr.Zero
             End With
 
             'create mapped file containing cache data

@@ -32,7 +32,7 @@ Friend NotInheritable Class Mutex : Implements IDisposable
         With lcSecurityAttributes
             .nLength = Marshal.SizeOf(lcSecurityAttributes)
             .bInheritHandle = 0
-            .lpSecurityDescriptor = ApiHelper.VarPtr(lcSecurityDescriptor)
+            .lpSecurityDescriptor = IntPtr.Zero
         End With
 
         mMutex = ApiHelper.CreateMutex(lcSecurityAttributes, 0, mName)

@@ -37,6 +37,9 @@ Public Class CacheTests
             cache.Assign("k", "a longer first value")
             cache.Assign("k", 7)
             Assert.Equal(7, cache.Contents("k"))
+            ' the mapping takes the creator's default access: other accounts can neither read nor write it
+            Dim stat As Process = Process.Start(New ProcessStartInfo("stat", "-c %a /dev/shm/ixwin32.map." & mName & "mmf_k") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Assert.Equal("600", stat.StandardOutput.ReadLine())
         End Using
     End Sub
 
