@@ -261,9 +261,9 @@ Imports System.Runtime.InteropServices
            End Set
        End Property
 
-       Public WriteOnly Property StartPage() As Boolean
-           Set(ByVal Value As Boolean)
-               m_setup.StartPage = CShort(Value)
+       Public WriteOnly Property StartPage() As Short
+           Set(ByVal Value As Short)
+               m_setup.StartPage = Value
                m_setupOptions = m_setupOptions Or 128S
            End Set
        End Property

@@ -963,7 +963,7 @@ ErrorHandler:
     ''' when they hold no cells to delete.
     ''' </summary>
     Public Sub DeleteCells(ByVal firstColumn As Short, ByVal firstRow As Integer, ByVal lastColumn As Short, ByVal lastRow As Integer)
-        Dim j As Short
+        Dim j As Integer
         Dim k As Short
         Dim oRow As ExcelRow
 

@@ -12,7 +12,7 @@ Friend Class ExternSheet
     Private numRefs As Short
     Private marrRefs() As Excel8Records.ExternSheet.tExternSheet
 
-    Private pWorkbook As IntPtr
+    Private pWorkbook As ExcelWorkbook
 
     Private Sub Class_Initialize_Renamed()
         Me.m_extern = New Excel8Records.ExternSheet()
@@ -37,18 +37,10 @@ Friend Class ExternSheet
 
     Friend Property Workbook() As ExcelWorkbook
         Get
-            ' A zero pointer means no workbook has been assigned.
-            If pWorkbook.ToInt64 = 0 Then
-                Workbook = Nothing
-            Else
-                Dim pBook As ExcelWorkbook
-                VarPtr.CopyMemory(VarPtr.ObjPtr(pBook), pWorkbook, 4)
-                Workbook = pBook
-                VarPtr.CopyMemory(VarPtr.ObjPtr(pBook), CInt(0), 4)
-            End If
+            Workbook = pWorkbook
         End Get
         Set(ByVal Value As ExcelWorkbook)
-            pWorkbook = VarPtr.ObjPtr(Value)
+            pWorkbook = Value
         End Set
     End Property
 

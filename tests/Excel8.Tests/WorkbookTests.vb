@@ -56,6 +56,7 @@ Public Class WorkbookTests
         sales.Header.AddText("Sales")
         sales.Footer.AddPageNumber()
         sales.PrintSetup.Orientation = Enums.enumPaperOrientation.oLandscape
+        sales.PrintSetup.StartPage = 3
         other.GetCell(2, 3).Value = "second"
         wb.password = "secret"
         Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "Excel8.Tests.job.xls")
@@ -81,6 +82,7 @@ Public Class WorkbookTests
         Assert.Equal("&LSales", Encoding.ASCII.GetString(Find(recs, &H14)(0), 3, 7))
         Assert.Equal("&L&P", Encoding.ASCII.GetString(Find(recs, &H15)(0), 3, 4))
         Assert.Equal(0, BitConverter.ToUInt16(Find(recs, &HA1)(0), 10) And 2)
+        Assert.Equal({3, 128}, {BitConverter.ToUInt16(Find(recs, &HA1)(0), 4), BitConverter.ToUInt16(Find(recs, &HA1)(0), 10) And 128})
         Assert.Equal(1, Find(recs, &H12)(0)(0))
 
         ' The style of A1: its XF record names the bold 12 point Arial font, thin borders on all
@@ -94,6 +96,14 @@ Public Class WorkbookTests
         Assert.Equal(&H1111, BitConverter.ToInt32(xf, 10) And &HFFFF)
         Assert.Equal(1, BitConverter.ToInt32(xf, 14) >> 26 And &H3F)
         Assert.Equal(2, xf(6) And 7)
+    End Sub
+
+    <Fact>
+    Public Sub CellsAreDeletedPastRow32767()
+        Dim sheet As ExcelWorksheet = New ExcelWorkbook().CreateSheet("Rows")
+        sheet.AddCell(1, 32768, "last")
+        sheet.DeleteCells(1, 32767, 1, 32768)
+        Assert.Null(sheet.GetCell(1, 32768).Value)
     End Sub
 
     <Theory>
