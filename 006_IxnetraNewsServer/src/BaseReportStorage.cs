@@ -570,6 +570,12 @@ namespace Ixnetra.News.Server
 
 		internal void baseMoveFolder(Folder folder, Folder target)
 		{
+			// Walks up from the target, as a copy does: a folder cannot move into itself or below itself.
+			Folder fold=target;
+			while (fold.id != folder.id && fold.Parent != Guid.Empty)
+				fold=base.baseGetFolder(fold.Parent);
+			if (fold.id == folder.id)
+				throw new Exception("Cannot move a folder into itself or a subfolder of itself.");
 			folder.Parent=target.id;
 			this.baseSaveFolder(folder);
 		}
@@ -608,8 +614,8 @@ namespace Ixnetra.News.Server
 					iTo = results.Length;
 				if (iFrom < 1)
 					iFrom = 1;
-				// An iFrom past the clamped iTo makes this size negative and throws.
-				Report[] cpp=new Report[iTo-iFrom+1];
+				// An iFrom past the clamped iTo gives an empty page.
+				Report[] cpp=new Report[Math.Max(iTo-iFrom+1, 0)];
 				for (int i=0; i<cpp.Length; i++)
 					cpp[i]=results[iFrom+i-1];
 				results=cpp;

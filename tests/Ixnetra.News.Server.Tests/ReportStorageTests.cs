@@ -65,6 +65,7 @@ namespace Ixnetra.News.Server.Tests
 
 			Assert.Contains(top, Folders(storage, "/"));
 			Assert.Equal(new[] { "Sales" }, Reports(storage, path));
+			Assert.Empty((Report[])service.Go(storage + ".GetReports", path, 5, 10));  // a page past the last report
 			Folder folder = (Folder)service.Go(storage + ".GetFolder", path);
 			Assert.True((bool)service.Go(storage + ".ExistsReport", folder, "Sales"));
 			Report report = (Report)service.Go(storage + ".GetReport", folder, "Sales");

@@ -70,6 +70,8 @@ namespace Ixnetra.News.Server.Tests
 
 			Assert.Equal("Report cannot copy into itself", Assert.Throws<Exception>(() => service.Go("SystemReportStorage.CopyReport", "/" + top.Name, "Q1", "/" + top.Name, "Q2")).Message);
 			Assert.Equal("Cannot copy a folder into a subfolder of itself.", Assert.Throws<Exception>(() => service.Go("SystemReportStorage.CopyFolder", "/" + top.Name, "/" + top.Name + "/Sub")).Message);
+			Assert.Equal("Cannot move a folder into itself or a subfolder of itself.", Assert.Throws<Exception>(() => service.Go("SystemReportStorage.MoveFolder", "/" + top.Name, "/" + top.Name + "/Sub")).Message);
+			Assert.Equal("Cannot move a folder into itself or a subfolder of itself.", Assert.Throws<Exception>(() => service.Go("SystemReportStorage.MoveFolder", "/" + top.Name, "/" + top.Name)).Message);
 			Folder rootless = new Folder();
 			rootless.Name = Unique();
 			Assert.Equal("Missing folder location.", Assert.Throws<Exception>(() => service.Go("SystemReportStorage.SaveFolder", rootless)).Message);

@@ -549,7 +549,7 @@ namespace Ixnetra.News.Server.Persistance
 		
 		private void SaveDataTable(DataTable dataTable, Guid targetId)
 		{
-			lock (this)
+			lock (_TablesCache)
 			{
 				string targetPath = BuildPath(targetId);
 				// The parent directory is created for large entities, whose files live in a
@@ -583,7 +583,7 @@ namespace Ixnetra.News.Server.Persistance
 		/// <returns>Entity.</returns>
 		public object Get(Guid id)
 		{
-			lock (this)
+			lock (_TablesCache)
 			{
 				DataTable output = GetDataTable(false, id);
 				
@@ -605,7 +605,7 @@ namespace Ixnetra.News.Server.Persistance
 		/// <returns>Entity.</returns>
 		public object Get(Guid id, string name)
 		{
-			lock (this)
+			lock (_TablesCache)
 			{
 				if (_isLargeEntity)
 					throw new Exception("Cannot retrieve large entities by parent.");
@@ -633,6 +633,7 @@ namespace Ixnetra.News.Server.Persistance
 		/// <param name="value">Entity.</param>
 		public void Set(BaseStorageElement value)
 		{
+			lock (_TablesCache)
 			try
 			{
 				DataTable dt = GetDataTable(true, value.id);
@@ -709,6 +710,7 @@ namespace Ixnetra.News.Server.Persistance
 		public void Delete(Guid id)
 		{
 			
+			lock (_TablesCache)
 			try
 			{
 				DataTable dt = GetDataTable(true, id);
@@ -734,6 +736,7 @@ namespace Ixnetra.News.Server.Persistance
 			if (_isLargeEntity)
 				throw new Exception("Cannot delete large entities by parent.");
 			
+			lock (_TablesCache)
 			try
 			{
 				DataTable dt = GetDataTable(true, parentId);
