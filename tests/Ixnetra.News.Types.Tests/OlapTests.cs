@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using System.Xml;
 using Ixnetra.News.Entities;
 using Ixnetra.News.Olap;
@@ -166,6 +167,28 @@ namespace Ixnetra.News.Types.Tests
 			Assert.Same(a, ds.GetMemberByPosition(0).Member);
 			Assert.Same(b, ds.GetMemberByPosition(1).Member);
 			Assert.Same(c, ds.GetMemberByPosition(2).Member);
+
+			// n counts the places before the item is taken out: the count itself moves it last
+			Func<string[]> order = () => ds.Root.Children.Cast<DimensionSelectionItem>().Select(i => i.Member.ID).ToArray();
+			string[] expected = order().Where(id => id != a.ID).Concat(new[] { a.ID }).ToArray();
+			ds.SafeGetByMember(a).MoveTo(3);
+			Assert.Equal(expected, order());
+		}
+
+		[Fact]
+		public void AnEmptySelectionRebindsToTheDefaultMember()
+		{
+			FullCube cube = new FullCube();
+			Dimension d = new Dimension(cube);
+			d.Name = "P";
+			d.Root = Add(null, "[P]", "P");
+			d.DefaultMember = Add(d.Root, "[P].[A]", "A");
+			cube.Dimensions.Add(d);
+			DimensionSelection ds = new DimensionSelection();
+			ds.SetDimension(d);
+
+			Assert.True(ds.Rebind(cube));
+			Assert.True(ds.GetSelected(d.DefaultMember));
 		}
 
 		[Fact]

@@ -190,13 +190,10 @@ namespace Ixnetra.News.Olap.Helper
             _shadowPlain = new Hashtable();
             _calculatedPlain = new ArrayList();
             if (Dimension != null && Root != null)
-            {
                 Root.Rebind();
-                if (Root == null) SetSelected(Dimension.DefaultMember, true);
-            }
+            // A tree that Rebind cleared, or that was empty, takes the dimension's default member.
+            if (Root == null) SetSelected(Dimension.DefaultMember, true);
 
-            // Runs even when Root is null, in which case the call dereferences a null root;
-            // callers should only rebind a selection whose tree exists.
             AddMembersPlainRecursive(Root);
             return true;
         }

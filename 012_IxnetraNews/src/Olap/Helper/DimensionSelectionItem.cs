@@ -400,11 +400,11 @@ namespace Ixnetra.News.Olap.Helper {
 		{
 			//note : as item addition is permitted only if parent != null this is impossible to call 
 			//this function with node==null until this node will not be unlinked from his parent
-			if(this.Parent != null && n < this.Parent.Children.Count)
+			if(this.Parent != null && n <= this.Parent.Children.Count)
 			{
 				int p = this.Parent.Children.IndexOf(this);
 				// After removing the item at p, later indices shift down by one. For example,
-				// moving from 1 to 4 inserts at 3.
+				// moving from 1 to 4 inserts at 3, and n equal to the count moves the item last.
 				if(n > p)
 					n --;
 				this.Parent.Children.RemoveAt(p);
