@@ -218,13 +218,13 @@ namespace Ixnetra.News.Scripting.Tests
 			nMessageBox.AddToAnswerQueue(DialogResult.OK);
 			nMessageBox.AddToAnswerQueue(DialogResult.OK);
 			string[] run = editor.Run("Quiet on\nEcho gone\nClear\nEcho kept\nMsgBox 'a message'\nAlert Timer\nPause 0.1\n"
-				+ "Echo File('%files%note.txt')\n");
+				+ "Echo Values Timeout\nEcho File('%files%note.txt')\n");
 			int left = ((System.Collections.ArrayList)typeof(nMessageBox).GetField("answers", Editor.Any).GetValue(null)).Count;
 			nMessageBox.ClearAnswersQueue();
 
 			Assert.Equal("", run[1]);
 			Assert.Equal(0, left);
-			Assert.Equal("kept\r\nfrom a file\r\n", run[0]);
+			Assert.Equal("kept\r\nValues Timeout\r\nfrom a file\r\n", run[0]);
 		}
 
 		static Ixnetra.UI.Controls.Grid.Cell Cell(Ixnetra.UI.Controls.Grid.GridContent grid, string text)

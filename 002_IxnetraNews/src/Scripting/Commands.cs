@@ -1075,15 +1075,14 @@ namespace Ixnetra.News.Scripting
 		/// <returns>Un string con el contenido que resuelve el comando Get.</returns>
 		private string SolveGet(string elemento, string ParamName)
         {
-            // The prefixes are tested in order with StartsWith. Any text beginning with "timer",
-            // "value", "drillthroughvalue" or "file" is taken as a Get expression, even plain
-            // messages such as "Timer expired". Text matching none of them returns null and the
-            // caller keeps its literal.
-            if (elemento.ToLower().StartsWith("timer"))
+            // "Timer" alone, or "Value(", "DrillThroughValue(", "File(" or "FilePDF(" at the start,
+            // is taken as a Get expression; plain messages such as "Timer expired" or "Values"
+            // match none of them, return null and the caller keeps its literal.
+            if (elemento.ToLower() == "timer")
             {
                 return this._host.Console.Timer.ToString();
             }
-            else if (elemento.ToLower().StartsWith("value"))
+            else if (elemento.ToLower().StartsWith("value("))
             {
                 string Command;
                 int fila, col;
@@ -1101,7 +1100,7 @@ namespace Ixnetra.News.Scripting
                 string v = vObj.ToString().Replace(",", ".");
                 return v;
             }
-            else if (elemento.ToLower().StartsWith("drillthroughvalue"))
+            else if (elemento.ToLower().StartsWith("drillthroughvalue("))
             {
                 string Command;
                 int col, row;
@@ -1117,7 +1116,7 @@ namespace Ixnetra.News.Scripting
                 string v = vObj.ToString().Replace(",", ".");
                 return v;
             }
-            else if (elemento.ToLower().StartsWith("file") || elemento.ToLower().StartsWith("filepdf"))
+            else if (elemento.ToLower().StartsWith("file(") || elemento.ToLower().StartsWith("filepdf("))
             {
                 string cmd, file;
 
