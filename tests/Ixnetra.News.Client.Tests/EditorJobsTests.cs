@@ -333,6 +333,8 @@ namespace Ixnetra.News.Client.Tests
 			Assert.Equal(new BaseControl[] { first, second }, ed.Ui(() => page.Controls.Cast<BaseControl>().ToArray()));
 			Assert.Equal("Sales by year", ed.Ui(() => text.Text.Trim()));
 			Assert.Contains("Sales by year", ed.Ui(() => first.RTFText));
+			ed.Ui(() => { first.RTFText = @"{\rtf1\ansi\deff0{\fonttbl{\f0 Arial;}}\f0 Totals\par}"; });  // changed from outside the box
+			Assert.Equal("Totals", ed.Ui(() => text.Text.Trim()));
 
 			ed.Ui(() => { ed.App.ActiveViewPort.Content.ActiveSelection.Controls.Add(first, false); ed.App.cmdEdit.BringToFront(); });
 			Assert.Equal(new BaseControl[] { second, first }, ed.Ui(() => page.Controls.Cast<BaseControl>().ToArray()));
@@ -344,6 +346,18 @@ namespace Ixnetra.News.Client.Tests
 			ed.Ui(() => ed.App.cmbZoom.SelectedItem = "150%");
 			Assert.Equal(1.5f, ed.Ui(() => ed.App.ActiveViewPort.Zoom));
 			Assert.InRange(ed.Ui(() => text.Parent.Width), before * 2 - 4, before * 2 + 4);
+		}
+
+		[Fact]
+		public void TheDeleteKeyKeepsTheLastView()
+		{
+			NewSalesView();
+			ed.Ui(() =>
+			{
+				ed.App.ActiveViewPort.Content.ActiveSelection.Clear();
+				EditorSession.Call(ed.App.ActiveViewPort, "dummyFocus_KeyDown", null, new KeyEventArgs(Keys.Delete));
+			});
+			Assert.Equal(1, ed.Ui(() => ed.App.ActiveViewPort.Content.ControlQuantity));
 		}
 
 		[Fact]

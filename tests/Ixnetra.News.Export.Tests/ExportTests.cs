@@ -359,6 +359,10 @@ namespace Ixnetra.News.Export.Tests
 					page.Controls.Add(box);
 				});
 				Assert.True(DarkPixels(Preview()[1].Image) > 50);
+				// the spreadsheet export takes the tables and passes the text box over
+				string file = Path.Combine(fx.Work, "with-box.xls");
+				fx.Ui(() => { fx.Editor.cmdFile.ExportXLS(file); fx.Editor.cmdFile.WaitExport(); });
+				Assert.Equal("1424", XlsCells(file)["1:3,1"]);
 			}
 			finally { RemovePage2(); }
 		}

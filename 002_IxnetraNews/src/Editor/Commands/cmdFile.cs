@@ -226,19 +226,13 @@ namespace Ixnetra.News.Editor.Commands
                 this.Application.Record(CommandsEnum.ExportReport, "Export XLS '" + realFilename + "' /Y");
                 ExportFilename = filename;
                 Thread t = new Thread(new ThreadStart(this.ExportThread));
+                // Set before the thread starts, which clears it on every way out.
+                this._exporting = true;
                 t.Start();
             }
             catch (Exception ex)
             {
                 throw ex;
-            }
-            finally
-            {
-                // This runs in finally, after the export thread has been started, so it can
-                // overwrite the false that ExportThread sets when it finishes quickly; it also
-                // sets the flag when the dialog is cancelled or the method throws. WaitExport then
-                // depends on the flag being cleared again elsewhere.
-                this._exporting = true;
             }
             
         }
@@ -625,9 +619,8 @@ namespace Ixnetra.News.Editor.Commands
             }
             if (e.Graphics.PageUnit == GraphicsUnit.Millimeter)
             {
-                // Integer division by 100 happens before the cast to float, so these values are
-                // truncated to whole units.
-                RectangleF destRect = new RectangleF((float)(e.MarginBounds.Left / 100), (float)(e.MarginBounds.Top / 100), (float)(e.MarginBounds.Width / 100), (float)(e.MarginBounds.Height / 100));
+                // The margins are in hundredths of an inch: 0.254 mm each.
+                RectangleF destRect = new RectangleF(e.MarginBounds.Left * 0.254f, e.MarginBounds.Top * 0.254f, e.MarginBounds.Width * 0.254f, e.MarginBounds.Height * 0.254f);
                 e.Graphics.DrawImage(page, destRect);
             }
             else

@@ -3531,17 +3531,15 @@ namespace Ixnetra.News.UI.Controls
 
         private void QueryToHeaders(object[] results)
         {
-            for (int nCube = 0; nCube < OlapCubeCount; nCube++)
+            // One result per cube, in the cubes' order; the last slot holds the calculated members' headers, of no cube.
+            for (int n = 0; n < results.Length; n++)
             {
-                for (int n = 0; n < results.Length; n++)
+                if (results[n] != null)
                 {
-                    if (results[n] != null)
-                    {
-                        QueryResults qr = (QueryResults)results[n];
-                        ArrayList rowHeaders, colHeaders, rowSortValues, colSortValues;
-                        qr.GetHeaders(out rowHeaders, out colHeaders, out rowSortValues, out colSortValues);
-                        LoadHeadersArrays(rowHeaders, colHeaders, rowSortValues, colSortValues, (OlapCube)OlapCube[nCube]);
-                    }
+                    QueryResults qr = (QueryResults)results[n];
+                    ArrayList rowHeaders, colHeaders, rowSortValues, colSortValues;
+                    qr.GetHeaders(out rowHeaders, out colHeaders, out rowSortValues, out colSortValues);
+                    LoadHeadersArrays(rowHeaders, colHeaders, rowSortValues, colSortValues, n < OlapCubeCount ? (OlapCube)OlapCube[n] : null);
                 }
             }
         }
@@ -4093,7 +4091,7 @@ namespace Ixnetra.News.UI.Controls
                 if (QueryHeaders[n] != null)
                 {
 
-                    int CubesDimensionPosition = Axes[A_COLUMNS].GetCubesDimensionPosition();
+                    int CubesDimensionPosition = Axes[n].GetCubesDimensionPosition();
 
                     int[] DimensionsOrder;
 

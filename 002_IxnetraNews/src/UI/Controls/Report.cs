@@ -509,9 +509,9 @@ namespace Ixnetra.News.UI.Controls
 			{
 				foreach (BaseControl ctrl in page.Controls)
 				{
-					// Every control is cast to PivotTable, so a report holding any other control
-					// type throws here. Each table with an additional page adds its drill-through
-					// rows plus one.
+					// Only tables are exported, as in GetReportToExport. Each table with an
+					// additional page adds its drill-through rows plus one.
+					if (!(ctrl is PivotTable)) continue;
 					rows += ((PivotTable)ctrl).gridRowHeaders.Rows;
 					if (ctrl.HasAdditionalPageToExport)
 						rows += ((PivotTable)ctrl).gridDrillThrough.Rows + 1;

@@ -904,8 +904,8 @@ namespace Ixnetra.News.UI.Controls {
 
         private void dummyFocus_KeyDown(object sender, KeyEventArgs e) {
             if (e.KeyCode == Keys.Delete || e.KeyCode == Keys.Back)
-                if( this.Content.ControlQuantity > 1 || 
-                	((PivotTable)this.Content.ActiveSelection.Controls[0]).OlapCubeCount != 1 )
+                if( this.Content.ControlQuantity > 1 || (this.Content.ActiveSelection.Controls.Count > 0 &&
+                	this.Content.ActiveSelection.Controls[0] is PivotTable && ((PivotTable)this.Content.ActiveSelection.Controls[0]).OlapCubeCount != 1) )
                     this.Content.ActiveSelection.Delete();
             if (e.KeyCode == Keys.Escape) {
                 if (this.ActionCreating)
@@ -1398,7 +1398,7 @@ namespace Ixnetra.News.UI.Controls {
 
             if (this.Content.ActiveSelection.Controls.Count == 0) return;
 			if (this.Content.ControlQuantity <= 1
-				&& ((PivotTable)this.Content.ActiveSelection.Controls[0]).OlapCubeCount == 1) // el pivot se borra si hay mas de un control y mas de un cubo
+				&& (!(this.Content.ActiveSelection.Controls[0] is PivotTable) || ((PivotTable)this.Content.ActiveSelection.Controls[0]).OlapCubeCount == 1)) // el pivot se borra si hay mas de un control y mas de un cubo
 				this.mnuTabQuitar.Enabled = false;
 			else {
             	this.mnuTabQuitar.Enabled = true;

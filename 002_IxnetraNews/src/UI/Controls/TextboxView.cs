@@ -99,8 +99,9 @@ namespace Ixnetra.News.UI.Controls
 			this.richTextBox1.Location		= new Point(margin, margin);
 		}
 
-		private void Control_Notify(NotifyEnum Notification)
+		protected override void Control_Notify(NotifyEnum Notification)
 		{
+			base.Control_Notify(Notification);
 			switch(Notification)
 			{
 				case NotifyEnum.CONTROL_CHANGED:
