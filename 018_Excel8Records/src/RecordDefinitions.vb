@@ -130,7 +130,7 @@ End Class
             VarPtr.CopyMemoryArr(Serialize, 6, field_2_builtin_style, 1)
         Else
             VarPtr.CopyMemoryArr(Serialize, 6, field_2_name_length, 2)
-            VarPtr.CopyMemoryArr(Serialize, 8, StrConv(field_4_name, vbUnicode), field_2_name_length)
+            VarPtr.CopyMemoryArr(Serialize, 8, System.Text.Encoding.GetEncoding(1252).GetBytes(field_4_name))
         End If
 
     End Function
@@ -153,17 +153,16 @@ End Class
             sType = Value
             Number = CType(Value, Short)
             If Number <> 0 Then Number = &H8000S
-            ' Bits are only ever added, so assigning sUserDefined after sBuiltIn leaves bit 15
-            ' set. The constructor chooses built-in without setting this bit, so the bit appears
-            ' only once StyleType is assigned a nonzero value.
-            field_1_xf_index = field_1_xf_index Or Number
+            ' Bit 15 follows the type: set for built-in (as the constructor chooses), cleared for
+            ' user-defined. The XF index bits are kept.
+            field_1_xf_index = (field_1_xf_index And &H7FFFS) Or Number
         End Set
     End Property
 
     Public WriteOnly Property XFIndex() As Short
         Set(ByVal Value As Short)
             ' ORs rather than assigns, so repeated calls combine indexes. StyleType and XFIndex
-            ' may be set in either order, and only a new instance clears them.
+            ' may be set in either order, and only a new instance clears the index.
             field_1_xf_index = field_1_xf_index Or Value
         End Set
     End Property
@@ -183,7 +182,7 @@ End Class
 
     Private Sub Class_Initialize_Renamed()
 
-        sType = sStyleType.sBuiltIn
+        StyleType = sStyleType.sBuiltIn
 
     End Sub
 

@@ -127,6 +127,19 @@ Public Class WorkbookTests
         Assert.Equal(expected, BitConverter.ToInt32(rk.Serialize(), 10))
     End Sub
 
+    ' STYLE records: bit 15 of the XF index word says built-in, as the record's layout does.
+    <Fact>
+    Public Sub StyleRecordsFlagBuiltInStylesOnly()
+        Dim builtIn As New Excel8Records.Style()
+        builtIn.XFIndex = 5
+        Dim user As New Excel8Records.Style()
+        user.StyleType = Excel8Records.Style.sStyleType.sUserDefined
+        user.XFIndex = 6
+        user.UserStyleName = "Mine"
+        Assert.Equal(New Integer() {&H8005, 6}, New Integer() {BitConverter.ToUInt16(builtIn.Serialize(), 4), BitConverter.ToUInt16(user.Serialize(), 4)})
+        Assert.Equal("Mine", Encoding.ASCII.GetString(user.Serialize(), 8, 4))
+    End Sub
+
     ' The editor's export passes Doubles and ASCII formats; the workbook takes any number and any
     ' format text.
     <Fact>
