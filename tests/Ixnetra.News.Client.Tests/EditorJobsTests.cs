@@ -346,6 +346,17 @@ namespace Ixnetra.News.Client.Tests
 			ed.Ui(() => ed.App.cmbZoom.SelectedItem = "150%");
 			Assert.Equal(1.5f, ed.Ui(() => ed.App.ActiveViewPort.Zoom));
 			Assert.InRange(ed.Ui(() => text.Parent.Width), before * 2 - 4, before * 2 + 4);
+
+			// the tab menu's Rename names the selected box
+			ed.OnDialog = f => { EditorSession.Field<TextBox>(f, "txtValue").Text = "Notes"; f.DialogResult = DialogResult.OK; return true; };
+			ed.Ui(() =>
+			{
+				ReportView v = EditorSession.Field<ReportView>(ed.App, "reportViewCenter");
+				// as a right click on the tab sets it, without its popup menu
+				typeof(ReportView).GetField("_activeTab", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).SetValue(v, new Ixnetra.News.Windows.Forms.nTabButton());
+				EditorSession.Call(v, "mnuTabRenombrar_Click", null, EventArgs.Empty);
+			});
+			Assert.Equal("Notes", ed.Ui(() => first.Name));
 		}
 
 		[Fact]

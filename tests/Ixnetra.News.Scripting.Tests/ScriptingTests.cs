@@ -184,12 +184,15 @@ namespace Ixnetra.News.Scripting.Tests
 			bool savedExists = editor.ReportExists("Copy"), fileExists = File.Exists(editor.Files + "copy.new");
 			string[] imported = editor.Run("New /N\nOpen '%folder%Copy'\nEcho Value(1,1)\nNew /N\n"
 				+ "Import '%files%copy.new'\nEcho Value(4,1)\nDeleteFile '%files%copy.new'\nDelete '%folder%Copy'\n");
+			// an export to a name the XLS export does not write is reported, and the run goes on
+			string[] unsupported = editor.Run("Quiet on\nExport XLS '%files%copy.csv' /Y\nPause Export\nEcho done\n");
 
 			Assert.Equal("", saved[1] + imported[1]);
 			Assert.True(savedExists && fileExists);
 			Assert.Equal("245\r\n255\r\n", imported[0]);
 			Assert.False(File.Exists(editor.Files + "copy.new"));
 			Assert.False(editor.ReportExists("Copy"));
+			Assert.Equal(new[] { "done\r\n", Error("Extension not supported") }, unsupported);
 		}
 
 		[Fact]

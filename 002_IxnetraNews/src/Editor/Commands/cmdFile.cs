@@ -299,6 +299,10 @@ namespace Ixnetra.News.Editor.Commands
             catch (System.Threading.ThreadInterruptedException)
             {
             }
+            catch (NotSupportedException ex)
+            {
+                ErrorBox.Show(ex);
+            }
             finally
             {
                 // Cleared on every exit path so WaitExport does not hang after an export fails, is

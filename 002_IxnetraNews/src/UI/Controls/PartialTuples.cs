@@ -429,7 +429,7 @@ namespace Ixnetra.News.UI.Controls
 					else if (value is Scalar)
 						SortedListValues[i] = ((Scalar)value).Value;
 					else if (ValueIsNumeric)
-						SortedListValues[i] = decimal.Parse(value.ToString(), System.Globalization.NumberStyles.Any);
+						SortedListValues[i] = decimal.Parse(value.ToString(), System.Globalization.NumberStyles.Any, System.Globalization.NumberFormatInfo.InvariantInfo);
 					else throw new Exception("Value could not be casted at partial tuples: " + value.GetType().ToString());
 				}
 			}

@@ -557,6 +557,7 @@ namespace Ixnetra.News.UI.Controls
             for (int nC = 1; nC < this.OlapCubeCount; nC++)
             {
                 FullCube fc2 = getFullCube((OlapCube)OlapCube[nC], CredentialInteractive);
+                if (fc2 == null) return false;
 
                 bitCounter <<= 1;
                 // Fusión del cubo
@@ -2379,8 +2380,13 @@ namespace Ixnetra.News.UI.Controls
                     al1.Add(null);
                 }
 
+                int columnsCount = 0;
                 for (int j = 0; j < this.gridColumnHeaders.Cols; j++)
                 {   
+                    // The same columns as the data rows below: visible ones, up to 255 in all.
+                    if (this.gridRowHeaders.Cols + columnsCount >= 255) break;
+                    if (!this.gridContent.GetColVisibility(j)) continue;
+                    columnsCount++;
                     Ixnetra.UI.Controls.Grid.Cell tempCell = null;
                     if (GetHeaderContentForRender(this.PivotAxes[0], i, j))
                     {
@@ -2845,13 +2851,15 @@ namespace Ixnetra.News.UI.Controls
             {
                 foreach (Ixnetra.UI.Controls.Grid.Cell c in this.gridColumnHeaders.Selection)
                 {
-                    DimensionSelectionItem dsi = (DimensionSelectionItem)c.Tag;
+                    DimensionSelectionItem dsi = c.Tag as DimensionSelectionItem;
+                    if (dsi == null) continue;
                     DeleteTrafficByMember(dsi.Member);
                     Record(CommandsEnum.Traffic, "Traffic " + Ixnetra.News.Olap.Helper.TextEncoding.Decode(dsi.Member.ID));
                 }
                 foreach (Ixnetra.UI.Controls.Grid.Cell c in this.gridRowHeaders.Selection)
                 {
-                    DimensionSelectionItem dsi = (DimensionSelectionItem)c.Tag;
+                    DimensionSelectionItem dsi = c.Tag as DimensionSelectionItem;
+                    if (dsi == null) continue;
                     DeleteTrafficByMember(dsi.Member);
                     Record(CommandsEnum.Traffic, "Traffic " + Ixnetra.News.Olap.Helper.TextEncoding.Decode(dsi.Member.ID));
                 }
@@ -2939,7 +2947,8 @@ namespace Ixnetra.News.UI.Controls
         {
             this.gridContent.Redraw = false;
             foreach (Ixnetra.UI.Controls.Grid.Cell c in this.gridContent.m_Cells)
-                c.VisualProperties = this.gridContent_CalculateCellVisualProperties(c.Row, c.Col);
+                if (c != null)
+                    c.VisualProperties = this.gridContent_CalculateCellVisualProperties(c.Row, c.Col);
             this.gridContent.Redraw = true;
         }
 

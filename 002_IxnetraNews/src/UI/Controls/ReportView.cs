@@ -1459,7 +1459,8 @@ namespace Ixnetra.News.UI.Controls {
                         this.Content.ActiveSelection.Controls[0].Name = name;
                         this._activeTab.Text = name;
                         this.tabViews.RefreshTabPageHeaders();
-                        ((PivotChart)this.Content.ActiveSelection.Controls[0]).Refresh();
+                        if (this.Content.ActiveSelection.Controls[0] is PivotChart)
+                            ((PivotChart)this.Content.ActiveSelection.Controls[0]).Refresh();
 					}
             	}
         }
